@@ -4,7 +4,7 @@
 ''' </summary>
 Public Class DevolucionCompra
     Dim funcion As New Funcion.Funcion
-    Dim auditoria As New VelneLin.Auditoria
+    Dim auditoria As New SentAuditoria.Auditoria
     Dim ser As New BD.ABD
     Dim cmd As New SqlClient.SqlCommand
     Dim sqlc As New SqlClient.SqlConnection

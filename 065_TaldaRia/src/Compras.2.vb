@@ -16,7 +16,29 @@ Partial Public Class Compras
     Dim dr As SqlDataReader
     Dim cantidad As String
     Dim costopp As String
+    Dim costoppmaestro As String, costopp1 As String, mayorista As String, detalle As String
 #End Region
+
+    Public Sub New()
+        funcion = New Funcion.Funcion
+        auditoria = New SentAuditoria.Auditoria
+        ser = New BD.ABD
+        cmd = New SqlCommand()
+        dtCodigo = New DataTable("CODIGO")
+        dtDescripcion = New DataTable("DESCRIPCION")
+        dtProducto = New DataTable("PRODUCTO")
+        dtDetalle = New DataTable("DETALLE")
+        dtCuotas = New DataTable("CUOTAS")
+        dtOrdenCompra = New DataTable("ORDENCOMPRA")
+        dtGastoCompra = New DataTable("GASTOCOMPRA")
+        dtPorcentajePrecio = New DataTable("PORCENTAJEPRECIO")
+        dtFormaPago = New DataTable("FORMAPAGO")
+        dtCheque = New DataTable("CHEQUE")
+        dtTarjeta = New DataTable("TARJETA")
+        dtNotaCredito = New DataTable("NOTACREDITO")
+        dtAcumulado = New DataTable("ACUMULADO")
+        dtRetencion = New DataTable("RETENCION")
+    End Sub
 
 #Region "Metodos"
 

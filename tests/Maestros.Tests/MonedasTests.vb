@@ -1,0 +1,26 @@
+Public Class MonedasTests
+
+    <Fact>
+    Public Sub Una_sola_moneda_de_la_empresa_queda_con_prioridad()
+        Dim monedas As New sentMonedas.Monedas
+        Assert.True(monedas.Insertar("GS", "Guaraníes", "Gs.", 1, False, 1, 911))
+        Assert.True(monedas.Insertar("US", "Dólares", "U$", 1, True, 1, 911))
+
+        Dim lista As DataTable = monedas.ComBoMonedas(911).Tables(0)
+        Assert.Equal(2, lista.Rows.Count)
+        Assert.Equal("GS", lista.Rows(0)("NUMMONEDA"))
+        Assert.Equal(0, CInt(lista.Rows(0)("PRIORIDAD")))
+        Assert.Equal(1, CInt(lista.Rows(1)("PRIORIDAD")))
+
+        Dim dolar As Long = lista.Rows(1)("CODMONEDA")
+        Assert.True(monedas.Modificar(dolar, "US", "Dólar americano", "USD", 0, False, 1, 911))
+        Dim fila As DataRow = monedas.DsRecorrerDescripcion(dolar).Rows(0)
+        Assert.Equal("Dólar americano", fila("DESMONEDA"))
+        Assert.Equal("USD", fila("SIMBOLO"))
+        Assert.Equal(0, CInt(fila("DECIMALES")))
+
+        Assert.True(monedas.Eliminar(dolar, "US", "Dólar americano", 1, 911))
+        Assert.Equal(1, monedas.DsRecorrerCodigo(911).Rows.Count)
+    End Sub
+
+End Class
