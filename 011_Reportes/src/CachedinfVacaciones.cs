@@ -47,7 +47,7 @@ namespace Reportes
         
         public virtual CrystalDecisions.CrystalReports.Engine.ReportDocument CreateReport()
         {
-                infVacaciones rptH = new infVacaciones();
+                infEscalaVacaciones rptH = new infEscalaVacaciones();
                 // The new report takes this component's site, so it sits in the same container as
                 // the wrapper.
                 rptH.Site = this.Site;

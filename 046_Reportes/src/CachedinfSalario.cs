@@ -45,8 +45,8 @@ namespace Reportes {
 		public virtual ReportDocument CreateReport() {
 			ReportDocument report;
 
-			infSalario rpt = new infSalario();
-			// Each call builds a new infSalario that shares this component's site.
+			infSalarioMinimo rpt = new infSalarioMinimo();
+			// Each call builds a new infSalarioMinimo that shares this component's site.
 			rpt.Site = this.Site;
 			report = rpt;
 

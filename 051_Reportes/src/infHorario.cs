@@ -6,8 +6,17 @@ using CrystalDecisions.CrystalReports.Engine;
 namespace Reportes
 {
 	[ToolboxBitmapAttribute(typeof(ExportOptions),"report.bmp"), Serializable()]
-	public partial class infHorario : ReportDocument
+	public partial class infHorario : ReportClass
 	{
-		
+		public override string ResourceName
+		{
+			get
+			{
+				return "infHorario.rpt";
+			}
+			set
+			{
+			}
+		}
 	}
 }

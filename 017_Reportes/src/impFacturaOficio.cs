@@ -1,0 +1,16 @@
+namespace Reportes {
+    
+    public class impFacturaOficio : CrystalDecisions.CrystalReports.Engine.ReportClass {
+        
+        public impFacturaOficio() {
+        }
+        
+        public override string ResourceName {
+            get {
+                return "impFacturaOficio.rpt";
+            }
+            set {
+            }
+        }
+    }
+}

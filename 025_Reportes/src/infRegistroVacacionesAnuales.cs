@@ -1,0 +1,16 @@
+namespace Reportes {
+    
+    public class infRegistroVacacionesAnuales : CrystalDecisions.CrystalReports.Engine.ReportClass {
+        
+        public infRegistroVacacionesAnuales() {
+        }
+        
+        public override string ResourceName {
+            get {
+                return "infRegistroVacacionesAnuales.rpt";
+            }
+            set {
+            }
+        }
+    }
+}
