@@ -92,7 +92,7 @@ Public Class Devolucion
                     ", " & codigo_comprobante & ", @NUMEROCOMPROBANTE, @FECHADEVOLUCION, @CODVENTA, @COTIZACION1, @COTIZACION2, @TOTALEXENTA, @TOTALGRAVADA" & _
                     ", @TOTALIVA, @TOTALDEVOLUCION, @TOTALDESCUENTO, @PORCENTAJEDESCUENTO,GETDATE(), " & _
                     codvendedor & ")" & _
-                    "UPDATE DETPC SET ULTIMO =  @NUMERODEVOLUCION WHERE IP = @IP" & _
+                    "UPDATE DETPC SET ULTIMO =  @NUMEROCOMPROBANTE WHERE IP = @IP" & _
                     " AND CODEMPRESA = " & codigo_empresa & _
                     " AND CODSUCURSAL = " & codigo_sucursal & _
                     " AND CODCOMPROBANTE = " & codigo_comprobante & _
@@ -526,6 +526,7 @@ Public Class Devolucion
             MsgBox(ex.ToString)
         Finally
             cmd.Parameters.Clear()
+            ser.Cerrar(sqlc)
         End Try
         Return Nothing
     End Function

@@ -40,7 +40,7 @@ Public Class Ciudad
             sql = "DECLARE @CODIGO AS NUMERIC(18) " & _
                   "SET @CODIGO = (SELECT ISNULL(MAX(CODCIUDAD), 0) + 1 FROM CIUDAD) " & _
                   "INSERT INTO CIUDAD(CODCIUDAD, NUMCIUDAD, DESCIUDAD, CODDEPARTAMENTO, CODZONA, CODUSUARIO, CODEMPRESA, FECGRA) " & _
-                  "VALUES(@CODIGO, @NUMCIUDAD, @DESCIUDAD, NULL, " & codDepartamento & ", " & codUsuario & ", " & codEmpresa & ", GETDATE() )"
+                  "VALUES(@CODIGO, @NUMCIUDAD, @DESCIUDAD, " & codDepartamento & ", NULL, " & codUsuario & ", " & codEmpresa & ", GETDATE() )"
 
             cmd.CommandText = sql
             cmd.Parameters.Clear()
@@ -93,7 +93,7 @@ Public Class Ciudad
             sql = ""
 
             sql = "UPDATE CIUDAD " & _
-                  "SET DESCIUDAD = @DESCIUDAD, CODZONA = " & codDepartamento & ", CODUSUARIO = " & codUsuario & ", FECGRA = GETDATE() " & _
+                  "SET DESCIUDAD = @DESCIUDAD, CODDEPARTAMENTO = " & codDepartamento & ", CODUSUARIO = " & codUsuario & ", FECGRA = GETDATE() " & _
                   "WHERE CODCIUDAD = " & codigo & ""
 
             cmd.CommandText = sql
@@ -192,9 +192,7 @@ Public Class Ciudad
         ser.Abrir(sqlc)
 
         sql = ""
-        ' CODZONA comes back under the name DEPARTAMENTO, matching what Insertar and Modificar
-        ' store.
-        sql = "SELECT C.CODZONA AS DEPARTAMENTO, RTRIM(C.NUMCIUDAD) AS NUMCIUDAD, RTRIM(C.DESCIUDAD) AS DESCIUDAD " & _
+        sql = "SELECT C.CODDEPARTAMENTO AS DEPARTAMENTO, RTRIM(C.NUMCIUDAD) AS NUMCIUDAD, RTRIM(C.DESCIUDAD) AS DESCIUDAD " & _
               "FROM CIUDAD C " & _
               "WHERE C.CODCIUDAD = " & codigo & ""
 

@@ -156,11 +156,12 @@ Public Class Talle
         cmd.Transaction = myTrans
         Try
             sql = ""
-            sql = "DELETE FROM TALLE WHERE NUMTALLE = @NUMTALLE "
+            sql = "DELETE FROM TALLE WHERE NUMTALLE = @NUMTALLE AND CODEMPRESA = @CODEMPRESA "
             cmd.CommandText = sql
             cmd.Parameters.Clear()
             cmd.Parameters.AddWithValue("@NUMTALLE", If(codigo, CObj(DBNull.Value)))
-            ' If no row matches the code, nothing is deleted. The audit is still written and True
+            cmd.Parameters.AddWithValue("@CODEMPRESA", codEmpresa)
+            ' If no row matches the code and company, nothing is deleted. The audit is still written and True
             ' is returned.
             cmd.ExecuteNonQuery()
             cmd.Parameters.Clear()

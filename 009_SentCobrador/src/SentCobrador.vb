@@ -82,6 +82,7 @@ Public Class SentCobrador
         If usuario = "0" Then
             usuario = "NULL"
         End If
+        If comision = "" Then comision = 0
         myTrans = sqlc.BeginTransaction(IsolationLevel.ReadCommitted, "ModificarCobrador")
         cmd.Connection = sqlc
         cmd.Transaction = myTrans

@@ -45,6 +45,7 @@ Private dr As SqlDataReader
         Else
             cod_supervisor = supervisor
         End If
+        If porcentajeOferta = "" Then porcentajeOferta = "NULL"
         myTrans = sqlc.BeginTransaction(IsolationLevel.ReadCommitted, "InsertarVendedor")
         cmd.Connection = sqlc
         cmd.Transaction = myTrans
@@ -116,7 +117,7 @@ Private dr As SqlDataReader
             cod_supervisor = supervisor
         End If
 
-        ' Only here is an empty offer percentage turned into NULL. Insertar sends it as text.
+        ' An empty offer percentage is stored as NULL.
         If porcentajeOferta = "" Then
             porcentajeOferta = "NULL"
         End If

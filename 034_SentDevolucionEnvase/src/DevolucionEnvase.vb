@@ -107,7 +107,7 @@ Public Class DevolucionEnvase
             cmd.Parameters.Clear()
 
             '---------- GRABAR EN AUDITORIA ---------
-            auditoria.InsertarMovimiento("Orden de Compra", funcion.Descripcion_Tabla("DESSUCURSAL", "SUCURSAL", "CODSUCURSAL", codSucursal, codEmpresa),
+            auditoria.InsertarMovimiento("Devolución Envase", funcion.Descripcion_Tabla("DESSUCURSAL", "SUCURSAL", "CODSUCURSAL", codSucursal, codEmpresa),
                                      funcion.Descripcion_Tabla("DESCOMPROBANTE", "TIPOCOMPROBANTE", "CODCOMPROBANTE", codComprobante, codEmpresa) & "  ",
                                      NumeroComprobante, "", "", "", fechaDevolucion, Now.ToShortDateString, "", "", detalles.Rows.Count, 1, 0, 0, codUsuario, codEmpresa, cmd)
             '----------------------------------------
@@ -176,7 +176,7 @@ Public Class DevolucionEnvase
             cmd.ExecuteNonQuery()
 
             '---------- GRABAR EN AUDITORIA ---------
-            auditoria.InsertarMovimiento("Orden de Compra", funcion.Descripcion_Tabla("DESSUCURSAL", "SUCURSAL", "CODSUCURSAL", codSucursal, codEmpresa),
+            auditoria.InsertarMovimiento("Devolución Envase", funcion.Descripcion_Tabla("DESSUCURSAL", "SUCURSAL", "CODSUCURSAL", codSucursal, codEmpresa),
                                      funcion.Descripcion_Tabla("DESCOMPROBANTE", "TIPOCOMPROBANTE", "CODCOMPROBANTE", codComprobante, codEmpresa) & "  ",
                                      numDevolucion, "", "", "", fechaDevolucion, Now.ToShortDateString, "", "", detalles.Rows.Count, 0, 0, 1, codUsuario, codEmpresa, cmd)
             '----------------------------------------

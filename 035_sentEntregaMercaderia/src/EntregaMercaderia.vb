@@ -93,6 +93,7 @@ Public Class EntregaMercaderia
                             dr.Close()
                         End If
                     Catch ex As Exception
+                        ser.Cerrar(cnn)
                         MsgBox(ex.ToString)
                         Return False
                     End Try
@@ -101,6 +102,7 @@ Public Class EntregaMercaderia
         End If
 
         myTrans.Commit()
+        ser.Cerrar(cnn)
         Return True
     End Function
     Public Function Eliminar(ByVal CodVenta As String, ByVal CodProducto As String, _
@@ -161,9 +163,9 @@ Public Class EntregaMercaderia
             nuevo_Codigo = detalles.Rows(i).Item("CodEntrega")
 
             If nuevo_Codigo = "0" Then
-                nuevo_Codigo = max.MaximoMas1("CODENTREGA", "VENTASENTREGA", CType(cnn, SqlConnection))
-
-                For t = 0 To detalles.Rows.Count - 1
+                ' Read through cmd, which carries the open transaction.
+                cmd.CommandText = "SELECT ISNULL(MAX(CODENTREGA), 0) + 1 FROM VENTASENTREGA"
+                nuevo_Codigo = cmd.ExecuteScalar()
 
                     cant_ent = detalles.Rows(i).Item("cantidad")
                     cant_ent = cant_ent.Replace(".", "")
@@ -172,23 +174,19 @@ Public Class EntregaMercaderia
 
                     Me.sql = ""
 
-                    Me.sql = "INSERT INTO VENTASENTREGAS " & _
-                   "(CODPRODUCTO, CODENTREGA, CANTIDAD) " & _
-                     "VALUES " & _
-                   "(" & detalles.Rows(i).Item("Codproducto") & ", " & nuevo_Codigo & ", " & "" & "@cantidad" & ") "
+                    Me.sql = "INSERT INTO VENTASENTREGA " & _
+                   "(CODPRODUCTO, CODENTREGA, CANTIDAD, CODVENTA, CODEMPRESA, CODSUCURSAL, FECGRA) " & _
+                     "SELECT " & _
+                   "" & detalles.Rows(i).Item("Codproducto") & ", " & nuevo_Codigo & ", " & "" & "@cantidad" & ", CODVENTA, CODEMPRESA, CODSUCURSAL, GETDATE() FROM VENTAS WHERE CODVENTA = " & codigoEntrega
 
                     cmd.CommandText = Me.sql
                     cmd.Parameters.Clear()
                     cmd.Parameters.AddWithValue("@cantidad", If(cant_ent, ""))
                     cmd.ExecuteNonQuery()
 
-                Next
-
 
             Else
 
-
-                For t = 0 To detalles.Rows.Count - 1
 
                     cant_ent = detalles.Rows(i).Item("CantidadEntregada")
                     cant_ent = cant_ent.Replace(".", "")
@@ -200,7 +198,7 @@ Public Class EntregaMercaderia
                     Me.sql = "UPDATE VENTASENTREGA SET" & _
                          " CANTIDAD = @cantidad " & _
                          "WHERE" & _
-                         " CODVENTA = " & totales & _
+                         " CODVENTA = " & codigoEntrega & _
                          " AND" & _
                          " CODPRODUCTO = " & detalles.Rows(i).Item("Codproducto") & ""
 
@@ -208,14 +206,13 @@ Public Class EntregaMercaderia
                     cmd.Parameters.Clear()
                     cmd.Parameters.AddWithValue("@cantidad", If(cant_ent, ""))
                     cmd.ExecuteNonQuery()
-                Next
             End If
 
-            myTrans.Commit()
-            Return True
         Next
 
-        Return False
+        myTrans.Commit()
+        ser.Cerrar(cnn)
+        Return True
     End Function
 
     Public Function DsRecorrerCodigo(ByVal codigo_empresa As Long) As DataSet
@@ -262,7 +259,7 @@ Public Class EntregaMercaderia
         Me.sql = " SELECT  T.CODCOMPROBANTE,RTRIM (T.NUMTIPOCOMPRO)NUMTIPOCOMPRO,RTRIM (T.DESCOMPROBANTE) AS DESCOMPROBANTE," & _
   "RTRIM (V.NUMVENTA) AS NUMVENTA,V.CODVENTA,ISNULL (RTRIM (V.DIRENVIO),'') AS DIRECCION,V.CODSUCURSAL, S.NUMSUCURSAL,RTRIM (S.DESSUCURSAL) AS DESSUCURSAL, CONVERT (VARCHAR (10), (V.FECHAVENTA),103) AS FECHAVENTA, V.CODCLIENTE ,C.NUMCLIENTE," & _
   " (RTRIM(C.NOMBRE) + ', ' +RTRIM(C.APELLIDO) ) AS CLIENTE,VEN.CODVENDEDOR,RTRIM (VEN.NUMVENDEDOR) AS NUMVENDEDOR,ISNULL (RTRIM (VEN.DESVENDEDOR),'') AS DESVENDEDOR " & _
-  "FROM VENTAS V,TIPOCOMPROBANTE T,  SUCURSAL S , CLIENTES C,VENDEDOR VEN  WHERE(V.CODCOMPROBANTE = T.CODCOMPROBANTE)AND V.CODSUCURSAL = S.CODSUCURSAL AND V.CODCLIENTE = C.CODCLIENTE AND V.CODVENTA =" & codigo_de_busqueda & "  AND V.CODEMPRESA = " & codigo_empresa & " "
+  "FROM VENTAS V,TIPOCOMPROBANTE T,  SUCURSAL S , CLIENTES C,VENDEDOR VEN  WHERE(V.CODCOMPROBANTE = T.CODCOMPROBANTE)AND V.CODSUCURSAL = S.CODSUCURSAL AND V.CODCLIENTE = C.CODCLIENTE AND V.CODVENDEDOR = VEN.CODVENDEDOR AND V.CODVENTA =" & codigo_de_busqueda & "  AND V.CODEMPRESA = " & codigo_empresa & " "
 
         da = New SqlClient.SqlDataAdapter(sql, cnn)
         ds = New DataSet
@@ -484,7 +481,7 @@ Public Class EntregaMercaderia
             cmd = New SqlCommand(sql, cnn)
             dr = cmd.ExecuteReader
             Do While dr.Read
-                ventas = dr("CANTIDADVENTA")
+                ventas = Val(dr("CANTIDADVENTA"))
             Loop
             Return ventas
         Catch ex As Exception

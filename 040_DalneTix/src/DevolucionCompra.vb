@@ -521,7 +521,8 @@ Public Class DevolucionCompra
             MsgBox(ex.ToString)
 
         Finally
-
+            dr.Close()
+            ser.Cerrar(sqlc)
         End Try
 
         Return 0

@@ -69,8 +69,7 @@ Public Class Autorizacion
                 dr.Close()
             End Try
 
-            ' A first request only creates the row with every flag at 0. The three flags take
-            ' effect only on a later call, once the row exists.
+            ' A first request creates the row with the requested flags already set.
             If ibool = 0 Then
                 sql = ""
                 Me.sql = "INSERT INTO AUTORIZACION(IP, CODEMPRESA, CODSUCURSAL, CODCLIENTE, " & _
@@ -79,27 +78,24 @@ Public Class Autorizacion
                     "TOTALDESCUENTO) " & _
                     "VALUES (" & codigo_ip & ", " & codigo_empresa & ", " & codigo_sucursal & _
                     ", " & codigo_cliente & ", " & codigo_usuario & ", @TOTALFACTURA" & _
-                    ", 0, 0, 0, 0, 0, 0, 0, 0)"
+                    ", 0, 0, " & -CInt(autorizavencimiento) & ", " & -CInt(autorizalimite) & ", 0, " & -CInt(autorizadescuento) & ", 0, 0)"
             Else
-                ' Each branch replaces sql, so when several flags are True only the last one runs:
-                ' discount wins over limit, and limit wins over due date.
+                ' Each requested flag adds its UPDATE to the batch.
+                sql = ""
                 If autorizavencimiento = True Then
-                    sql = ""
                     Me.sql = "UPDATE AUTORIZACION SET CODCLIENTE = " & codigo_cliente & ", USUFAC = " & codigo_usuario & _
                     ", TOTALFACTURA = @TOTALFACTURA, AUTORIZAVENCIMIENTO = 0, " & _
                     "SOLICITAVENCIMIENTO = 1 WHERE IP = " & codigo_ip & _
                     " AND CODEMPRESA = " & codigo_empresa & " AND CODSUCURSAL = " & codigo_sucursal & " "
                 End If
                 If autorizalimite = True Then
-                    sql = ""
-                    Me.sql = "UPDATE AUTORIZACION SET CODCLIENTE = " & codigo_cliente & ", USUFAC = " & codigo_usuario & _
+                    Me.sql = sql & " UPDATE AUTORIZACION SET CODCLIENTE = " & codigo_cliente & ", USUFAC = " & codigo_usuario & _
                     ", TOTALFACTURA = @TOTALFACTURA, AUTORIZALIMITE = 0, " & _
                     "SOLICITALIMITE = 1 WHERE IP = " & codigo_ip & _
                     " AND CODEMPRESA = " & codigo_empresa & " AND CODSUCURSAL = " & codigo_sucursal & " "
                 End If
                 If autorizadescuento = True Then
-                    sql = ""
-                    Me.sql = "UPDATE AUTORIZACION SET CODCLIENTE = " & codigo_cliente & ", USUFAC = " & codigo_usuario & _
+                    Me.sql = sql & " UPDATE AUTORIZACION SET CODCLIENTE = " & codigo_cliente & ", USUFAC = " & codigo_usuario & _
                     ", TOTALFACTURA = @TOTALFACTURA, autorizadescuento = 0, " & _
                     "SOLICITAdescuento = 1 WHERE IP = " & codigo_ip & _
                     " AND CODEMPRESA = " & codigo_empresa & " AND CODSUCURSAL = " & codigo_sucursal & " "

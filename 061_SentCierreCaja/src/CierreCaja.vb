@@ -68,7 +68,7 @@ Public Class CierreCaja
                 sql = "DECLARE @SALDOINICIAL NUMERIC(18,5) " & _
                       "SET @SALDOINICIAL = ISNULL((SELECT CS.SALDOCIERRE  AS SALDOINICIAL FROM CAJACIERRE C, CAJASALDO CS " & _
                       "WHERE C.NUMCIERRE = CS.NUMCIERRE AND C.CODEMPRESA = " & codEmpresa & " " & _
-                      "AND C.NUMCIERRE = ((SELECT MAX(NUMCIERRE) FROM CAJACIERRE) - 1) " & _
+                      "AND C.NUMCIERRE = (SELECT MAX(CCI.NUMCIERRE) FROM CAJACIERRE CCI WHERE CCI.NUMCAJA = " & numCaja & " AND CCI.CODEMPRESA = " & codEmpresa & " AND CCI.NUMCIERRE < " & codigo & ") " & _
                       "AND CS.CODMONEDA = @CODMONEDA ), 0) " & _
                       "INSERT INTO CAJASALDO(NUMCIERRE,CODMONEDA, COTIZACION1, COTIZACION2, " & _
                       "SALDOINICIAL, SALDOCIERRE) " & _
@@ -92,9 +92,9 @@ Public Class CierreCaja
             ' are absent from dtSaldo, with that balance as opening and 0 as closing.
             sql = "SELECT CS.CODMONEDA, CS.COTIZACION1, CS.COTIZACION2, CS.SALDOCIERRE  AS SALDOINICIAL " & _
                   "FROM CAJACIERRE C, CAJASALDO CS " & _
-                  "WHERE(C.NUMCIERRE = CS.NUMCIERRE) AND C.CODEMPRESA = 1 " & _
-                  "AND C.NUMCIERRE = ((SELECT MAX(NUMCIERRE) FROM CAJACIERRE) - 1) " & _
-                  "AND CS.CODMONEDA NOT IN(SELECT CODMONEDA FROM CAJASALDO WHERE NUMCIERRE = C.NUMCIERRE + 1) " & _
+                  "WHERE(C.NUMCIERRE = CS.NUMCIERRE) AND C.CODEMPRESA = " & codEmpresa & " " & _
+                  "AND C.NUMCIERRE = (SELECT MAX(CCI.NUMCIERRE) FROM CAJACIERRE CCI WHERE CCI.NUMCAJA = " & numCaja & " AND CCI.CODEMPRESA = " & codEmpresa & " AND CCI.NUMCIERRE < " & codigo & ") " & _
+                  "AND CS.CODMONEDA NOT IN(SELECT CODMONEDA FROM CAJASALDO WHERE NUMCIERRE = " & codigo & ") " & _
                   "AND CS.SALDOCIERRE <> 0 "
 
             cmd.CommandText = sql
@@ -150,7 +150,7 @@ Public Class CierreCaja
             MsgBox(ex.Message)
             Return False
         Finally
-
+            ser.Cerrar(cnn)
         End Try
     End Function
 

@@ -136,9 +136,9 @@ Public Class ClientesCtaBancaria
             cmd.ExecuteNonQuery()
             cmd.Parameters.Clear()
             If opcion = 1 Then
-                auditoria.InsertarTabla("Clientes Cta. Bancararia", cliente & " - Todas los Datos de Cta Bancaria", "", 0, 0, 1, codUsuario, codempresa, cmd)
+                auditoria.InsertarTabla("Clientes Cta. Bancaria", cliente & " - Todas los Datos de Cta Bancaria", "", 0, 0, 1, codUsuario, codempresa, cmd)
             Else
-                auditoria.InsertarTabla("Clientes Cta. Bancararia", codbanco, banco & " Nro. Cuenta = " & numcuenta, 0, 0, 1, codUsuario, codempresa, cmd)
+                auditoria.InsertarTabla("Clientes Cta. Bancaria", codbanco, banco & " Nro. Cuenta = " & numcuenta, 0, 0, 1, codUsuario, codempresa, cmd)
             End If
             myTrans.Commit()
             Return True

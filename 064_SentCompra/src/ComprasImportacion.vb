@@ -433,6 +433,7 @@ Public Class ComprasImportacion
 
             Next
             For i = 0 To detalles.Rows.Count - 1
+                ultimocosto = CStr(detalles.Rows(i)("UltimoCosto")).Replace(".", "").Replace(",", ".")
                 sql = ""
                 sql = "UPDATE PRODUCTOS SET COSTOANTERIOR = ULTIMOCOSTO, ULTIMOCOSTO = @ultimocosto WHERE CODPRODUCTO = @codproducto"
                 cmd.CommandText = sql
@@ -525,7 +526,7 @@ Public Class ComprasImportacion
         " RTRIM(P.NUMPROVEEDOR) AS NUMPROVEEDOR, RTRIM(RTRIM(P.APELLIDO)+' ' + RTRIM(P.NOMBRE)) AS NOMBREPROVEEDOR, " &
         "  RTRIM(M.NUMMONEDA) AS NUMMONEDA, RTRIM(M.DESMONEDA) AS DESMONEDA, RTRIM(S.NUMSUCURSAL) AS NUMSUCURSAL, " &
         " RTRIM(S.DESSUCURSAL) AS DESSUCURSAL, RTRIM(TC.NUMTIPOCOMPRO) AS NUMTIPOCOMPRO, " &
-        " RTRIM(TC.DESCOMPROBANTE)AS DESCOMPROBANTE, ISNULL(MODALIDADPAGO, 0) AS MODALIDADPAGO " &
+        " RTRIM(TC.DESCOMPROBANTE)AS DESCOMPROBANTE, ISNULL(C.MODALIDADPAGO, 0) AS MODALIDADPAGO " &
         " FROM COMPRAS C, PROVEEDOR P, MONEDA M, SUCURSAL S, TIPOCOMPROBANTE TC, RESPONSABLE R ,CENTROCOSTO CC,TIPOGASTODET TG " &
         " WHERE C.CODCOMPRA = " & codigo_de_busqueda & " And C.CODEMPRESA = " & codigo_empresa &
         " And C.CODPROVEEDOR = P.CODPROVEEDOR  " &

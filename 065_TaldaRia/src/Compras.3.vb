@@ -175,6 +175,7 @@ Partial Public Class Compras
                 poriva = detalles.Rows(c).Item("poriva")
                 poriva = poriva.Replace(".", "")
                 poriva = poriva.Replace(",", ".")
+                costo_promedio = CStr(detalles.Rows(c).Item("FactorPromedio")).Replace(".", "").Replace(",", ".")
 
                 sql = ""
                 sql = "INSERT INTO COMPRASDETALLE(" & _

@@ -299,7 +299,7 @@ Public Class CuentaProductoSucursal
             cmd.ExecuteNonQuery()
             cmd.Parameters.Clear()
 
-            If opcion = 1 Then
+            If opcion <> 1 Then
                 auditoria.InsertarTabla("Cuentas - Producto Sucursal", (producto) & " - Todas las Cuentas ProductoSucursal", "", 0, 0, 1, codUsuario, codempresa, cmd)
             Else
                 auditoria.InsertarTabla("Cuentas - Producto Sucursal", codproducto, (producto) & " Nro. Sucursal = " & numsucursal, 0, 0, 1, codUsuario, codempresa, cmd)

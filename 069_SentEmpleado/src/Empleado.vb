@@ -195,7 +195,7 @@ Public Class Empleado
 
             If direccionImagen <> "" Then
                 file = New IO.FileStream(direccionImagen, IO.FileMode.Open)
-                ReDim datos(file.Length)
+                ReDim datos(file.Length - 1)
                 file.Read(datos, 0, file.Length)
                 sql = ""
                 ' Parameters from the first batch stay attached to cmd until Finally. Only @IMAGEN
@@ -411,7 +411,7 @@ Public Class Empleado
 
             If direccionImagen <> "" Then
                 file = New IO.FileStream(direccionImagen, IO.FileMode.Open)
-                ReDim datos(file.Length)
+                ReDim datos(file.Length - 1)
                 file.Read(datos, 0, file.Length)
                 sql = ""
                 sql = "UPDATE EMPLEADO SET FOTO = @IMAGEN WHERE CODEMPLEADO = " & codigo & ""

@@ -258,7 +258,7 @@ Public Class FormulaBalanceado
             cmd.CommandText = sql
             cmd.ExecuteNonQuery()
 
-            auditoria.InsertarTabla("Envase", codFormula, codProducto, 0, 0, 1, codUsuario, codEmpresa, cmd)
+            auditoria.InsertarTabla("Fórmula de Balanceados", codFormula, codProducto, 0, 0, 1, codUsuario, codEmpresa, cmd)
 
             myTrans.Commit()
             Return True

@@ -325,7 +325,7 @@ Public Class FormulaFabrica
             cmd.ExecuteNonQuery()
 
             'AUDITORIA
-            auditoria.InsertarTabla("Envase", codFormula, codProducto, 0, 0, 1, codUsuario, codEmpresa, cmd)
+            auditoria.InsertarTabla("Fórmula de Balanceados", codFormula, codProducto, 0, 0, 1, codUsuario, codEmpresa, cmd)
 
             myTrans.Commit()
             Return True
@@ -378,7 +378,7 @@ Public Class FormulaFabrica
             cmd.ExecuteNonQuery()
 
             'AUDITORIA
-            auditoria.InsertarTabla("Envase", codFormula, codProducto, 0, 0, 1, codUsuario, codEmpresa, cmd)
+            auditoria.InsertarTabla("Fórmula de Balanceados Fabrica", codFormula, codProducto, 0, 0, 1, codUsuario, codEmpresa, cmd)
 
             myTrans.Commit()
             Return True
@@ -686,7 +686,7 @@ Public Class FormulaFabrica
 
         Try
             sql = ""
-            sql = "UPDATE PRODUCCIONFORMULA SET ESTADO = 0 WHERE CODFORMULA = " & codFormula
+            sql = "UPDATE PRODUCCIONFORMULAFABRICA SET ESTADO = 0 WHERE CODFORMULA = " & codFormula
             cmd.CommandText = sql
             cmd.ExecuteNonQuery()
 
@@ -718,7 +718,7 @@ Public Class FormulaFabrica
 
         Try
             sql = ""
-            sql = "UPDATE PRODUCCIONFORMULAFABRICA SET ESTADO = 0 WHERE CODFORMULA = " & codFormula
+            sql = "UPDATE PRODUCCIONFORMULA SET ESTADO = 0 WHERE CODFORMULA = " & codFormula
             cmd.CommandText = sql
             cmd.ExecuteNonQuery()
 

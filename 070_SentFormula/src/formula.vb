@@ -148,7 +148,7 @@ Public Class formula
     End Function
 
     ''' <summary>
-    ''' Replaces the whole recipe. It updates the finished product and FECGRA, then deletes all
+    ''' Replaces the whole recipe. It updates the finished product, FECHA and FECGRA, then deletes all
     ''' lines and reinserts detalles, numbered from 1 again.
     ''' </summary>
     Public Function Modificar(ByVal Codigo_producto As Long, ByVal fecha As Date, ByVal Codigo_Formula As Long, ByVal CODEMPRESA As Long, ByVal detalles As DataTable) As Boolean
@@ -165,8 +165,9 @@ Public Class formula
         Try
 
             sql = ""
-            sql = "UPDATE PRODUCCIONFORMULA SET CODPRODUCTOTERMINADO = '" & Codigo_producto & "',  FECGRA = GETDATE ()  WHERE CODFORMULA = " & Codigo_Formula & " AND CODEMPRESA = " & CODEMPRESA & ""
+            sql = "UPDATE PRODUCCIONFORMULA SET CODPRODUCTOTERMINADO = '" & Codigo_producto & "', FECHA = @Fecha, FECGRA = GETDATE ()  WHERE CODFORMULA = " & Codigo_Formula & " AND CODEMPRESA = " & CODEMPRESA & ""
             iCmd.CommandText = sql
+            iCmd.Parameters.AddWithValue("@Fecha", fecha)
             iCmd.ExecuteNonQuery()
 
             sql = ""

@@ -67,6 +67,7 @@ Public Class GeneraPrecio
                   " SET @LISTAPRECIO = " & codlista & " " & _
                   " SET @LISTAPRECIOBASE = " & codlistabase & " " & _
                   " SET @PORCENTAJEAUMENTO = @PORCENTAJEPARAM " & _
+                  " SET @REDONDEO = @REDONDEOPARAM " & _
                   " SET @CODEMPRESA = " & Codigo_Empresa & " " & _
                   " SET @CODUSUARIO = " & Codigo_Usuario & " " & _
                   " SET @CODSUCURSALLISTA = " & codsucursal & " " & _
@@ -109,6 +110,7 @@ Public Class GeneraPrecio
             ' Parsed with the invariant culture, so porcentaje must use a dot for decimals. Text
             ' that is not a number throws here and the run is rolled back.
             cmd.Parameters.AddWithValue("@PORCENTAJEPARAM", Decimal.Parse(porcentaje, Globalization.CultureInfo.InvariantCulture))
+            cmd.Parameters.AddWithValue("@REDONDEOPARAM", Integer.Parse(redondeo, Globalization.CultureInfo.InvariantCulture))
             cmd.CommandText = sql
             ' Measured in seconds, about 83 minutes per batch.
             cmd.CommandTimeout = 5000
@@ -332,8 +334,6 @@ Public Class GeneraPrecio
         cmd.Transaction = myTrans
 
         Try
-            ' The codsucursal argument is ignored, and every row inserted gets CODSUCURSAL 17.
-            codsucursal = 17
             sql = " "
             ' Only base-list products not yet in codlista are inserted, and rows already in
             ' codlista keep their prices. A fetch status of -2 skips base rows deleted after the

@@ -174,7 +174,7 @@ Public Class OrdenCompra
             ' given by insertar.
             sql = "UPDATE ORDENCOMPRA SET CODMONEDA = " & codigo_moneda & ", CODUSUARIO = " & codigo_usuario & ", " & _
             "CODPROVEEDOR = " & codigo_proveedor & ", FECHAORDEN = @FECHAORDEN, COTIZACION1 = @COTIZACION1, " & _
-            "COTIZACION2 = @COTIZACION2, ESTADO = " & estado & ", PLAZOENTREGA = @PLAZO, FECGRA = GETDATE() " & _
+            "COTIZACION2 = @COTIZACION2, ESTADO = " & estado & ", PLAZOENTREGA = @PLAZO, CODTRANSPORTE = " & codTransporte & ", FECGRA = GETDATE() " & _
             "WHERE CODORDENCOMPRA = " & cod_orden & ""
             cmd.CommandText = sql
             cmd.Parameters.Clear()

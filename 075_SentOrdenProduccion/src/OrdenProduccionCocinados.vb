@@ -494,7 +494,7 @@ Public Class OrdenProduccionCocinados
         ' stock. For today, only rows with CANTIDAD > 0 are listed. Both queries sort by the
         ' stored PRODUCTOSUCURSAL quantity.
         If fecha <> Now.ToShortDateString Then
-            sql = "SELECT PS.CODSUCURSAL, RTRIM(S.NUMSUCURSAL) AS NUMSUCURSAL, RTRIM(S.DESSUCURSAL) AS DESSUCURSAL, ISNULL(DBO.FN_STOCK_SUCURSAL(" & codigo_Sucursal & ", PS.CODPRODUCTO, CAST(@FECHA AS DATETIME), " & CODPOLLITO & ", " & CODPOLLO & "), 0) AS CANTIDAD " & _
+            sql = "SELECT PS.CODSUCURSAL, RTRIM(S.NUMSUCURSAL) AS NUMSUCURSAL, RTRIM(S.DESSUCURSAL) AS DESSUCURSAL, ISNULL(DBO.FN_STOCK_SUCURSAL(PS.CODSUCURSAL, PS.CODPRODUCTO, CAST(@FECHA AS DATETIME), " & CODPOLLITO & ", " & CODPOLLO & "), 0) AS CANTIDAD " & _
            "FROM PRODUCTOSUCURSAL PS " & _
            "INNER JOIN SUCURSAL S ON " & _
            "S.CODSUCURSAL = PS.CODSUCURSAL " & _

@@ -42,12 +42,14 @@ Public Class PrecioVenta
         cmdInsert.Transaction = myTrans
         If Codigo_TipoCliente = 0 Then
             TipoCliente = "NULL"
+        Else
+            TipoCliente = Codigo_TipoCliente
         End If
         Try
             sql = ""
-            ' CODTIPOCLIENTE is always written as 0, whatever the argument. FECGRA takes the
-            ' server clock, not the client's.
-            sql = "INSERT INTO PRECIO(CODPRODUCTO, CODSUCURSAL, CODTIPOCLIENTE, CODMONEDA,CODEMPRESA, PRECIOVENTA,CODPRIORIDAD ,CODUSUARIO, FECGRA, CODLISTA) VALUES (" & Codigo_Producto & ", " & Codigo_Sucursal & ", 0, " & Codigo_Moneda & ", " & Codigo_Empresa & ", @PrecioVenta, " & Codigo_Prioridad & "," & Codigo_Usuario & ", GETDATE (), " & codigo_lista & ")"
+            ' A client type of 0 is written as NULL. FECGRA takes the server clock, not the
+            ' client's.
+            sql = "INSERT INTO PRECIO(CODPRODUCTO, CODSUCURSAL, CODTIPOCLIENTE, CODMONEDA,CODEMPRESA, PRECIOVENTA,CODPRIORIDAD ,CODUSUARIO, FECGRA, CODLISTA) VALUES (" & Codigo_Producto & ", " & Codigo_Sucursal & ", " & TipoCliente & ", " & Codigo_Moneda & ", " & Codigo_Empresa & ", @PrecioVenta, " & Codigo_Prioridad & "," & Codigo_Usuario & ", GETDATE (), " & codigo_lista & ")"
             cmdInsert.CommandText = sql
             ' The price goes in as text, so it must be in a form SQL Server can convert to the
             ' PRECIOVENTA column type.

@@ -272,6 +272,7 @@ Public Class ProduccionMatadero
 
                 codCompra = dtOrigenCosto.Rows(i).Item("CODCOMPRA")
                 codTransferencia = dtOrigenCosto.Rows(i).Item("CODTRANSFERENCIA")
+                cantidad = CStr(dtOrigenCosto.Rows(i).Item("CANTIDAD")).Replace(".", "").Replace(",", ".")
                 If (codCompra <> "0") Or (codTransferencia <> "0") Then 'Si es Ingreso por Compra
                     If codCompra <> "0" Then
                         codSucursal_Cabecera = funcion.Validar_Tabla("CODSUCURSAL", "COMPRAS", "CODCOMPRA", codCompra, codEmpresa)
@@ -288,7 +289,7 @@ Public Class ProduccionMatadero
             Next
             '/***************************/
 
-            sql = ""
+            If sql <> "" Then cmd.CommandText = sql : cmd.ExecuteNonQuery()
             ' Child rows are removed before the header so that none is left pointing at a deleted
             ' run.
             sql = "DELETE FROM PRODUCCIONMATADEROSALIDA WHERE CODPRODUCCION = " & codigo & " "

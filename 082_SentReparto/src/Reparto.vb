@@ -143,13 +143,7 @@ Public Class Reparto
             sql = "DELETE  FROM RepartoDetalle " & _
             " WHERE codreparto = " & codReparto & _
         "  and codventa = " & codventa & _
-            " and codproducto = " & codProducto & " select *  from repartodetalle  where codreparto = 1    "
-
-            cmd.CommandText = sql
-            cmd.ExecuteNonQuery()
-
-            sql = ""
-            sql = "DELETE FROM Reparto WHERE codReparto = " & codReparto & ""
+            " and codproducto = " & codProducto & ""
 
             cmd.CommandText = sql
             cmd.ExecuteNonQuery()

@@ -122,7 +122,7 @@ Public Class sentSucursalLimiteProd
             sql = "DELETE FROM SUCURSALLIMITEPROD WHERE CODSUCURSAL = " & sucursal & " and CODPRODUCTO = " & producto & " "
             cmd.CommandText = sql
             cmd.ExecuteNonQuery()
-            auditoria.InsertarTabla("Limite de Producto por Surcursal", "Sucursal =  " & dessucursal & " Producto = " & desproducto & " ", "Cantidad Maxima = " & cantidadmaxima & " ", CByte(0), CByte(0), CByte(1), codUsuario, codEmpresa, cmd)
+            auditoria.InsertarTabla("Limite de Producto por Sucursal", "Sucursal =  " & dessucursal & " Producto = " & desproducto & " ", "Cantidad Maxima = " & cantidadmaxima & " ", CByte(0), CByte(0), CByte(1), codUsuario, codEmpresa, cmd)
             myTrans.Commit()
             Return True
         Catch ex As Exception

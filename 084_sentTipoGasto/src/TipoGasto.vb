@@ -300,7 +300,7 @@ Public Class TipoGasto
                 Dim codigo_detalle As Int64
                 sql = ""
                 sql = "SELECT MAX(CODTIPOGASTODET) AS maximo FROM TIPOGASTODET WHERE NUMTIPOGASTODET = @NUMTIPOGASTODET AND CODEMPRESA = " & Codigo_De_Empresa & " " '-una sola vez x fila del detalle-
-                cmd2 = New SqlCommand(sql, cnn)
+                cmd2 = New SqlCommand(sql, cnn, myTrans)
                 cmd2.Parameters.AddWithValue("@NUMTIPOGASTODET", "" & Detalle.Rows(a)("Codigo"))
                 Try
                     dr = cmd2.ExecuteReader

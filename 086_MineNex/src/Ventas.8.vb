@@ -28,6 +28,7 @@ Partial Public Class Ventas
         dtDetalle = New DataTable("DETALLE")
         dtProducto = New DataTable("PRODUCTO")
         dtPrioridad = New DataTable("PRIORIDAD")
+        dtPrecio = New DataTable("PRECIO")
         dtFormaCobro = New DataTable("FORMACOBRO")
         dtCheque = New DataTable("CHEQUE")
         dtTarjeta = New DataTable("TARJETA")

@@ -323,7 +323,7 @@ Public Class DiasHabilesMes
                         End If
                     Else 'Modifica el registro actual
                         If sentDiasHabiles.Modificar(Me.NumericUpDown1.Value, Me.NumericUpDown2.Value, Me.NumericUpDown3.Value, _
-                                            Principal.UsuCodigo) Then
+                                            Principal.UsuCodigo, Principal.EmpCodigo) Then
                             Principal.Mensaje("Registro Modificado")
                         Else
                             Principal.Mensaje("Registro No se Modifico")
@@ -373,7 +373,7 @@ Public Class DiasHabilesMes
             msg.lblMensaje.Text = "¿Está seguro de eliminar este registro?"
             msg.ShowDialog()
             If msg.DialogResult = DialogResult.Yes Then
-                If sentDiasHabiles.Eliminar(Me.NumericUpDown1.Value, Me.NumericUpDown2.Value) Then
+                If sentDiasHabiles.Eliminar(Me.NumericUpDown1.Value, Me.NumericUpDown2.Value, Principal.EmpCodigo) Then
                     Limpiar()
                     CargarDatos = True
                     VerificarDatos()
@@ -441,7 +441,7 @@ Public Class DiasHabilesMes
         dtDescripcion.Rows.Clear()
         ' This has to run after the year and month bindings are added, because adding them is what
         ' loads the current row's year and month into the controls read here.
-        dtDescripcion = sentDiasHabiles.DsRecorrerDescripcion(Me.NumericUpDown1.Value, Me.NumericUpDown2.Value)
+        dtDescripcion = sentDiasHabiles.DsRecorrerDescripcion(Me.NumericUpDown1.Value, Me.NumericUpDown2.Value, Principal.EmpCodigo)
         Me.NumericUpDown3.DataBindings.Add(New Binding("Value", dtDescripcion, "CODDIAS"))
         ' Bindings are dropped again right after being added. Each Add pushes the current row's
         ' values into the controls once, so the controls keep those values without staying tied to
@@ -452,7 +452,7 @@ Public Class DiasHabilesMes
     Private Sub AsignarDataBindsBuscar(ByVal parametro1 As Long, ByVal parametro2 As Long)
         LimpiarDatabinds()
         dtDescripcion.Rows.Clear()
-        dtDescripcion = sentDiasHabiles.DsRecorrerDescripcion(parametro1, parametro2)
+        dtDescripcion = sentDiasHabiles.DsRecorrerDescripcion(parametro1, parametro2, Principal.EmpCodigo)
         Me.NumericUpDown3.DataBindings.Add(New Binding("Value", dtDescripcion, "CODDIAS"))
         LimpiarDatabinds()
     End Sub

@@ -501,13 +501,15 @@ Public Class Documentos
             Exit Sub
         End If
         If TextBox2.Text.Trim = "" Then
-            Principal.Mensaje("Ingrese una observación")
+            Principal.Mensaje("Ingrese una descripción")
             TextBox2.Focus()
             Exit Sub
         End If
-        ' Errors here, such as when no image is shown, are ignored.
+        ' Errors here, such as when no image is shown, are ignored. The disposed image leaves the
+        ' box before the messages below let it paint.
         Try
             PictureBox1.Image.Dispose()
+            PictureBox1.Image = Nothing
         Catch ex As Exception
         End Try
 
@@ -574,7 +576,7 @@ Public Class Documentos
                 ' The temp image is named only by the employee number, so every document of one
                 ' employee reuses the same file. direccionImagen is what Insertar or Modificar
                 ' receive, so saving keeps the shown image unless it was replaced.
-                direccionImagen = "C:\WINDOWS\Temp\" & TextBox1.Text & ".jpg"
+                direccionImagen = IO.Path.GetTempPath() & TextBox1.Text & ".jpg"
                 direccionTemporal = direccionImagen
                 PictureBox1.Image.Save(direccionImagen)
             End If
@@ -584,11 +586,11 @@ Public Class Documentos
         End Try
         Try
             datos = dtDocumento.Rows(linea).Item("ARCHIVO")
-            ' Example: employee "123" with document code 45 gives C:\WINDOWS\Temp\123-45.rtf. A
+            ' Example: employee "123" with document code 45 gives <temp folder>123-45.rtf. A
             ' DBNull ARCHIVO fails the cast and a zero-length one fails File.Create, whose buffer
             ' size must be positive. Both leave TextBox3 empty.
-            TextBox3.Text = "C:\WINDOWS\Temp\" & TextBox1.Text & "-" & TextBox2.Tag & ".rtf"
-            direccionArchivo = "C:\WINDOWS\Temp\" & TextBox1.Text & "-" & TextBox2.Tag & ".rtf"
+            TextBox3.Text = IO.Path.GetTempPath() & TextBox1.Text & "-" & TextBox2.Tag & ".rtf"
+            direccionArchivo = IO.Path.GetTempPath() & TextBox1.Text & "-" & TextBox2.Tag & ".rtf"
             Dim ofile As FileStream
             ofile = File.Create(direccionArchivo, datos.Length)
             ofile.Write(datos, 0, datos.Length)

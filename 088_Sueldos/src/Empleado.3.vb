@@ -224,9 +224,10 @@ Partial Public Class Empleado
 
         ' Image.FromFile keeps its source file locked until the image is disposed, so the picture
         ' is released before saving. The empty Catch absorbs the exception raised when the picture
-        ' box has no image.
+        ' box has no image. The box lets go of it too, or its next repaint fails on the disposed image.
         Try
             PictureBox1.Image.Dispose()
+            PictureBox1.Image = Nothing
         Catch ex As Exception
         End Try
 

@@ -478,5 +478,148 @@ Partial Public Class Empleado
         If nTecla = 0 Then e.Handled = True
     End Sub
 
+    ''' <summary>
+    ''' Enter moves to the next field of the same panel; Fecha3 and Fecha4 show their message on "*".
+    ''' </summary>
+    Private Sub Campo_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles TextBox24.KeyPress, TextBox25.KeyPress, Fecha3.KeyPress, Fecha4.KeyPress, Fecha5.KeyPress
+        Dim nTecla As Short = Asc(e.KeyChar)
+
+        If InStr(StringCadena, Chr(nTecla)) = 0 Then
+            nTecla = 0
+        Else
+            If nTecla = 13 Then sender.Parent.SelectNextControl(sender, True, True, False, True)
+            If nTecla = 42 And TypeOf sender Is Fecha Then Mensaje(sender.Mensaje)
+        End If
+
+        If nTecla = 0 Then e.Handled = True
+    End Sub
+
+    ''' <summary>
+    ''' Up and Down move to the previous and the next field of the same panel.
+    ''' </summary>
+    Private Sub Campo_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles TextBox1.KeyDown, TextBox19.KeyDown, TextBox20.KeyDown, TextBox21.KeyDown, _
+            TextBox23.KeyDown, TextBox24.KeyDown, TextBox25.KeyDown, TextBox26.KeyDown, Fecha1.KeyDown, Fecha2.KeyDown, Fecha3.KeyDown, Fecha4.KeyDown, Fecha5.KeyDown
+        Select Case e.KeyCode
+            Case Keys.Up
+                sender.Parent.SelectNextControl(sender, False, True, False, True)
+                e.Handled = True
+            Case Keys.Down
+                sender.Parent.SelectNextControl(sender, True, True, False, True)
+                e.Handled = True
+        End Select
+    End Sub
+
+    ''' <summary>
+    ''' A new employee's code must not be in use in the company yet.
+    ''' </summary>
+    Private Sub TextBox1_Validated(ByVal sender As Object, ByVal e As System.EventArgs) Handles TextBox1.Validated
+        If cmdGrabar.Enabled And cmdGrabar.Text = "&Grabar" And TextBox1.Text.Trim <> "" Then
+            If funcion.Validar_Tabla("CODEMPLEADO", "EMPLEADO", "NUMEMPLEADO", TextBox1.Text.Trim, EmpCodigo) <> 0 Then
+                Mensaje("Ya existe un empleado con este código")
+                TextBox1.Focus()
+            End If
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Each lookup field: the label of its description, its table, its code, description and
+    ''' number columns, and the condition of Buscar_Tabla. Only Cliente, Cobrador and Vendedor
+    ''' belong to a company; the other tables have no CODEMPRESA, so their condition (which ends
+    ''' where the company's code follows) holds for every company.
+    ''' </summary>
+    Private Function Tabla(ByVal campo As Object) As Object()
+        If campo Is TextBox7 Then Return New Object() {Label8, "ESTADOCIVIL", "CODCIVIL", "DESCIVIL", "NUMCIVIL", "@EMPRESA = "}
+        If campo Is TextBox8 Then Return New Object() {Label10, "NACIONALIDAD", "CODNACIONALIDAD", "DESNACIONALIDAD", "NUMNACIONALIDAD", "@EMPRESA = "}
+        If campo Is TextBox9 Then Return New Object() {Label12, "SEXO", "CODSEXO", "DESSEXO", "NUMSEXO", "@EMPRESA = "}
+        If campo Is TextBox10 Then Return New Object() {Label14, "NIVELESTUDIOS", "CODNIVEL", "DESNIVEL", "NUMNIVEL", "@EMPRESA = "}
+        If campo Is TextBox11 Then Return New Object() {Label16, "PROFESION", "CODPROFESION", "DESPROFESION", "NUMPROFESION", "@EMPRESA = "}
+        If campo Is TextBox12 Then Return New Object() {Label21, "DEPARTAMENTOEMPRESA", "CODDEPARTAMENTO", "DESDEPARTAMENTO", "NUMDEPARTAMENTO", "@EMPRESA = "}
+        If campo Is TextBox13 Then Return New Object() {Label23, "DIVISIONEMPRESA", "CODDIVISION", "DESDIVISION", "NUMDIVISION", "@EMPRESA = "}
+        If campo Is TextBox15 Then Return New Object() {Label29, "CARGO", "CODCARGO", "DESCARGO", "NUMCARGO", "@EMPRESA = "}
+        If campo Is TextBox16 Then Return New Object() {Label31, "CATEGORIA", "CODCATEGORIA", "DESCATEGORIA", "NUMCATEGORIA", "@EMPRESA = "}
+        If campo Is TextBox17 Then Return New Object() {Label34, "TIPOSALARIO", "CODTIPOSALARIO", "DESTIPOSALARIO", "NUMTIPOSALARIO", "@EMPRESA = "}
+        If campo Is TextBox18 Then Return New Object() {Label36, "TIPOLIQUIDACION", "CODLIQUIDACION", "DESLIQUIDACION", "NUMLIQUIDACION", "@EMPRESA = "}
+        If campo Is TextBox20 Then Return New Object() {Label40, "CLIENTES", "CODCLIENTE", "LTRIM(RTRIM(APELLIDO) +' '+ RTRIM(NOMBRE))", "NUMCLIENTE", "CODEMPRESA = "}
+        If campo Is TextBox21 Then Return New Object() {Label42, "COBRADOR", "CODCOBRADOR", "DESCOBRADOR", "NUMCOBRADOR", "CODEMPRESA = "}
+        If campo Is TextBox26 Then Return New Object() {Label73, "VENDEDOR", "CODVENDEDOR", "DESVENDEDOR", "NUMVENDEDOR", "CODEMPRESA = "}
+        Return New Object() {Label45, "SEXO", "CODSEXO", "DESSEXO", "NUMSEXO", "@EMPRESA = "}
+    End Function
+
+    ''' <summary>
+    ''' Enter moves on; "*" opens the search of the field's table and brings back the code (Tag),
+    ''' the number (Text) and the description (label).
+    ''' </summary>
+    Private Sub Codigo_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles TextBox7.KeyPress, TextBox8.KeyPress, TextBox9.KeyPress, _
+            TextBox10.KeyPress, TextBox11.KeyPress, TextBox12.KeyPress, TextBox13.KeyPress, TextBox15.KeyPress, TextBox16.KeyPress, TextBox17.KeyPress, TextBox18.KeyPress, _
+            TextBox20.KeyPress, TextBox21.KeyPress, TextBox23.KeyPress, TextBox26.KeyPress
+        Dim nTecla As Short = Asc(e.KeyChar)
+
+        If InStr(StringCadena, Chr(nTecla)) = 0 Then
+            nTecla = 0
+        Else
+            If nTecla = 13 Then sender.Parent.SelectNextControl(sender, True, True, False, True)
+            If nTecla = 42 Then
+                Dim t() As Object = Tabla(sender)
+                Buscar_Tabla(t(1), t(3), t(2), t(4), "Buscar", t(5), "", "", "", "", "", "", "", "", "", "")
+                If CDbl(Campo_clave_tablas) <> 0 Then
+                    sender.Tag = Campo_clave_tablas
+                    sender.Text = Campo_numero_tablas
+                    t(0).Text = Campo_descripcion_tablas
+                End If
+                nTecla = 0
+            End If
+        End If
+
+        If nTecla = 0 Then e.Handled = True
+    End Sub
+
+    ''' <summary>
+    ''' While editing, the number typed leaves its code in Tag and its description in the label; an
+    ''' unknown one is reported and disables cmdGrabar until it is mended.
+    ''' </summary>
+    Private Sub Codigo_Validated(ByVal sender As Object, ByVal e As System.EventArgs) Handles TextBox7.Validated, TextBox8.Validated, TextBox9.Validated, _
+            TextBox10.Validated, TextBox11.Validated, TextBox12.Validated, TextBox13.Validated, TextBox15.Validated, TextBox16.Validated, TextBox17.Validated, TextBox18.Validated, _
+            TextBox20.Validated, TextBox21.Validated, TextBox23.Validated, TextBox26.Validated
+        If Not cmdCancelar.Enabled Then Exit Sub
+        Dim t() As Object = Tabla(sender)
+        If sender.Text.Trim = "" Then
+            sender.Tag = 0
+            t(0).Text = ""
+            cmdGrabar.Enabled = True
+        ElseIf t(5) = "CODEMPRESA = " Then
+            Mensaje(funcion.validacion_codigo_tabla_dependiente(cmdGrabar, sender, t(0), t(2), t(1), t(3), t(4), EmpCodigo))
+        Else
+            Dim fila As DataRow = LeerFila(t(2) & ", " & t(3), t(1), t(4), sender.Text.Trim)
+            cmdGrabar.Enabled = Not fila Is Nothing
+            If fila Is Nothing Then
+                sender.Tag = 0
+                t(0).Text = ""
+                Mensaje("El código no existe")
+            Else
+                sender.Tag = fila(0)
+                t(0).Text = fila(1).ToString.Trim
+            End If
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' The first row of campos in tabla whose campoClave is valor, or Nothing; for the lookup
+    ''' tables that have no company, which funcion's lookups filter by.
+    ''' </summary>
+    Private Function LeerFila(ByVal campos As String, ByVal tabla As String, ByVal campoClave As String, ByVal valor As Object) As DataRow
+        Dim ser As New BD.ABD
+        Dim cn As SqlConnection = Nothing
+        Dim dt As New DataTable
+        ser.Abrir(cn)
+        Try
+            Dim da As New SqlDataAdapter("SELECT " & campos & " FROM " & tabla & " WHERE " & campoClave & " = @VALOR", cn)
+            da.SelectCommand.Parameters.AddWithValue("@VALOR", valor)
+            da.Fill(dt)
+        Finally
+            ser.Cerrar(cn)
+        End Try
+        If dt.Rows.Count = 0 Then Return Nothing
+        Return dt.Rows(0)
+    End Function
 
 End Class

@@ -169,4 +169,120 @@ Partial Public Class Empleado
         End If
     End Sub
 
+    ''' <summary>
+    ''' Copies the children of the employee in TextBox1.Tag into dtHijos, numbered by Lin, and shows
+    ''' them.
+    ''' </summary>
+    Private Sub CargarHijos()
+        Dim rstHijos As DataTable = sentEmpleado.DsRecorrerHijos(Val(TextBox1.Tag))
+        Dim hijo As DataRow
+        dtHijos.Rows.Clear()
+        For Each hijo In rstHijos.Rows
+            newRow1 = dtHijos.NewRow()
+            newRow1("Lin") = dtHijos.Rows.Count + 1
+            newRow1("NOMBRE") = hijo("NOMBRE")
+            newRow1("CODSEXO") = hijo("CODSEXO")
+            newRow1("SEXO") = hijo("SEXO")
+            If Not IsDBNull(hijo("FECHANACIMIENTO")) Then newRow1("FECHANACIMIENTO") = CDate(hijo("FECHANACIMIENTO")).ToShortDateString
+            dtHijos.Rows.Add(newRow1)
+        Next
+        TextBox22.Text = dtHijos.Rows.Count
+        MostrarDataGrid()
+        AgregarNuevosHijos()
+    End Sub
+
+    Private Sub MakeStyleHijos()
+        Dim TableStyle As New DataGridTableStyle
+        ' Must match the name of dtHijos, or the grid ignores this style.
+        TableStyle.MappingName = "HIJOS"
+        TableStyle.AlternatingBackColor = Color.LightGray
+        ' Sorting stays off so that a grid row index is its dtHijos index, which linea relies on.
+        TableStyle.AllowSorting = False
+        TableStyle.ReadOnly = True
+        TableStyle.SelectionBackColor = Color.PaleGreen
+        Dim n As Integer
+        For n = 0 To 2
+            Dim TextCol As New DataGridTextBoxColumn
+            TextCol.MappingName = New String() {"NOMBRE", "SEXO", "FECHANACIMIENTO"}(n)
+            TextCol.HeaderText = New String() {"NOMBRE", "SEXO", "FECHA DE NACIMIENTO"}(n)
+            TextCol.Width = New Integer() {200, 100, 140}(n)
+            TableStyle.GridColumnStyles.Add(TextCol)
+        Next
+        dgHijos.TableStyles.Clear()
+        dgHijos.TableStyles.Add(TableStyle)
+    End Sub
+
+    ''' <summary>
+    ''' Loads the child clicked (linea) into the editor; Actualizar then changes that row.
+    ''' </summary>
+    Private Sub CargarLineaHijos()
+        TextBox24.Text = dtHijos.Rows(linea)("NOMBRE")
+        TextBox23.Tag = dtHijos.Rows(linea)("CODSEXO")
+        TextBox23.Text = LeerFila("NUMSEXO", "SEXO", "CODSEXO", TextBox23.Tag)(0)
+        Label45.Text = dtHijos.Rows(linea)("SEXO")
+        Fecha5.Text = dtHijos.Rows(linea)("FECHANACIMIENTO")
+        Panel5.Visible = True
+    End Sub
+
+    ''' <summary>
+    ''' Empties the child editor for a new child.
+    ''' </summary>
+    Private Sub AgregarNuevosHijos()
+        TextBox24.Text = ""
+        TextBox23.Text = ""
+        TextBox23.Tag = 0
+        Label45.Text = ""
+        Fecha5.ResetText()
+        estadoDetalle = 0
+        TextBox24.Focus()
+    End Sub
+
+    ''' <summary>
+    ''' Adds the child in the editor to dtHijos, or changes the row a click loaded (estadoDetalle
+    ''' 2). The children reach the database when the employee is saved.
+    ''' </summary>
+    Private Sub ActualizarHijos()
+        If TextBox24.Text.Trim = "" Then
+            Mensaje("Ingrese un Nombre")
+            TextBox24.Focus()
+            Exit Sub
+        End If
+        If Val(TextBox23.Tag) = 0 Then
+            Mensaje("Ingrese un Sexo")
+            TextBox23.Focus()
+            Exit Sub
+        End If
+        If Fecha5.FechaCadena = "" Then
+            Mensaje("Ingrese una Fecha de Nacimiento")
+            Fecha5.Focus()
+            Exit Sub
+        End If
+        If estadoDetalle = 2 Then
+            newRow1 = dtHijos.Rows(linea)
+        Else
+            newRow1 = dtHijos.NewRow()
+            newRow1("Lin") = dtHijos.Rows.Count + 1
+            dtHijos.Rows.Add(newRow1)
+        End If
+        newRow1("NOMBRE") = TextBox24.Text.Trim
+        newRow1("CODSEXO") = Val(TextBox23.Tag)
+        newRow1("SEXO") = Label45.Text
+        newRow1("FECHANACIMIENTO") = Fecha5.FechaCadena
+        TextBox22.Text = dtHijos.Rows.Count
+        MostrarDataGrid()
+        AgregarNuevosHijos()
+    End Sub
+
+    Private Sub Actualizar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Actualizar.Click
+        ActualizarHijos()
+    End Sub
+
+    Private Sub Borrar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Borrar.Click
+        EliminarHijos()
+    End Sub
+
+    Private Sub Ocultar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Ocultar.Click
+        Panel5.Visible = False
+    End Sub
+
 End Class

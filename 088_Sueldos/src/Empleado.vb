@@ -169,4 +169,316 @@ Partial Public Class Empleado
     ''' </summary>
     Private busqueda As String = "LTRIM(APELLIDO +' '+NOMBRE)"
 
+    Private Sub ColorChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles BottomRightColor.ColorChanged, TopLeftColor.ColorChanged
+        Me.Refresh()
+        Color1 = TopLeftColor.Color.Name.ToString
+        Color2 = BottomRightColor.Color.Name.ToString
+    End Sub
+
+    Protected Overrides Sub OnPaintBackground(ByVal e As System.Windows.Forms.PaintEventArgs)
+        Dim br As Brush
+        ' A zero-sized client area makes the brush constructor throw; painting is then skipped.
+        Try
+            br = New System.Drawing.Drawing2D.LinearGradientBrush(Me.ClientRectangle, Me.TopLeftColor.Color, Me.BottomRightColor.Color, System.Drawing.Drawing2D.LinearGradientMode.ForwardDiagonal)
+            e.Graphics.FillRectangle(br, Me.ClientRectangle)
+        Catch
+        Finally
+            If Not br Is Nothing Then br.Dispose()
+        End Try
+    End Sub
+
+    Private Sub _Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
+        Me.Refresh()
+    End Sub
+
+    Private Sub _Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated
+        PictureBox1.Refresh()
+    End Sub
+
+    ''' <summary>
+    ''' ElriVo.xml beside the assembly: under configuration/Usuario, the key Empleado holds "1" for
+    ''' maximized and EmpleadoColor1/EmpleadoColor2 the colour names. _Closing writes them back.
+    ''' </summary>
+    Private Sub Configuraciones()
+        Dim xdoc As New System.Xml.XmlDocument
+        xdoc.Load(IO.Path.Combine(IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.Location), "ElriVo.xml"))
+        Dim child As Xml.XmlNode
+        For Each child In xdoc.Item("configuration").Item("Usuario")
+            If child.Name = "add" Then
+                If child.Attributes.GetNamedItem("key").Value = Me.Name Then
+                    If child.Attributes.GetNamedItem("value").Value = "1" Then
+                        Me.WindowState = FormWindowState.Maximized
+                    Else
+                        Me.WindowState = FormWindowState.Normal
+                    End If
+                End If
+                If child.Attributes.GetNamedItem("key").Value = Me.Name & "Color1" Then
+                    Me.TopLeftColor.Color = System.Drawing.Color.FromName(child.Attributes.GetNamedItem("value").Value)
+                End If
+                If child.Attributes.GetNamedItem("key").Value = Me.Name & "Color2" Then
+                    Me.BottomRightColor.Color = System.Drawing.Color.FromName(child.Attributes.GetNamedItem("value").Value)
+                End If
+            End If
+        Next
+    End Sub
+
+    Private Sub _Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
+        Dim archivo As String = IO.Path.Combine(IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.Location), "ElriVo.xml")
+        Dim xdoc As New System.Xml.XmlDocument
+        xdoc.Load(archivo)
+        Dim child As Xml.XmlNode
+        For Each child In xdoc.Item("configuration").Item("Usuario")
+            If child.Name = "add" Then
+                If child.Attributes.GetNamedItem("key").Value = Me.Name Then
+                    If Me.WindowState = FormWindowState.Maximized Then
+                        child.Attributes.GetNamedItem("value").Value = "1"
+                    Else
+                        child.Attributes.GetNamedItem("value").Value = "0"
+                    End If
+                End If
+                If child.Attributes.GetNamedItem("key").Value = Me.Name & "Color1" Then
+                    child.Attributes.GetNamedItem("value").Value = Color1
+                End If
+                If child.Attributes.GetNamedItem("key").Value = Me.Name & "Color2" Then
+                    child.Attributes.GetNamedItem("value").Value = Color2
+                End If
+            End If
+        Next
+        xdoc.Save(archivo)
+    End Sub
+
+    ''' <summary>
+    ''' KeyPreview is on, so Esc (27) closes the form from any control.
+    ''' </summary>
+    Private Sub Salir(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs)
+        If Asc(e.KeyChar) = 27 Then Me.Close()
+    End Sub
+
+    Private Sub HabilitarBotones()
+        cmdNuevo.Enabled = True
+        cmdModificar.Enabled = True
+        cmdGrabar.Enabled = False
+        cmdCancelar.Enabled = False
+        cmdEliminar.Enabled = True
+        cmdBuscar.Enabled = True
+        cmdPrimero.Enabled = True
+        cmdAnterior.Enabled = True
+        cmdSiguiente.Enabled = True
+        cmdUltimo.Enabled = True
+        cmdReporte.Enabled = True
+        LinkLabel1.Enabled = False
+    End Sub
+
+    Private Sub DeshabilitarBotones()
+        cmdNuevo.Enabled = False
+        cmdModificar.Enabled = False
+        cmdGrabar.Enabled = True
+        cmdCancelar.Enabled = True
+        cmdEliminar.Enabled = False
+        cmdBuscar.Enabled = False
+        cmdPrimero.Enabled = False
+        cmdAnterior.Enabled = False
+        cmdSiguiente.Enabled = False
+        cmdUltimo.Enabled = False
+        cmdReporte.Enabled = False
+        LinkLabel1.Enabled = True
+    End Sub
+
+    Private Sub VerificarDatos()
+        ' The company's employees are loaded again only after CargarDatos is set.
+        If CargarDatos Then
+            dtCodigo.Rows.Clear()
+            dtCodigo = sentEmpleado.DsRecorrerCodigo(EmpCodigo)
+            AsignarDataBinds()
+            CargarDatos = False
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Empties every field; Tag 0 means no employee and no lookup chosen.
+    ''' </summary>
+    Private Sub Limpiar()
+        Dim campo As TextBox
+        For Each campo In New TextBox() {TextBox1, TextBox2, TextBox3, TextBox4, TextBox5, TextBox6, TextBox7, TextBox8, TextBox9, TextBox10, TextBox11, TextBox12, TextBox13, _
+                                         TextBox14, TextBox15, TextBox16, TextBox17, TextBox18, TextBox19, TextBox20, TextBox21, TextBox22, TextBox23, TextBox24, TextBox25, TextBox26}
+            campo.Text = ""
+            campo.Tag = 0
+        Next
+        Dim etiqueta As Label
+        For Each etiqueta In New Label() {Label8, Label10, Label12, Label14, Label16, Label21, Label23, Label29, Label31, Label34, Label36, Label40, Label42, Label45, Label73, _
+                                          Label51, Label53, Label55, Label57, Label59, Label61, Label63, Label65, Label67, Label69, Label71}
+            etiqueta.Text = ""
+        Next
+        Fecha1.ResetText()
+        Fecha2.ResetText()
+        Fecha3.ResetText()
+        Fecha4.ResetText()
+        Fecha5.ResetText()
+        FlatCheckBox1.Checked = False
+        PictureBox1.Image = Nothing
+        PictureBox1.Tag = Nothing
+        direccionImagen = ""
+        dtHijos.Rows.Clear()
+        Panel5.Visible = False
+        Panel6.Visible = False
+        MostrarDataGrid()
+    End Sub
+
+    Private Sub Texto()
+        ' The tables must exist before Limpiar, VerificarDatos and AsignarDataBinds clear them.
+        dtCodigo = New DataTable("CODIGO")
+        dtDescripcion = New DataTable("DESCRIPCION")
+        ' The children being edited, numbered from 1 by Lin; Grabar sends them with the employee.
+        dtHijos = New DataTable("HIJOS")
+        dtHijos.Columns.Add("Lin", GetType(Integer))
+        dtHijos.Columns.Add("NOMBRE", GetType(String))
+        dtHijos.Columns.Add("CODSEXO", GetType(Decimal))
+        dtHijos.Columns.Add("SEXO", GetType(String))
+        dtHijos.Columns.Add("FECHANACIMIENTO", GetType(String))
+        Tool1.SetToolTip(cmdNuevo, "Crea un registro nuevo")
+        Tool1.SetToolTip(cmdModificar, "Modifica un registro")
+        Tool1.SetToolTip(cmdGrabar, "Graba los datos introducidos")
+        Tool1.SetToolTip(cmdCancelar, "Cancela la acción actual")
+        Tool1.SetToolTip(cmdEliminar, "Elimina un registro")
+        Tool1.SetToolTip(cmdPrimero, "Se ubica en el primer registro")
+        Tool1.SetToolTip(cmdAnterior, "Se ubica en el registro anterior al actual")
+        Tool1.SetToolTip(cmdSiguiente, "Se ubica en el siguiente registro al actual")
+        Tool1.SetToolTip(cmdUltimo, "Se ubica en el último registro")
+        Tool1.SetToolTip(cmdBuscar, "Busca registros")
+        Tool1.SetToolTip(cmdReporte, "Lista los empleados")
+        AddHandler KeyPress, AddressOf Salir
+    End Sub
+
+    Private Sub _Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        AsignarEventos(Me)
+        Texto()
+        Limpiar()
+        Configuraciones()
+        HabilitarBotones()
+        VerificarDatos()
+    End Sub
+
+    Private Sub cmdNuevo_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdNuevo.Click
+        Nuevo()
+    End Sub
+
+    Private Sub cmdModificar_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdModificar.Click
+        Modificar()
+    End Sub
+
+    Private Sub cmdGrabar_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdGrabar.Click
+        Grabar()
+    End Sub
+
+    Private Sub cmdCancelar_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdCancelar.Click
+        Cancelar()
+    End Sub
+
+    Private Sub cmdEliminar_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdEliminar.Click
+        Eliminar()
+    End Sub
+
+    Private Sub cmdBuscar_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdBuscar.Click
+        Buscar()
+    End Sub
+
+    Private Sub cmdPrimero_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdPrimero.Click
+        Primero()
+    End Sub
+
+    Private Sub cmdAnterior_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdAnterior.Click
+        Anterior()
+    End Sub
+
+    Private Sub cmdSiguiente_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdSiguiente.Click
+        Siguiente()
+    End Sub
+
+    Private Sub cmdUltimo_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdUltimo.Click
+        Ultimo()
+    End Sub
+
+    Private Sub cmdReporte_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdReporte.Click
+        infEmpleado()
+    End Sub
+
+    Private Sub cmdImagen_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdImagen.Click
+        MostrarPanel(Panel0)
+    End Sub
+
+    Private Sub cmdGenerales_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdGenerales.Click
+        MostrarPanel(Panel1)
+    End Sub
+
+    Private Sub cmdEmpresa_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdEmpresa.Click
+        MostrarPanel(Panel2)
+    End Sub
+
+    Private Sub cmdIPS_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdIPS.Click
+        MostrarPanel(Panel3)
+    End Sub
+
+    Private Sub cmdHijos_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdHijos.Click
+        MostrarPanel(Panel4)
+    End Sub
+
+    ' Shows the panel of the button pressed and hides the other four.
+    Private Sub MostrarPanel(ByVal panel As Panel)
+        Panel0.Visible = panel Is Panel0
+        Panel1.Visible = panel Is Panel1
+        Panel2.Visible = panel Is Panel2
+        Panel3.Visible = panel Is Panel3
+        Panel4.Visible = panel Is Panel4
+    End Sub
+
+    Private Sub Nuevo()
+        DeshabilitarBotones()
+        Limpiar()
+        MostrarPanel(Panel1)
+        TextBox1.Focus()
+    End Sub
+
+    ''' <summary>
+    ''' The code stays as it is. The photo shown is written to a temporary file, which Grabar sends
+    ''' again unless another photo is chosen, because SentEmpleado clears the photo for an empty path.
+    ''' </summary>
+    Private Sub Modificar()
+        DeshabilitarBotones()
+        cmdGrabar.Text = "&Grabar Mod."
+        TextBox1.ReadOnly = True
+        Panel6.Visible = False
+        direccionImagen = ""
+        If Not PictureBox1.Image Is Nothing Then
+            direccionTemporal = Path.GetTempFileName()
+            File.WriteAllBytes(direccionTemporal, datos)
+            direccionImagen = direccionTemporal
+        End If
+        TextBox2.Focus()
+    End Sub
+
+    ''' <summary>
+    ''' Shows the photo; while editing, the file chosen there becomes the one Grabar stores.
+    ''' </summary>
+    Private Sub PictureBox1_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles PictureBox1.Click
+        Dim elegida As String = ""
+        Imagenes.MostrarImagen(TopLeftColor.Color, BottomRightColor.Color, "Código", "Empleado", TextBox1.Text, LTrim(TextBox3.Text & " " & TextBox2.Text), PictureBox1.Image, elegida)
+        If elegida <> "" And cmdGrabar.Enabled Then
+            direccionImagen = elegida
+            datos = File.ReadAllBytes(elegida)
+            MemoryFile = New MemoryStream(datos)
+            PictureBox1.Image = Image.FromStream(MemoryFile)
+        End If
+    End Sub
+
+    ' The list of the company's employees.
+    Private Sub infEmpleado()
+        Ver = New VerInformes
+        reporte = New Reportes.infEmpleado
+        reporte.SetDataSource(informe.infEmpleado())
+        Ver.MyCrystalReportViewer1.DisplayGroupTree = False
+        Ver.MyCrystalReportViewer1.ReportSource = reporte
+        Ver.WindowState = FormWindowState.Maximized
+        Ver.Show()
+    End Sub
+
 End Class

@@ -332,8 +332,8 @@ Public Class Horario
         If KeyAscii = 13 Then AgregarHorario()
         If KeyAscii = Asc("*") Then
             Call Mensaje("Fecha de Hoy")
-            DateTimePicker1.Checked = True
-            DateTimePicker1.Value = Now.ToShortDateString
+            DateTimePicker2.Checked = True
+            DateTimePicker2.Value = Now.ToShortDateString
         End If
     End Sub
     Private Sub TextBox1_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles TextBox1.KeyDown

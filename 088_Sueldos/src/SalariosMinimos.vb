@@ -322,7 +322,7 @@ Public Class SalariosMinimos
 
         ' Equal start and end dates are accepted; only a start after the end is rejected.
         If Fecha1.FechaDate > Fecha2.FechaDate Then
-            Mensaje("La fecha hasta debe ser menor")
+            Mensaje("La fecha hasta debe ser mayor")
             Fecha2.Focus()
             Exit Sub
         End If
@@ -341,7 +341,7 @@ Public Class SalariosMinimos
 
         If cmdGrabar.Text = "&Grabar" Then
             If datSalariosMinimos.Insertar(Fecha1.FechaCadena, Fecha2.FechaCadena, _
-             TextBox1.Tag, TxtMoneda1.TxtMonedaBase, UsuCodigo, EmpCodigo) Then
+             Val(TextBox1.Tag), TxtMoneda1.TxtMonedaBase, UsuCodigo, EmpCodigo) Then
                 Mensaje("Registro guardado correctamente")
             Else
                 Mensaje("El registro no se ha guardado")

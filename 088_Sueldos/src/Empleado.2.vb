@@ -1,4 +1,0 @@
-Partial Public Class Empleado
-    Inherits System.Windows.Forms.Form
-
-End Class

@@ -1,0 +1,80 @@
+Public Class PreciosTests
+
+    Private Sub Lista(ByVal codigo As Long, ByVal e As Long, ByVal base As String, ByVal porcentaje As Long)
+        Ejecutar($"INSERT INTO TIPOLISTA(CODLISTA, NUMLISTA, DESLISTA, CODEMPRESA, CODLISTABASE, PORCENTAJE, CODMONEDA, REDONDEO) VALUES({codigo}, 'L{codigo}', 'Lista {codigo}', {e}, {base}, {porcentaje}, {e}, 0)")
+    End Sub
+
+    Private Function Precios(ByVal lista As Long) As Decimal()
+        Return Leer($"SELECT PRECIOVENTA FROM PRECIO WHERE CODLISTA = {lista} ORDER BY CODPRODUCTO").Rows.Cast(Of DataRow)().Select(Function(r) CDec(r(0))).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub Generacion_copia_la_lista_base_y_la_actualizacion_sigue_a_las_dependientes()
+        Const e As Long = 4040, s1 As Long = 40401, s2 As Long = 40402
+        Empresa(e) : Producto(404001, e) : Producto(404002, e)
+        Lista(40401, e, "NULL", 0) : Lista(40402, e, "NULL", 0) : Lista(40403, e, "40402", 50)
+        Ejecutar($"INSERT INTO PRECIO(CODPRODUCTO, CODLISTA, CODMONEDA, CODSUCURSAL, CODEMPRESA, PRECIOVENTA) VALUES(404001, 40401, {e}, {s1}, {e}, 100)",
+                 $"INSERT INTO PRECIO(CODPRODUCTO, CODLISTA, CODMONEDA, CODSUCURSAL, CODEMPRESA, PRECIOVENTA) VALUES(404002, 40401, {e}, {s1}, {e}, 80)")
+        Dim g As New SentGeneraPrecio.GeneraPrecio
+
+        Assert.True(g.Insertar(e, e, 1, 40402, s2, 1, 40401, CStr(e), "10", "2"))
+        Assert.Equal({110D, 88D}, Precios(40402))
+        Assert.Equal(2, Leer($"SELECT * FROM PRECIO WHERE CODLISTA = 40402 AND CODSUCURSAL = {s2} AND CODLISTABASE = 40401").Rows.Count)
+        Assert.Equal(10D, CDec(Valor("SELECT PORCENTAJE FROM TIPOLISTA WHERE CODLISTA = 40402")))
+
+        ' The list follows its base at 20 %, and list 40403 follows it at 50 %.
+        Assert.True(g.ActualizarPrecio(e, e, 40402, s2, "1", 40401, CStr(e), "20", "2"))
+        Assert.Equal({120D, 96D}, Precios(40402))
+        Assert.Equal({180D, 144D}, Precios(40403))
+        Assert.Equal(2D, CDec(Valor("SELECT MAX(REDONDEO) FROM PRECIO WHERE CODLISTA = 40402 AND ESTADO = 2")))
+        Assert.Equal(3, g.DsRecorrerCodigo(e).Rows.Count)
+        Assert.Equal(2, g.DsRecorrerDescripcion(40403).Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub Mantenimiento_recalcula_las_listas_dependientes_del_producto()
+        Const e As Long = 4041, s As Long = 40411
+        Empresa(e) : Producto(404101, e)
+        Lista(40411, e, "NULL", 0) : Lista(40412, e, "40411", 10) : Lista(40413, e, "40412", 50)
+        Dim m As New sentMantenimientoPrecio.sentMantenimientoPrecio
+
+        Assert.True(m.Insertar(404101, 40411, e, 1, s, "100", "0", "0", "0", e, e, 1))
+        Assert.Equal({100D, 110D, 165D}, {Precios(40411)(0), Precios(40412)(0), Precios(40413)(0)})
+        Assert.True(m.ExisteDetallePrecio("404101", s, e, 40412, e, 40411))
+        Assert.False(m.ExisteDetallePrecio("404101", s + 1, e, 40412, e, 40411))
+
+        Assert.True(m.Modificar(404101, 40411, e, 1, s, "200", "0", "0", "0", e, e, 0))
+        Assert.Equal({200D, 220D, 330D}, {Precios(40411)(0), Precios(40412)(0), Precios(40413)(0)})
+        Assert.Equal(3, m.CargarPrecio(404101, 0, e).Rows.Count)
+
+        Assert.True(m.Eliminar(404101, 40413, e, 1, s, "330", e, e))
+        Assert.Equal(2, m.CargarPrecio(404101, 0, e).Rows.Count)
+        Assert.True(m.EliminarTodo(404101, e, e))
+        Assert.False(m.ExistePrecio("404101", e))
+    End Sub
+
+    <Fact>
+    Public Sub Precio_de_venta_guarda_el_tipo_de_cliente_dado()
+        Const e As Long = 4042, s1 As Long = 40421, s2 As Long = 40422
+        Empresa(e) : Producto(404201, e)
+        Lista(40421, e, "NULL", 0)
+        Ejecutar($"INSERT INTO PRECIOPRIORIDAD(CODPRIORIDAD, NUMPRIORIDAD, DESPRIORIDAD, CODEMPRESA) VALUES({e}, '1', 'Primera', {e})")
+        Dim p As New SentPrecioVenta.PrecioVenta
+
+        Assert.True(p.Insertar(e, 404201, s1, 3, 40421, e, e, "1500.456", e))
+        Assert.True(p.Insertar(e, 404201, s2, 0, 40421, e, e, "900", e))
+        Dim tipos As DataTable = Leer("SELECT CODTIPOCLIENTE FROM PRECIO WHERE CODPRODUCTO = 404201 ORDER BY CODSUCURSAL")
+        Assert.Equal(3D, CDec(tipos.Rows(0)(0)))
+        Assert.True(IsDBNull(tipos.Rows(1)(0)))
+        Assert.Equal("1500.46", CStr(p.CargarPrecio(404201, 2, e).Tables(0).Select($"CODSUCURSAL = {s1}")(0)("PRECIOVENTA")).Trim())
+
+        Assert.True(p.Modificar(e, s1, 404201, 3, e, e, "1600", e, 40421))
+        Assert.Equal(1600D, CDec(Valor($"SELECT PRECIOVENTA FROM PRECIO WHERE CODSUCURSAL = {s1} AND CODPRODUCTO = 404201")))
+        Assert.True(p.ExisteDetallePrecio("404201", s2, e, 0, 40421, e, e))
+        Assert.True(p.EliminarPrecio(s2, 404201, e, e, "40421", e))
+        Assert.False(p.ExisteDetallePrecio("404201", s2, e, 0, 40421, e, e))
+        Assert.True(p.EliminarTodo(404201, e))
+        Assert.False(p.ExistePrecio("404201", e))
+    End Sub
+
+End Class
