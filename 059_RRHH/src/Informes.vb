@@ -56,6 +56,25 @@ Public Class Informes
                          "WHERE E.CODEMPRESA = @EMPRESA ORDER BY E.NUMEMPLEADO", 0, 0)
     End Function
 
+    ' The rates of the company's currencies from desde to hasta, by date and currency.
+    Public Function infRangoMonedaCotizacion(ByVal desde As Date, ByVal hasta As Date) As DataSet
+        Dim cn As SqlConnection = Nothing
+        Dim ds As New DataSet
+        ser.Abrir(cn)
+        Try
+            Dim da As New SqlDataAdapter("SELECT CONVERT(VARCHAR(10), C.FECHAMOVIMIENTO, 103) AS FECHA, RTRIM(M.NUMMONEDA) AS NUMMONEDA, RTRIM(M.DESMONEDA) AS MONEDA, " & _
+                                         "C.FACTORCOBRO AS COMPRA, C.FACTORVENTA AS VENTA FROM COTIZACION C INNER JOIN MONEDA M ON M.CODMONEDA = C.CODMONEDA " & _
+                                         "WHERE M.CODEMPRESA = @EMPRESA AND C.FECHAMOVIMIENTO BETWEEN @DESDE AND @HASTA ORDER BY C.FECHAMOVIMIENTO, M.NUMMONEDA", cn)
+            da.SelectCommand.Parameters.AddWithValue("@EMPRESA", EmpCodigo)
+            da.SelectCommand.Parameters.AddWithValue("@DESDE", desde.Date)
+            da.SelectCommand.Parameters.AddWithValue("@HASTA", hasta.Date)
+            da.Fill(ds)
+        Finally
+            ser.Cerrar(cn)
+        End Try
+        Return ds
+    End Function
+
     Private Function Consultar(ByVal sql As String, ByVal tipo As Integer, ByVal codEmpleado As Long) As DataSet
         Dim cn As SqlConnection = Nothing
         Dim ds As New DataSet

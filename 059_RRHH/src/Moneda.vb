@@ -1,7 +1,14 @@
 ''' <summary>
-''' Currencies and their exchange rates (menu Procesos › Monedas y Cotización), with the eight buttons whose rights MDIStock grants. Their jobs are the next issue's.
+''' The company's currencies (menu Procesos › Monedas y Cotización) through sentMonedas.Monedas, and
+''' below them the exchange rates of the currency on screen: the day's buying and selling factor
+''' saved with cmdCotizacion and listed in dgCotizacion. The CODMONEDA of the currency on screen
+''' travels in TextBox1.Tag (0 when none is shown).
 ''' </summary>
 Public Class Moneda
+    Dim sentMonedas As New sentMonedas.Monedas
+    Dim sentCotizacion As New sentMonedas.Cotizacion
+    Dim CargarDatos As Boolean = True
+    Dim dtCodigo As New DataTable("CODIGO")
 
     Public Sub New()
         MyBase.New()
@@ -13,6 +20,195 @@ Public Class Moneda
 
     Private Sub Moneda_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         AsignarEventos(Me)
+        AddHandler Me.KeyPress, AddressOf Salir
+        Limpiar()
+        HabilitarBotones()
+        VerificarDatos()
+    End Sub
+
+    ' Esc (27) closes the form; KeyPreview lets the form see it from any control.
+    Private Sub Salir(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs)
+        If Asc(e.KeyChar) = 27 Then Me.Close()
+    End Sub
+
+    ' Browse state. The buttons that DeshabilitarBotones turned off come back as they were, so the
+    ' rights MDIStock gave them stay.
+    Private Sub HabilitarBotones()
+        For Each boton As Button In New Button() {cmdNuevo, cmdModificar, cmdEliminar, cmdBuscar, cmdPrimero, cmdAnterior, cmdSiguiente, cmdUltimo}
+            If Not boton.Tag Is Nothing Then boton.Enabled = boton.Tag
+        Next
+        cmdGrabar.Enabled = False
+        cmdCancelar.Enabled = False
+        TextBox1.ReadOnly = True
+        TextBox2.ReadOnly = True
+        TextBox3.ReadOnly = True
+        CheckBox1.Enabled = False
+        CheckBox2.Enabled = False
+    End Sub
+
+    Private Sub DeshabilitarBotones()
+        For Each boton As Button In New Button() {cmdNuevo, cmdModificar, cmdEliminar, cmdBuscar, cmdPrimero, cmdAnterior, cmdSiguiente, cmdUltimo}
+            boton.Tag = boton.Enabled
+            boton.Enabled = False
+        Next
+        cmdGrabar.Enabled = True
+        cmdCancelar.Enabled = True
+        TextBox2.ReadOnly = False
+        TextBox3.ReadOnly = False
+        CheckBox1.Enabled = True
+        CheckBox2.Enabled = True
+    End Sub
+
+    Private Sub Limpiar()
+        TextBox1.Tag = 0
+        TextBox1.Text = ""
+        TextBox2.Text = ""
+        TextBox3.Text = ""
+        CheckBox1.Checked = False
+        CheckBox2.Checked = False
+        dgCotizacion.DataSource = Nothing
+    End Sub
+
+    Private Sub VerificarDatos()
+        If CargarDatos Then
+            dtCodigo = sentMonedas.DsRecorrerCodigo(EmpCodigo)
+            AsignarDataBinds()
+            CargarDatos = False
+        End If
+    End Sub
+
+    ' Shows the row at dtCodigo's current position.
+    Private Sub AsignarDataBinds()
+        Limpiar()
+        TextBox1.DataBindings.Add(New Binding("Tag", dtCodigo, "CODMONEDA"))
+        TextBox1.DataBindings.Clear()
+        Mostrar(Val(TextBox1.Tag))
+    End Sub
+
+    Private Sub Mostrar(ByVal codigo As Long)
+        Dim dt As DataTable = sentMonedas.DsRecorrerDescripcion(codigo)
+        If dt.Rows.Count = 0 Then Exit Sub
+        TextBox1.Tag = codigo
+        TextBox1.Text = dt.Rows(0)("NUMMONEDA")
+        TextBox2.Text = dt.Rows(0)("DESMONEDA")
+        TextBox3.Text = dt.Rows(0)("SIMBOLO")
+        CheckBox1.Checked = Val(dt.Rows(0)("PRIORIDAD")) = 1
+        CheckBox2.Checked = Val(dt.Rows(0)("DECIMALES")) = 1
+        dgCotizacion.DataSource = sentCotizacion.DsRecorrerCotizacion(codigo)
+    End Sub
+
+    Private Sub cmdNuevo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdNuevo.Click
+        DeshabilitarBotones()
+        Limpiar()
+        cmdGrabar.Text = "&Grabar"
+        TextBox1.ReadOnly = False
+        TextBox1.Focus()
+    End Sub
+
+    Private Sub cmdModificar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdModificar.Click
+        If Val(TextBox1.Tag) = 0 Then Exit Sub
+        DeshabilitarBotones()
+        cmdGrabar.Text = "&Grabar Mod."
+        TextBox2.Focus()
+    End Sub
+
+    Private Sub cmdGrabar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdGrabar.Click
+        If TextBox1.Text.Trim = "" Or TextBox2.Text.Trim = "" Then
+            Mensaje("Ingrese el número y la descripción")
+            Exit Sub
+        End If
+        If cmdGrabar.Text = "&Grabar" Then
+            If Not sentMonedas.Insertar(TextBox1.Text.Trim, TextBox2.Text.Trim, TextBox3.Text.Trim, IIf(CheckBox1.Checked, 1, 0), CheckBox2.Checked, UsuCodigo, EmpCodigo) Then
+                Mensaje("El registro no se ha guardado")
+                Exit Sub
+            End If
+            Mensaje("Registro guardado correctamente")
+        Else
+            If Not sentMonedas.Modificar(Val(TextBox1.Tag), TextBox1.Text.Trim, TextBox2.Text.Trim, TextBox3.Text.Trim, IIf(CheckBox1.Checked, 1, 0), CheckBox2.Checked, UsuCodigo, EmpCodigo) Then
+                Mensaje("Registro No se Modifico")
+                Exit Sub
+            End If
+            Mensaje("Registro Modificado")
+        End If
+        HabilitarBotones()
+        CargarDatos = True
+        ' After an insert the new row, the last one, is shown; after a change the same row.
+        If cmdGrabar.Text = "&Grabar" Then
+            cmdUltimo_Click(sender, e)
+        Else
+            cmdGrabar.Text = "&Grabar"
+            VerificarDatos()
+            Mostrar(Val(TextBox1.Tag))
+        End If
+    End Sub
+
+    Private Sub cmdCancelar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCancelar.Click
+        HabilitarBotones()
+        cmdGrabar.Text = "&Grabar"
+        CargarDatos = True
+        VerificarDatos()
+    End Sub
+
+    Private Sub cmdEliminar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdEliminar.Click
+        If Val(TextBox1.Tag) = 0 Then Exit Sub
+        Dim msg As New frmMensaje
+        msg.lblMensaje.Text = "¿Está seguro de eliminar este registro?"
+        msg.ShowDialog()
+        If msg.DialogResult = DialogResult.Yes Then
+            If sentMonedas.Eliminar(Val(TextBox1.Tag), TextBox1.Text.Trim, TextBox2.Text.Trim, UsuCodigo, EmpCodigo) Then
+                CargarDatos = True
+                VerificarDatos()
+                Mensaje("Registro Eliminado")
+            Else
+                Mensaje("Registro no fue Eliminado")
+            End If
+        End If
+        msg.Dispose()
+    End Sub
+
+    Private Sub cmdBuscar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdBuscar.Click
+        MdBuscador.Buscar_Tabla("MONEDA", "DESMONEDA", "CODMONEDA", "NUMMONEDA", "Buscar Moneda", "", "", "", "", "", "", "", "", "", "", "")
+        If CDbl(MdBuscador.Campo_clave_tablas) <> 0 Then Mostrar(MdBuscador.Campo_clave_tablas)
+    End Sub
+
+    ' Saves the buying and selling factor of the date for the currency on screen.
+    Private Sub cmdCotizacion_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCotizacion.Click
+        If Val(TextBox1.Tag) = 0 Then
+            Mensaje("Elija una moneda")
+        ElseIf Not IsDate(Fecha1.Text) Then
+            Mensaje("Fecha no valida")
+        ElseIf Not IsNumeric(TextBox4.Text) Or Not IsNumeric(TextBox5.Text) Then
+            Mensaje("Ingrese la cotización de compra y de venta")
+        ElseIf sentCotizacion.Grabar(Val(TextBox1.Tag), Fecha1.FechaDate, CDec(TextBox4.Text), CDec(TextBox5.Text)) Then
+            dgCotizacion.DataSource = sentCotizacion.DsRecorrerCotizacion(Val(TextBox1.Tag))
+            Mensaje("Cotización guardada correctamente")
+        Else
+            Mensaje("La cotización no se ha guardado")
+        End If
+    End Sub
+
+    Private Sub cmdPrimero_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdPrimero.Click
+        VerificarDatos()
+        Me.BindingContext(dtCodigo).Position = 0
+        AsignarDataBinds()
+    End Sub
+
+    Private Sub cmdAnterior_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdAnterior.Click
+        VerificarDatos()
+        Me.BindingContext(dtCodigo).Position -= 1
+        AsignarDataBinds()
+    End Sub
+
+    Private Sub cmdSiguiente_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdSiguiente.Click
+        VerificarDatos()
+        Me.BindingContext(dtCodigo).Position += 1
+        AsignarDataBinds()
+    End Sub
+
+    Private Sub cmdUltimo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdUltimo.Click
+        VerificarDatos()
+        Me.BindingContext(dtCodigo).Position = Me.BindingContext(dtCodigo).Count - 1
+        AsignarDataBinds()
     End Sub
 
 End Class

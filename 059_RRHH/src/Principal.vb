@@ -25,19 +25,33 @@ Public Module Principal
     Public NumCodigoBus As String
     Public NombretablaBus As String
 
+    Private enMarcha As Boolean
+    Private cambiarEmpresa As Boolean
+
     ''' <summary>
-    ''' Logs in (company, branch, user and password), loads the company's configuration and shows
-    ''' the main window until it closes. "Cambiar de Empresa" calls it again from inside the window's
-    ''' menu, so every window here is shown modally in the loop of its caller.
+    ''' Logs in (company, branch, user and password), loads the company's configuration and runs
+    ''' the main window until it closes. "Cambiar de Empresa" closes the window and calls Main again
+    ''' from its menu: that call only asks the running Main to log in again once the window is gone.
     ''' </summary>
     Public Sub Main()
-        Dim ingreso As New Ingreso
-        Dim resultado As DialogResult = ingreso.ShowDialog()
-        ingreso.Dispose()
-        If resultado <> DialogResult.OK Then Exit Sub
-        CargarConfiguracion()
-        Dim mdi As New MDIStock
-        mdi.ShowDialog()
+        If enMarcha Then
+            cambiarEmpresa = True
+            Exit Sub
+        End If
+        enMarcha = True
+        Try
+            Do
+                cambiarEmpresa = False
+                Dim ingreso As New Ingreso
+                Dim resultado As DialogResult = ingreso.ShowDialog()
+                ingreso.Dispose()
+                If resultado <> DialogResult.OK Then Exit Do
+                CargarConfiguracion()
+                Application.Run(New MDIStock)
+            Loop While cambiarEmpresa
+        Finally
+            enMarcha = False
+        End Try
     End Sub
 
     ' The company's CANDECIMALESIMPORTE and TAMANO1; without a configuration row they keep 0 and 8.

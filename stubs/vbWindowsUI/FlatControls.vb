@@ -1,4 +1,4 @@
-' Stand in for the flat controls of vbWindowsUI (outside control library): the standard
+' Stand-ins for the flat controls of vbWindowsUI (outside control library): the standard
 ' controls they are drawn after, with nothing added.
 Public Class FlatComboBox
     Inherits ComboBox

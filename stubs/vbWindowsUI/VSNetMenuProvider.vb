@@ -1,5 +1,6 @@
 ' Stands in for vbWindowsUI.VSNetMenuProvider (outside control library): draws the owner-drawn
-' menu items of a form, each with its text, its shortcut and the image of ImageList it is given.
+' menu items of a form, each with its text, its shortcut (or the arrow of its submenu) and the
+' image of ImageList it is given.
 Public Class VSNetMenuProvider
     Inherits System.ComponentModel.Component
 
@@ -82,7 +83,7 @@ Public Class VSNetMenuProvider
         Dim texto As New RectangleF(r.Left + 24, r.Top, r.Width - 28, r.Height)
         e.Graphics.DrawString(item.Text, SystemInformation.MenuFont, pincel, texto, formato)
         formato.Alignment = StringAlignment.Far
-        e.Graphics.DrawString(Atajo(item), SystemInformation.MenuFont, pincel, texto, formato)
+        e.Graphics.DrawString(IIf(item.IsParent, "►", Atajo(item)), SystemInformation.MenuFont, pincel, texto, formato)
     End Sub
 
 End Class
