@@ -68,8 +68,7 @@ Public Class Madre
     ' Shows the row at dtCodigo's current position.
     Private Sub AsignarDataBinds()
         Limpiar()
-        TextBox1.DataBindings.Add(New Binding("Tag", dtCodigo, "CODMADRE"))
-        TextBox1.DataBindings.Clear()
+        If Me.BindingContext(dtCodigo).Count > 0 Then TextBox1.Tag = CType(Me.BindingContext(dtCodigo).Current, DataRowView)("CODMADRE")
         Mostrar(Val(TextBox1.Tag))
     End Sub
 
@@ -115,12 +114,12 @@ Public Class Madre
         End If
         HabilitarBotones()
         CargarDatos = True
-        ' After an insert the new row, the last one, is shown; after a change the same row.
+        ' After an insert the new row, the last one, is shown; after a change the same row, and the
+        ' next move reloads the list.
         If cmdGrabar.Text = "&Grabar" Then
             cmdUltimo_Click(sender, e)
         Else
             cmdGrabar.Text = "&Grabar"
-            VerificarDatos()
             Mostrar(Val(TextBox1.Tag))
         End If
     End Sub

@@ -463,8 +463,8 @@ System.Reflection.Assembly.GetExecutingAssembly()
             Ubicacion = 0
         Else
             Me.BindingContext(dsModulos, "Table").Position -= 1
-            AsignarDataBindsModulos(dsModulos)
         End If
+        AsignarDataBindsModulos(dsModulos)
     End Sub
     Public Sub HabilitarModulos()
         Label7.Text = ""
