@@ -383,15 +383,15 @@ Public Class entregapendiente
                     cmd.Parameters.Clear()
                     cmd.Parameters.AddWithValue("@CODPRODUCTO", detalles.Rows(i).Item("Codproducto"))
                     cmd.Parameters.AddWithValue("@CODMONEDADET", detalles.Rows(i).Item("codmoneda"))
-                    cmd.Parameters.AddWithValue("@CANTIDAD", If(Funcion.Cadenas.Reemplazar(detalles.Rows(i).Item("Cantidad"), ",", "."), ""))
-                    cmd.Parameters.AddWithValue("@PRECIOBRUTO", If(Funcion.Cadenas.Reemplazar(detalles.Rows(i).Item("Precioventabruto"), ",", "."), ""))
-                    cmd.Parameters.AddWithValue("@PRECIONETO", If(Funcion.Cadenas.Reemplazar(detalles.Rows(i).Item("Precioventaneto"), ",", "."), ""))
-                    cmd.Parameters.AddWithValue("@PRECIOLISTA", If(Funcion.Cadenas.Reemplazar(detalles.Rows(i).Item("Precioventalista"), ",", "."), ""))
-                    cmd.Parameters.AddWithValue("@COSTOPROMEDIO", If(Funcion.Cadenas.Reemplazar(detalles.Rows(i).Item("costopromedio"), ",", "."), ""))
-                    cmd.Parameters.AddWithValue("@COSTOULTIMO", If(Funcion.Cadenas.Reemplazar(detalles.Rows(i).Item("ultimocosto"), ",", "."), ""))
-                    cmd.Parameters.AddWithValue("@IVA", If(Funcion.Cadenas.Reemplazar(detalles.Rows(i).Item("poriva"), ",", "."), ""))
-                    cmd.Parameters.AddWithValue("@DESC", If(Funcion.Cadenas.Reemplazar(detalles.Rows(i).Item("pordesc"), ",", "."), ""))
-                    cmd.Parameters.AddWithValue("@PORCENCOMI", If(Funcion.Cadenas.Reemplazar(detalles.Rows(i).Item("porcencomi"), ",", "."), ""))
+                    cmd.Parameters.AddWithValue("@CANTIDAD", If(Funcion.Cadenas.Reemplazar(Funcion.Cadenas.Reemplazar(detalles.Rows(i).Item("Cantidad"), ".", ""), ",", "."), ""))
+                    cmd.Parameters.AddWithValue("@PRECIOBRUTO", If(Funcion.Cadenas.Reemplazar(Funcion.Cadenas.Reemplazar(detalles.Rows(i).Item("Precioventabruto"), ".", ""), ",", "."), ""))
+                    cmd.Parameters.AddWithValue("@PRECIONETO", If(Funcion.Cadenas.Reemplazar(Funcion.Cadenas.Reemplazar(detalles.Rows(i).Item("Precioventaneto"), ".", ""), ",", "."), ""))
+                    cmd.Parameters.AddWithValue("@PRECIOLISTA", If(Funcion.Cadenas.Reemplazar(Funcion.Cadenas.Reemplazar(detalles.Rows(i).Item("Precioventalista"), ".", ""), ",", "."), ""))
+                    cmd.Parameters.AddWithValue("@COSTOPROMEDIO", If(Funcion.Cadenas.Reemplazar(Funcion.Cadenas.Reemplazar(detalles.Rows(i).Item("costopromedio"), ".", ""), ",", "."), ""))
+                    cmd.Parameters.AddWithValue("@COSTOULTIMO", If(Funcion.Cadenas.Reemplazar(Funcion.Cadenas.Reemplazar(detalles.Rows(i).Item("ultimocosto"), ".", ""), ",", "."), ""))
+                    cmd.Parameters.AddWithValue("@IVA", If(Funcion.Cadenas.Reemplazar(Funcion.Cadenas.Reemplazar(detalles.Rows(i).Item("poriva"), ".", ""), ",", "."), ""))
+                    cmd.Parameters.AddWithValue("@DESC", If(Funcion.Cadenas.Reemplazar(Funcion.Cadenas.Reemplazar(detalles.Rows(i).Item("pordesc"), ".", ""), ",", "."), ""))
+                    cmd.Parameters.AddWithValue("@PORCENCOMI", If(Funcion.Cadenas.Reemplazar(Funcion.Cadenas.Reemplazar(detalles.Rows(i).Item("porcencomi"), ".", ""), ",", "."), ""))
                     cmd.CommandText = sql
                     cmd.ExecuteNonQuery()
 
@@ -406,7 +406,7 @@ Public Class entregapendiente
                         Dim conta As Integer
                         cmd.Parameters.Clear()
                         cmd.Parameters.AddWithValue("@CODPRODUCTO", detalles.Rows(i).Item("Codproducto"))
-                        cmd.Parameters.AddWithValue("@CANTIDAD", If(Funcion.Cadenas.Reemplazar(detalles.Rows(i).Item("Cantidad"), ",", "."), ""))
+                        cmd.Parameters.AddWithValue("@CANTIDAD", If(Funcion.Cadenas.Reemplazar(Funcion.Cadenas.Reemplazar(detalles.Rows(i).Item("Cantidad"), ".", ""), ",", "."), ""))
                         sql = ""
                         sql = "select isnull(codproducto,0) as existe from productosucursal where codsucursal = " & codigo_sucursal & " and codproducto = @CODPRODUCTO"
 

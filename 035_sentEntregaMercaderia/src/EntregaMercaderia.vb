@@ -200,7 +200,7 @@ Public Class EntregaMercaderia
                          "WHERE" & _
                          " CODVENTA = " & codigoEntrega & _
                          " AND" & _
-                         " CODPRODUCTO = " & detalles.Rows(i).Item("Codproducto") & ""
+                         " CODENTREGA = " & nuevo_Codigo & ""
 
                     cmd.CommandText = Me.sql
                     cmd.Parameters.Clear()

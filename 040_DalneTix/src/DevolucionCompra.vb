@@ -521,7 +521,6 @@ Public Class DevolucionCompra
             MsgBox(ex.ToString)
 
         Finally
-            dr.Close()
             ser.Cerrar(sqlc)
         End Try
 

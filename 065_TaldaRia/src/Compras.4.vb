@@ -187,7 +187,7 @@ Partial Public Class Compras
                 cotizacion = cotizacion.Replace(",", ".")
 
                 sql = ""
-                sql = " UPDATE PRODUCCIONPOLLO SET COSTOACTUAL = COSTOACTUAL + " & cotizacion & " WHERE CODPRODUCCION = " & codProduccion & vbCrLf & _
+                sql = " UPDATE PRODUCCIONPOLLO SET COSTOACTUAL = COSTOACTUAL + " & cotizacion & " WHERE CODPRODUCCION = " & codProduccion & " AND CODEMPRESA = " & codEmpresa & vbCrLf & _
                 " UPDATE PRODUCTOSUCURSAL SET COSTOPPALCIERRE = COSTOPPALCIERRE + " & cotizacion & " WHERE CODPRODUCTO = " & CODPOLLITO & " AND CODSUCURSAL = " & codSucursal
 
                 cmd.CommandText = sql

@@ -281,7 +281,7 @@ Partial Public Class Compras
                     "'', '', '', '', '" & Replace(detCheque.Rows(i)("BENEFICIARIO") & "", "'", "''") & "', " & " " & cotizacionPago1 & ", " & cotizacionPago2 & ", " & codigo_usuario & ", " & codigo_empresa & ", GETDATE (), " & detCheque.Rows(i)("CODTIPOCHEQUE") & ",  " & " @P_VENCIMIENTO, " & adelantado & ", 0)"
                     If imprimir = 1 Then
                         sql = sql & "UPDATE CHEQUERA SET ULTIMONUMERO =  @NUMEROCOMPROBANTE " & _
-                        "WHERE CODTIPOCHEQUE = " & detCheque.Rows(i)("CODTIPODEBITO") & " AND CODEMPRESA = " & codigo_empresa & " " & _
+                        "WHERE CODTIPOCHEQUE = " & detCheque.Rows(i)("CODTIPOCHEQUE") & " AND CODEMPRESA = " & codigo_empresa & " " & _
                         "AND NUMCUENTA = @P_CUENTA AND CODBANCO = " & detCheque.Rows(i)("CODBANCO") & ""
                     End If
 

@@ -454,7 +454,7 @@ Partial Public Class Compras
                     ' print cheques (IMPRIMECHEQUE = 1).
                     If ChequeImpreso = 1 Then
                         sql = sql + "UPDATE CHEQUERA SET ULTIMONUMERO =  @NUMEROCOMPROBANTE " & _
-                                "WHERE CODTIPOCHEQUE = @CODTIPODEBITO " & _
+                                "WHERE CODTIPOCHEQUE = @CODTIPOCHEQUE " & _
                                 "AND CODEMPRESA = " & codigo_empresa & " " & _
                                 "AND NUMCUENTA = @NUMCUENTA " & _
                                 "AND CODBANCO = @CODBANCO"

@@ -113,13 +113,14 @@ Public Class PrecioVenta
         cmdDeleteatt.Connection = cnn
         cmdDeleteatt.Transaction = myTrans
         ' The string is converted to a number for this test, so "0" becomes the "NULL" marker and
-        ' is sent as DBNull.Value below. CargarPrecio shows rows without a list as CODLISTA 0.
+        ' is sent as DBNull.Value below, where ISNULL matches it to a price without a list, which
+        ' CargarPrecio shows as CODLISTA 0.
         If codigo_lista = 0 Then
             codigo_lista = "NULL"
         End If
         Try
             sql = ""
-            sql = "DELETE FROM PRECIO WHERE CODSUCURSAL=" & codsucursal & " AND CODPRODUCTO=" & codproducto & " AND CODLISTA = @CodLista AND CODPRIORIDAD = " & codprioridad & " AND CODMONEDA = " & codmoneda & " AND CODEMPRESA=" & codempresa & ""
+            sql = "DELETE FROM PRECIO WHERE CODSUCURSAL=" & codsucursal & " AND CODPRODUCTO=" & codproducto & " AND ISNULL(CODLISTA, 0) = ISNULL(@CodLista, 0) AND CODPRIORIDAD = " & codprioridad & " AND CODMONEDA = " & codmoneda & " AND CODEMPRESA=" & codempresa & ""
             cmdDeleteatt.CommandText = sql
             If codigo_lista = "NULL" Then
                 cmdDeleteatt.Parameters.AddWithValue("@CodLista", DBNull.Value)

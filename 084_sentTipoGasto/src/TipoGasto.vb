@@ -325,7 +325,8 @@ Public Class TipoGasto
                 cmd.Parameters.Clear()
                 If codigo_detalle = 0 Then 'no existe. hacemos una insercion
                     Dim cod_det As Int64
-                    cod_det = sentFuncion.Maximo("CODTIPOGASTODET", "TIPOGASTODET") + 1
+                    cmd.CommandText = "SELECT ISNULL(MAX(CODTIPOGASTODET), 0) + 1 FROM TIPOGASTODET"
+                    cod_det = cmd.ExecuteScalar()
                     sql = ""
                     sql = "INSERT INTO TIPOGASTODET(CODTIPOGASTODET, CODTIPOGASTO, NUMTIPOGASTODET, DESTIPOGASTODET, CODUSUARIO, CODEMPRESA, FECGRA) VALUES       (" & cod_det & ", " & Codigo_De_TipoGasto & ", @NUMTIPOGASTODET, @DESTIPOGASTODET, " & Codigo_De_Usuario & ", " & Codigo_De_Empresa & ", GETDATE())"
                     cmd.CommandText = sql

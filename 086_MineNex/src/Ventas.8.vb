@@ -353,6 +353,7 @@ Partial Public Class Ventas
     Public Function DsRecorrerCheque(ByVal CodigoIngreso As Long) As DataTable
         cnn = New SqlClient.SqlConnection
         cnn = ser.Abrir()
+        dtCheque.Rows.Clear()
         sql = ""
         ' The status join is LEFT, so a cheque with no status still appears with null NUMESTADO
         ' and DESESTADO. The bank join is INNER, so a cheque whose bank row is missing is left

@@ -79,18 +79,19 @@ Public Class ComprasTests
     <Fact>
     Public Sub Insertar_paga_con_cheque_tarjeta_y_nota_de_credito_y_Eliminar_anula_el_cheque()
         Preparar(3410)
-        ' Cheque 100 of the account is issued already, so the new one takes 101.
+        ' Cheque 100 of the account is issued already, so the new one takes 101. The cheque type's
+        ' code (3419) differs from the debit type's.
         Leer("INSERT INTO BANCO(CODBANCO, NUMBANCO, DESBANCO) VALUES(3410, 'IT', 'Itaú') " &
              "INSERT INTO TIPODEBITO(CODTIPODEBITO, NUMTIPODEBITO, DESTIPODEBITO, IMPRIMECHEQUE, CODEMPRESA) VALUES(3410, 'CH', 'Cheque', 1, 3410) " &
-             "INSERT INTO TIPOCHEQUE(CODTIPOCHEQUE, NUMTIPOCHEQUE, DESTIPOCHEQUE) VALUES(3410, 'DIF', 'Diferido') " &
-             "INSERT INTO CHEQUERA(CODTIPOCHEQUE, NUMCUENTA, CODBANCO, CODEMPRESA, ULTIMONUMERO) VALUES(3410, '111', 3410, 3410, 100) " &
+             "INSERT INTO TIPOCHEQUE(CODTIPOCHEQUE, NUMTIPOCHEQUE, DESTIPOCHEQUE) VALUES(3419, 'DIF', 'Diferido') " &
+             "INSERT INTO CHEQUERA(CODTIPOCHEQUE, NUMCUENTA, CODBANCO, CODEMPRESA, ULTIMONUMERO) VALUES(3419, '111', 3410, 3410, 100) " &
              "INSERT INTO TIPOPAGO(CODTIPOPAGO, NUMTIPOPAGO) VALUES(3410, 'CH') " &
              "INSERT INTO TIPOTARJETA(CODTARJETA, NUMTIPOTARJE, DESTARJETA) VALUES(3410, 'V', 'Visa') " &
-             "INSERT INTO DEBITOS(CODDEBITO, NUMCUENTA, CODBANCO, CODTIPOCHEQUE, NUMBOLETA, IMPORTE, CODEMPRESA) VALUES(3410, '111', 3410, 3410, '100', 5, 3410)")
+             "INSERT INTO DEBITOS(CODDEBITO, NUMCUENTA, CODBANCO, CODTIPOCHEQUE, NUMBOLETA, IMPORTE, CODEMPRESA) VALUES(3410, '111', 3410, 3419, '100', 5, 3410)")
         Dim c As New TaldaRia.Compras
         Dim pagos As DataTable = FormasPago({1, 3410, 3410, "1", "1", "1.000"}, {2, 3410, 3410, "1", "1", "500"}, {3, 3410, 3410, "1", "1", "250"})
         Dim oid As Long = Insertar(c, 3410, Renglones(Linea(3411, "1", "1.750", "1.750", "0", "0")), "1750", pagos:=pagos,
-                                   cheques:=Tabla("linea,CodDebito,VENCIMIENTO,CODTIPODEBITO,CUENTA,BENEFICIARIO,NUMERO,CODTIPOCHEQUE,CODBANCO", {1, 0, "20/12/2026", 3410, "111", "Juan Pérez", "100", 3410, 3410}),
+                                   cheques:=Tabla("linea,CodDebito,VENCIMIENTO,CODTIPODEBITO,CUENTA,BENEFICIARIO,NUMERO,CODTIPOCHEQUE,CODBANCO", {1, 0, "20/12/2026", 3410, "111", "Juan Pérez", "100", 3419, 3410}),
                                    tarjetas:=Tabla("linea,CODTARJETA,NUMERO", {2, 3410, "4111"}), notas:=Tabla("linea,NUMERO", {3, "NC-9"}))
         Assert.True(oid > 0)
         Assert.Equal(10D, CDec(Stock(3411, 3410)))
@@ -159,17 +160,20 @@ Public Class ComprasTests
     Public Sub InsertarCopia_guarda_la_retencion_y_Eliminarcopia_la_borra_con_el_stock()
         Preparar(3440)
         Leer("INSERT INTO TIPOCOMPROBANTE(CODCOMPROBANTE, NUMTIPOCOMPRO, DESCOMPROBANTE, CODEMPRESA) VALUES(3442, 'RET', 'Retención', 3440) " &
-             "INSERT INTO DETPC(IP, CODEMPRESA, CODSUCURSAL, CODCOMPROBANTE, ULTIMO) VALUES('" & IP & "', 3440, 3440, 3442, 44)")
+             "INSERT INTO DETPC(IP, CODEMPRESA, CODSUCURSAL, CODCOMPROBANTE, ULTIMO) VALUES('" & IP & "', 3440, 3440, 3442, 44) " &
+             "INSERT INTO TIPODEBITO(CODTIPODEBITO, NUMTIPODEBITO, DESTIPODEBITO, IMPRIMECHEQUE, CODEMPRESA) VALUES(3440, 'CH', 'Cheque', 1, 3440) " &
+             "INSERT INTO CHEQUERA(CODTIPOCHEQUE, NUMCUENTA, CODBANCO, CODEMPRESA, ULTIMONUMERO) VALUES(3449, '111', 3440, 3440, 6)")
         Dim c As New TaldaRia.Compras
         Dim lineas As DataTable = Renglones(Linea(3441, "5", "100", "95", "0", "1"), Linea(3442, "2", "1.000", "1.000", "0", "0"))
         Dim oid As Long = c.InsertarCopia(3440, 1, 3440, 3440, 3440, 3440, "001-001-0000002", "20/11/2026", "1", "1", "0", "2272.73", "227.27", "2500", "0", "2272.73", "R1",
                                           lineas, cuotas, IP, 3440, 3440, 1, New DataTable, New DataTable, New DataTable, FormasPago({1, 3440, 3440, "1", "1", "68,18"}),
-                                          New DataTable, New DataTable, New DataTable, 0, "12345678", Tabla("LINEA,CODCOMPROBANTERET,NUMERORET,FECHARET", {1, 3442, "0010010000045", "20/11/2026"}),
+                                          Tabla("linea,CodDebito,VENCIMIENTO,CODTIPODEBITO,CUENTA,BENEFICIARIO,NUMERO,CODTIPOCHEQUE,CODBANCO", {1, 0, "20/12/2026", 3440, "111", "Juan", "7", 3449, 3440}), New DataTable, New DataTable, 0, "12345678", Tabla("LINEA,CODCOMPROBANTERET,NUMERORET,FECHARET", {1, 3442, "0010010000045", "20/11/2026"}),
                                           "Compras", "ADMIN", IP, "30", "68.18", 3440)
         Assert.True(oid > 0)
         Assert.Equal(15D, CDec(Stock(3441, 3440)))
         Assert.Null(Stock(3442, 3440))
         Assert.Equal(45D, Numero("SELECT ULTIMO FROM DETPC WHERE CODEMPRESA = 3440 AND CODCOMPROBANTE = 3442"))
+        Assert.Equal(7D, Numero("SELECT ULTIMONUMERO FROM CHEQUERA WHERE CODEMPRESA = 3440"))
         Dim retencion As DataRow = c.DsRecorrerRetencion(oid).Rows(0)
         Assert.Equal("0010010000045", retencion("NUMERORET"))
         Assert.Equal("20/11/2026", retencion("FECHARET"))
@@ -190,6 +194,8 @@ Public Class ComprasTests
         Dim c As New TaldaRia.Compras
         Dim pollitos As DataTable = Tabla("CodProducto,Cantidad,Costo", {3451, 100D, 10D}, {3452, 7D, 1D}, {3451, 50D, 14D})
         Assert.True(c.Produccion(3451, 3450, 1, 3450, 3450, "20/11/2026", "1", "1", pollitos, True, False, 3451))
+        ' Another company's lot with the same number, which the second purchase leaves alone.
+        Leer("INSERT INTO PRODUCCIONPOLLO(CODPRODUCCION, CODEMPRESA, COSTOACTUAL) SELECT CODPRODUCCION, 3459, 50 FROM PRODUCCIONPOLLO WHERE CODEMPRESA = 3450")
         Dim lote As DataRow = Leer("SELECT CANTIDADCOMPRADA, CANTIDADACTUAL, COSTOACTUAL FROM PRODUCCIONPOLLO WHERE CODEMPRESA = 3450").Rows(0)
         Assert.Equal(150D, CDec(lote("CANTIDADACTUAL")))
         Assert.Equal(12D, CDec(lote("COSTOACTUAL")))
@@ -198,6 +204,7 @@ Public Class ComprasTests
         ' 30 of feed at 5 spread over the 150 chicks adds 1 to the cost of each.
         Assert.True(c.Produccion(3452, 3450, 1, 3450, 3450, "27/11/2026", "1", "1", Tabla("CodProducto,Cantidad,Costo", {3452, 30D, 5D}), False, True, 3451))
         Assert.Equal(13D, Numero("SELECT COSTOACTUAL FROM PRODUCCIONPOLLO WHERE CODEMPRESA = 3450"))
+        Assert.Equal(50D, Numero("SELECT COSTOACTUAL FROM PRODUCCIONPOLLO WHERE CODEMPRESA = 3459"))
         Assert.Equal(2D, Numero("SELECT LINEANUMERO FROM PRODUCCIONPOLLODETALLE WHERE CODCOMPRA = 3452"))
     End Sub
 

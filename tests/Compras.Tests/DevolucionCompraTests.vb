@@ -70,6 +70,9 @@ Public Class DevolucionCompraTests
         Leer("UPDATE FACTURAPAGAR SET SALDOCUOTA = 0 WHERE CODCOMPRA = " & codCompra)
         Assert.Equal(0D, d.SaldoFactura(codCompra))
         Assert.Equal(0D, d.SaldoProveedor(3320, "31/12/2027"))
+        ' A date that does not parse, on an instance that has read nothing yet: the error's message
+        ' box throws without a display, and the Finally must not turn that into a NullReferenceException.
+        Assert.IsNotType(Of NullReferenceException)(Record.Exception(Function() New DalneTix.DevolucionCompra().SaldoProveedor(3320, "no es fecha")))
     End Sub
 
 End Class

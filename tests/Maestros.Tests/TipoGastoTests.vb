@@ -45,11 +45,14 @@ Public Class TipoGastoTests
         grilla.Columns.Add("Descripcion")
         grilla.Rows.Add("D3", "Estacionamiento")
         grilla.Rows.Add("D1", "Gasoil común")
+        grilla.Rows.Add("D4", "Lavado")
         Assert.True(gasto.GrabarColumnas(movil, 1, 1019, grilla))
         Dim detalles As DataTable = Leer("SELECT NUMTIPOGASTODET, DESTIPOGASTODET FROM TIPOGASTODET WHERE CODEMPRESA = 1019 ORDER BY NUMTIPOGASTODET")
-        Assert.Equal(2, detalles.Rows.Count)
+        Assert.Equal(3, detalles.Rows.Count)
         Assert.Equal("Gasoil común", detalles.Rows(0)("DESTIPOGASTODET"))
         Assert.Equal("Estacionamiento", detalles.Rows(1)("DESTIPOGASTODET"))
+        ' The two new rows get codes of their own.
+        Assert.Equal(3D, CDec(Valor("SELECT COUNT(DISTINCT CODTIPOGASTODET) FROM TIPOGASTODET WHERE CODEMPRESA = 1019")))
     End Sub
 
 End Class

@@ -73,6 +73,10 @@ Public Class PreciosTests
         Assert.True(p.ExisteDetallePrecio("404201", s2, e, 0, 40421, e, e))
         Assert.True(p.EliminarPrecio(s2, 404201, e, e, "40421", e))
         Assert.False(p.ExisteDetallePrecio("404201", s2, e, 0, 40421, e, e))
+        ' A price without a list, which CargarPrecio shows as list 0, goes as list "0".
+        Ejecutar($"INSERT INTO PRECIO(CODPRODUCTO, CODSUCURSAL, CODMONEDA, CODPRIORIDAD, PRECIOVENTA, CODEMPRESA) VALUES(404201, {s2}, {e}, {e}, 700, {e})")
+        Assert.True(p.EliminarPrecio(s2, 404201, e, e, "0", e))
+        Assert.Equal(0D, CDec(Valor($"SELECT COUNT(*) FROM PRECIO WHERE CODSUCURSAL = {s2}")))
         Assert.True(p.EliminarTodo(404201, e))
         Assert.False(p.ExistePrecio("404201", e))
     End Sub

@@ -50,6 +50,8 @@ Public Class PedidosTests
         Dim cuotas As DataTable = Tabla("cuota vencimiento importe", New Object() {1L, "15/01/2027", "3.300"})
         Assert.True(p.Modificar(cod, 2021, 1, 2021, 2021, 2021, 2021, "45", #12/15/2026#, "1", "1", "0", "3000", "300", "0", "0", 2021, "0", 1, Lineas(2021, "1", "4"), cuotas, "1"))
         Assert.Equal(-4D, Stock(202102, 2021))
+        ' The price "1.100" is one thousand one hundred, as insertar reads it.
+        Assert.Equal(1100D, CDec(Valor("SELECT PRECIOVENTABRUTO FROM VENTASDETALLE WHERE CODPRODUCTO = 202101 AND CODVENTA = " & cod)))
         Assert.Equal(3300D, CDec(Valor("SELECT SALDOCUOTA FROM FACTURACOBRAR WHERE CODVENTA = " & cod)))
         dr = p.drfaccob(cod)
         Assert.True(dr.Read())
@@ -113,11 +115,14 @@ Public Class PedidosTests
         dr.Close()
 
         Dim entrega As Long = CLng(Valor("SELECT CODENTREGA FROM VENTASENTREGA WHERE CODVENTA = " & venta))
+        ' A second delivery of the same product, which the change below leaves as it is.
+        Assert.True(m.insertar(venta, 2022, 2022, 1, #12/16/2026#, Tabla("CodProducto CantidadEntregada TotalEntrega CantidadVentas Sucursal", New Object() {202201L, "1", "2", "5", 2022}), "PC1", True))
         ' The delivered line takes its new quantity; a line with code "0" is a new delivery.
         Dim cambio As DataTable = Tabla("Codigo CodEntrega CantidadEntregada cantidad Codproducto",
                                         New Object() {venta.ToString, entrega.ToString, "4", "", 202201L}, New Object() {venta.ToString, "0", "", "1", 202202L})
         Assert.True(m.Modificar(entrega, cambio))
         Assert.Equal(4D, CDec(Valor("SELECT CANTIDAD FROM VENTASENTREGA WHERE CODENTREGA = " & entrega)))
+        Assert.Equal(1D, CDec(Valor("SELECT CANTIDAD FROM VENTASENTREGA WHERE CODPRODUCTO = 202201 AND CODENTREGA <> " & entrega & " AND CODVENTA = " & venta)))
         Assert.Equal("1.00", m.Producto_TotalEnt(venta, 202202, 2022).Trim)
         Assert.True(m.Eliminar(venta.ToString, "202201", 2, 2022))
         Assert.Equal(202202D, CDec(Valor("SELECT CODPRODUCTO FROM VENTASENTREGA WHERE CODVENTA = " & venta)))

@@ -5,8 +5,9 @@ Public Class VentasTests
     Private Shared ReadOnly Fecha As Date = #12/15/2026#
 
     ' A sale of the detail lines through insertar as the sale screen calls it, on credit in two
-    ' instalments, paid with the given forms (cash, cheque, card, credit note).
-    Friend Shared Function Vender(ByVal e As Long, ByVal detalles As DataTable, ByVal stocknegativo As String, Optional ByVal cobro As Boolean = False) As Long
+    ' instalments, paid with the given forms (cash, cheque, card, credit note), on the company's
+    ' route and driver or, without reparto, on none ("0").
+    Friend Shared Function Vender(ByVal e As Long, ByVal detalles As DataTable, ByVal stocknegativo As String, Optional ByVal cobro As Boolean = False, Optional ByVal reparto As Boolean = True) As Long
         Dim formas As DataTable = Tabla("Linea CodForCobro CodMoneda Cotizacion1 Cotizacion2 Importe")
         If cobro Then
             formas = Tabla("Linea CodForCobro CodMoneda Cotizacion1 Cotizacion2 Importe",
@@ -20,7 +21,7 @@ Public Class VentasTests
         If Not cobro Then cheques.Clear() : tarjetas.Clear() : notas.Clear()
         Dim cuotas As DataTable = Tabla("cuota vencimiento importe", New Object() {1L, "15/01/2027", "1.650"}, New Object() {2L, "15/02/2027", "1.650"})
         Return New Venta().insertar(e, 1, e, e, e, e, "", Fecha, "1", "1", "0", "3000", "300", "0", "0", e, 0, "1", detalles, cuotas, "1", "PC1", 1, "Calle 1", "PC1", e,
-                                     "0", "0", e.ToString, e, e, e.ToString, "001", "2,5", "001", "002", 1, "0", formas, cheques, tarjetas, notas, "0", stocknegativo, "T1")
+                                     "0", "0", If(reparto, e.ToString, "0"), e, e, If(reparto, e.ToString, "0"), "001", "2,5", "001", "002", 1, "0", formas, cheques, tarjetas, notas, "0", stocknegativo, "T1")
     End Function
 
     <Fact>
@@ -48,7 +49,12 @@ Public Class VentasTests
         Assert.Equal(1650D, CDec(Valor("SELECT SALDOCUOTA FROM FACTURACOBRAR WHERE CODNUMEROCUOTA = 2 AND CODVENTA = " & cod)))
         Dim ingreso As Long = CLng(Valor("SELECT CODINGRESO FROM CAJAFACTURASCOBRADAS WHERE CODVENTA = " & cod))
         Assert.Equal(4, New Venta().DsRecorrerFormasCobro(ingreso).Rows.Count)
-        Dim cheque As DataRow = New Venta().DsRecorrerCheque(ingreso).Rows(0)
+        ' A second lookup on the same instance gives the cheque once.
+        Dim v As New Venta
+        v.DsRecorrerCheque(ingreso)
+        Dim cheques As DataTable = v.DsRecorrerCheque(ingreso)
+        Assert.Equal(1, cheques.Rows.Count)
+        Dim cheque As DataRow = cheques.Rows(0)
         Assert.Equal("123", cheque("NUMERO"))
         Assert.Equal("20/12/2026", cheque("VENCIMIENTO"))
         Assert.Equal(1300D, CDec(Valor("SELECT IMPORTE FROM CAJACHEQUESRECIBIDOS WHERE CODINGRESO = " & ingreso)))
@@ -61,6 +67,15 @@ Public Class VentasTests
         Assert.Equal("15/12/2026", cabecera("FECHAVENTA"))
         Dim detalle As DataTable = New Venta().DsRecorrerDetalle(cod)
         Assert.Equal(200101D, CDec(detalle.Rows(0)("CODPRODUCTO")))
+    End Sub
+
+    <Fact>
+    Public Sub Una_venta_sin_ruta_ni_chofer_se_lee_de_vuelta()
+        Empresa(2014)
+        Dim cod As Long = Vender(2014, Lineas(2014, "1"), "1", reparto:=False)
+        Dim cabecera As DataTable = New Venta().DsRecorrerDescripcion(cod, 2014).Tables(0)
+        Assert.Equal(1, cabecera.Rows.Count)
+        Assert.True(IsDBNull(cabecera.Rows(0)("CODCHOFER")))
     End Sub
 
     <Fact>
