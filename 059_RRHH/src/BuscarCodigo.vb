@@ -30,11 +30,14 @@ Public Class BuscarCodigo
             ser.Cerrar(cnn)
         End Try
         dgBusqueda.DataSource = dtBusqueda
+        dgBusqueda.Enabled = dtBusqueda.Rows.Count > 0
     End Sub
 
-    ' Shows only the rows whose description contains what is typed.
+    ' Shows only the rows whose description contains what is typed. Mono's DataGrid fails when it
+    ' takes the focus with no rows, so an empty list cannot be entered.
     Private Sub txtBuscar_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtBuscar.TextChanged
         dtBusqueda.DefaultView.RowFilter = "DESCRIPCION LIKE '%" & txtBuscar.Text.Replace("'", "''").Replace("[", "").Replace("*", "").Replace("%", "") & "%'"
+        dgBusqueda.Enabled = dtBusqueda.DefaultView.Count > 0
     End Sub
 
     Private Sub cmdAceptar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdAceptar.Click, dgBusqueda.DoubleClick

@@ -512,6 +512,7 @@ System.Reflection.Assembly.GetExecutingAssembly()
         txtLimiteCredito.DataBindings.Clear()
         txtDescuentos.DataBindings.Clear()
         txtAnular.DataBindings.Clear()
+        Ver_Check3()
 
         txtSelect.DataBindings.Add(New Binding("Text", dsModuloUsuario, "Table.SELECTS"))
         txtInsert.DataBindings.Add(New Binding("Text", dsModuloUsuario, "Table.INSERTS"))

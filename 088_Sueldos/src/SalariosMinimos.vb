@@ -476,7 +476,7 @@ Public Class SalariosMinimos
             TextBox1.DataBindings.Add(New Binding("Tag", dtDescripcion, "CODMONEDA"))
             TextBox1.DataBindings.Add(New Binding("Text", dtDescripcion, "NUMMONEDA"))
             Label4.DataBindings.Add(New Binding("Text", dtDescripcion, "DESMONEDA"))
-            TxtMoneda1.DataBindings.Add(New Binding("Text", dtDescripcion, "IMPORTE"))
+            TxtMoneda1.DataBindings.Add(New Binding("Text", dtDescripcion, "IMPORTE", False, DataSourceUpdateMode.Never))
         End If
 
         ' The bindings are removed right after being added. The controls keep the values copied
@@ -498,7 +498,7 @@ Public Class SalariosMinimos
             TextBox1.DataBindings.Add(New Binding("Tag", dtDescripcion, "CODMONEDA"))
             TextBox1.DataBindings.Add(New Binding("Text", dtDescripcion, "NUMMONEDA"))
             Label4.DataBindings.Add(New Binding("Text", dtDescripcion, "DESMONEDA"))
-            TxtMoneda1.DataBindings.Add(New Binding("Text", dtDescripcion, "IMPORTE"))
+            TxtMoneda1.DataBindings.Add(New Binding("Text", dtDescripcion, "IMPORTE", False, DataSourceUpdateMode.Never))
         End If
 
         LimpiarDatabinds()

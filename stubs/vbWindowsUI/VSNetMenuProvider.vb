@@ -58,6 +58,7 @@ Public Class VSNetMenuProvider
 
     Private Sub Dibujar(ByVal sender As Object, ByVal e As DrawItemEventArgs)
         Dim item As MenuItem = CType(sender, MenuItem)
+        If Not item.Visible Then Exit Sub
         Dim r As Rectangle = e.Bounds
         Dim marcado As Boolean = (e.State And DrawItemState.Selected) = DrawItemState.Selected OrElse (e.State And DrawItemState.HotLight) = DrawItemState.HotLight
         Dim fondo As Color = IIf(marcado, SystemColors.Highlight, SystemColors.Menu)

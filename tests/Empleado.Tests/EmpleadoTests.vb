@@ -14,16 +14,9 @@ Public Class EmpleadoTests
     Private foto As String = IO.Path.Combine(IO.Path.GetTempPath(), "empleado9.jpg")
     Private buscado As String
 
-    ' The lookups the screen asks for, number 91 (and 92 for the second sex), with no company.
+    ' The lookups the screen asks for are the database's own rows (BD/sql/04_rrhh.sql): number 1 in
+    ' each (SOLTERO, MASCULINO, MENSUAL ...), 2 for FEMENINO and QUINCENAL, 3 for UNIVERSITARIO.
     Public Sub New()
-        Dim tablas()() As String = {({"ESTADOCIVIL", "CIVIL", "SOLTERO"}), ({"NACIONALIDAD", "NACIONALIDAD", "PARAGUAYA"}), ({"SEXO", "SEXO", "MASCULINO"}),
-                                   ({"NIVELESTUDIOS", "NIVEL", "UNIVERSITARIO"}), ({"PROFESION", "PROFESION", "CONTADOR"}), ({"DEPARTAMENTOEMPRESA", "DEPARTAMENTO", "VENTAS"}),
-                                   ({"DIVISIONEMPRESA", "DIVISION", "CENTRAL"}), ({"CARGO", "CARGO", "AUXILIAR"}), ({"CATEGORIA", "CATEGORIA", "A"}),
-                                   ({"TIPOSALARIO", "TIPOSALARIO", "MENSUAL"}), ({"TIPOLIQUIDACION", "LIQUIDACION", "QUINCENAL"})}
-        For Each t As String() In tablas
-            Leer(String.Format("DELETE FROM {0} WHERE COD{1} >= 9000 AND COD{1} < 10000 INSERT INTO {0}(COD{1}, NUM{1}, DES{1}) VALUES(9001, '91', '{2}')", t(0), t(1), t(2)))
-        Next
-        Leer("INSERT INTO SEXO(CODSEXO, NUMSEXO, DESSEXO) VALUES(9002, '92', 'FEMENINO') UPDATE TIPOSALARIO SET IMPORTE = 1000 WHERE CODTIPOSALARIO = 9001")
         Using b As New Bitmap(40, 30)
             Graphics.FromImage(b).Clear(Color.Red)
             b.Save(foto, Imaging.ImageFormat.Jpeg)
@@ -109,17 +102,17 @@ Public Class EmpleadoTests
         Pulsar("cmdNuevo")
         For Each campo As String() In {({"TextBox1", "E1"}), ({"TextBox2", "JUAN"}), ({"TextBox3", "PEREZ"}), ({"TextBox19", "NUEVO"}),
                                        ({"TextBox4", "1234567"}), ({"TextBox5", "021555"}), ({"TextBox25", "PALMA 1"}), ({"Fecha1", "15/03/1990"}), ({"Fecha2", "01/02/2020"}),
-                                       ({"TextBox7", "91"}), ({"TextBox8", "91"}), ({"TextBox9", "91"}), ({"TextBox11", "91"})}
+                                       ({"TextBox7", "1"}), ({"TextBox8", "1"}), ({"TextBox9", "1"}), ({"TextBox11", "1"})}
             Escribir(campo(0), campo(1))
         Next
         ' "*" opens the search of the field's table (one with no company).
-        buscado = "91"
+        buscado = "3"
         Assert.True(Ctl("TextBox10").Focus())
         Invocar(Ctl("TextBox10"), "OnKeyPress", New KeyPressEventArgs("*"c))
-        Assert.Equal("91 UNIVERSITARIO", Ctl("TextBox10").Text & " " & Ctl("Label14").Text)
+        Assert.Equal("3 UNIVERSITARIO", Ctl("TextBox10").Text & " " & Ctl("Label14").Text)
         Pulsar("cmdEmpresa")
-        For Each campo As String In {"TextBox12", "TextBox13", "TextBox15", "TextBox16", "TextBox17", "TextBox18", "TextBox21"}
-            Escribir(campo, "91")
+        For Each campo As String() In {({"TextBox12", "1"}), ({"TextBox13", "1"}), ({"TextBox15", "1"}), ({"TextBox16", "1"}), ({"TextBox17", "1"}), ({"TextBox18", "2"}), ({"TextBox21", "91"})}
+            Escribir(campo(0), campo(1))
         Next
         Pulsar("cmdIPS")
         Escribir("Fecha4", "01/03/2020")
@@ -127,7 +120,7 @@ Public Class EmpleadoTests
         Pulsar("cmdHijos")
         Dim enlace As LinkLabel = Ctl("LinkLabel1")
         Invocar(enlace, "OnLinkClicked", New LinkLabelLinkClickedEventArgs(enlace.Links(0)))
-        For Each hijo As String() In {({"ANA", "92", "10/05/2015"}), ({"LUIS", "91", "20/06/2018"})}
+        For Each hijo As String() In {({"ANA", "2", "10/05/2015"}), ({"LUIS", "1", "20/06/2018"})}
             Escribir("TextBox24", hijo(0))
             Escribir("TextBox23", hijo(1))
             Escribir("Fecha5", hijo(2))
@@ -142,11 +135,11 @@ Public Class EmpleadoTests
         Dim e As DataRow = Leer("SELECT CODEMPLEADO, NUMEMPLEADO, APELLIDO, CONVERT(VARCHAR(10), FECHANACIMIENTO, 103) AS NACIMIENTO, CODCIVIL, CODNIVEL, CODLIQUIDACION, CODCOBRADOR, " &
                                 "NUMEROIPS, CONVERT(VARCHAR(10), FECHAINGRESOIPS, 103) AS IPS, CANTIDADHIJOS, DATALENGTH(FOTO) AS FOTO FROM EMPLEADO WHERE CODEMPRESA = 9001").Rows(0)
         Assert.Equal("E1 PEREZ 15/03/1990 IPS9 01/03/2020", String.Join(" ", e("NUMEMPLEADO"), e("APELLIDO"), e("NACIMIENTO"), e("NUMEROIPS"), e("IPS")))
-        Assert.Equal({9001D, 9001D, 9001D, 9001D, 2D}, {CDec(e("CODCIVIL")), CDec(e("CODNIVEL")), CDec(e("CODLIQUIDACION")), CDec(e("CODCOBRADOR")), CDec(e("CANTIDADHIJOS"))})
+        Assert.Equal({1D, 3D, 2D, 9001D, 2D}, {CDec(e("CODCIVIL")), CDec(e("CODNIVEL")), CDec(e("CODLIQUIDACION")), CDec(e("CODCOBRADOR")), CDec(e("CANTIDADHIJOS"))})
         Assert.Equal(New IO.FileInfo(foto).Length, CLng(e("FOTO")))
         Dim hijos As DataTable = Leer("SELECT NOMBRE, CODSEXO, CONVERT(VARCHAR(10), FECHANACIMIENTO, 103) AS NACIMIENTO FROM HIJOS WHERE CODEMPLEADO = " & e("CODEMPLEADO") & " ORDER BY NOMBRE")
         Assert.Equal(2, hijos.Rows.Count)
-        Assert.Equal("ANA 9002 10/05/2015", String.Join(" ", hijos.Rows(0)("NOMBRE"), CLng(hijos.Rows(0)("CODSEXO")), hijos.Rows(0)("NACIMIENTO")))
+        Assert.Equal("ANA 2 10/05/2015", String.Join(" ", hijos.Rows(0)("NOMBRE"), CLng(hijos.Rows(0)("CODSEXO")), hijos.Rows(0)("NACIMIENTO")))
 
         ' The screen shows the saved employee again, read from the database.
         Assert.Equal("E1 JUAN SOLTERO QUINCENAL COBRADOR UNO 2", String.Join(" ", Ctl("TextBox1").Text, Ctl("TextBox2").Text, Ctl("Label8").Text, Ctl("Label36").Text, Ctl("Label42").Text, Ctl("Label71").Text))
@@ -162,8 +155,8 @@ Public Class EmpleadoTests
         hijos.Columns.Add("NOMBRE")
         hijos.Columns.Add("CODSEXO")
         hijos.Columns.Add("FECHANACIMIENTO")
-        hijos.Rows.Add("MARIA", "9002", "01/01/2010")
-        Dim c() As String = {"9001", "9001", "9001", "9001", "9001", "9001", "9001", "9001", "9001", "9001", "9001"}
+        hijos.Rows.Add("MARIA", "2", "01/01/2010")
+        Dim c() As String = {"1", "1", "1", "1", "1", "1", "1", "1", "1", "1", "1"}
         Assert.True(sent.Insertar("A1", "ANA", "GOMEZ", "", "111", "", "", "15/03/1990", "01/02/2020", "", c(0), c(1), c(2), c(3), c(4), c(5), c(6), c(7), c(8), c(9), c(10), "", "", 0, "0", "0", "0", "", hijos, 1, 9002, foto))
         Assert.True(sent.Insertar("A2", "BETO", "ROJAS", "", "222", "", "", "20/04/1985", "01/02/2021", "", c(0), c(1), c(2), c(3), c(4), c(5), c(6), c(7), c(8), c(9), c(10), "", "", 0, "0", "0", "0", "", hijos.Clone(), 1, 9002))
         Mostrar()

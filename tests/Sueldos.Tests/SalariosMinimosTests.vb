@@ -21,7 +21,10 @@ Public Class SalariosMinimosTests
         Assert.Equal("01/01/2026 GUARANIES 1.550.307", Ctl(f, "Fecha1").Text & " " & Ctl(f, "Label4").Text & " " & importe.Text)
         Pulsar(f, "cmdSiguiente")
         Pulsar(f, "cmdModificar")
-        importe.Text = "2.600.000"
+        ' Typed into the amount box, which formats it on leaving for Grabar.
+        Assert.True(importe.Focus())
+        importe.Text = "2600000"
+        Assert.True(Ctl(f, "cmdGrabar").Focus(), "the amount box keeps the focus")
         Pulsar(f, "cmdGrabar")
         Assert.Equal("01/01/2026:1550307|01/01/2027:2600000|", Salarios())
         Pulsar(f, "cmdBuscar")

@@ -1,0 +1,4 @@
+Partial Public Class Empleado
+    Inherits System.Windows.Forms.Form
+
+End Class
