@@ -247,7 +247,21 @@ namespace TABCONTROLEXLib
 
         public void Dispose()
         {
-            Finalize();
+            lock (this)
+            {
+                if (m_ConnectionPoint != null)
+                {
+                    int count = m_aEventSinkHelpers.Count;
+                    for (int itemIndex = 0; itemIndex < count; itemIndex++)
+                    {
+                        _ITabControlEvents_SinkHelper tmpSink = (_ITabControlEvents_SinkHelper)(m_aEventSinkHelpers[itemIndex]);
+                        m_ConnectionPoint.Unadvise(tmpSink.m_dwCookie);
+                    }
+                    Marshal.ReleaseComObject(m_ConnectionPoint);
+                    m_ConnectionPoint = null;
+                    m_aEventSinkHelpers = null;
+                }
+            }
             System.GC.SuppressFinalize(this);
         }
     }
