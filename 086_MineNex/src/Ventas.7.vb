@@ -1,7 +1,7 @@
 Imports System.Data.SqlClient
 Imports BD.ABD
 Imports TalsaTra
-Imports VelneLin
+Imports SentAuditoria
 Imports Funcion.NumerosaLetras
 Imports System.Globalization
 
