@@ -1,4 +1,4 @@
--- Import purchases (066_TaldaRiaImportacion) run their transactions at snapshot isolation, which
+-- Import purchases (TaldaRiaImportacion) run their transactions at snapshot isolation, which
 -- SQL Server allows only in a database set to allow it.
 ALTER DATABASE CURRENT SET ALLOW_SNAPSHOT_ISOLATION ON
 GO

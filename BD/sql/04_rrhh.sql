@@ -1,5 +1,5 @@
 -- RRHH's start: its system and the modules of its main window's menus for company 1, as
--- 059_RRHH's ElriVo.xml names them, with every right for the administrator (user 1).
+-- RRHH's ElriVo.xml names them, with every right for the administrator (user 1).
 INSERT INTO SISTEMAS (CODSISTEMAS, NUMSISTEMAS, DESSISTEMAS, CODUSUARIO, CODEMPRESA, FECGRA) VALUES (1, '1', 'Recursos Humanos', 1, 1, GETDATE())
 GO
 INSERT INTO MODULOS (CODMODULO, DESMODULO, CODSISTEMAS, CODUSUARIO, CODEMPRESA, FECGRA) VALUES (1, 'Madre', 1, 1, 1, GETDATE())
@@ -10,7 +10,7 @@ GO
 INSERT INTO MODULOUSUARIO (CODMODULO, CODUSUARIO, CODSISTEMAS, CODEMPRESA, SELECTS, INSERTS, UPDATES, DELETES, PRINTS, VENCIDAS, LIMITECREDITO, DESCS, ANULAR, FECGRA)
 SELECT CODMODULO, 1, CODSISTEMAS, 1, 1, 1, 1, 1, 1, 1, 1, 1, 1, GETDATE() FROM MODULOS WHERE CODEMPRESA = 1
 GO
--- The lookups that an employee must have (088_Sueldos, Empleado): no screen keeps these tables,
+-- The lookups that an employee must have (Sueldos, Empleado): no screen keeps these tables,
 -- so they start with a few rows, shared by every company.
 INSERT INTO ESTADOCIVIL (CODCIVIL, NUMCIVIL, DESCIVIL) VALUES (1, '1', 'SOLTERO')
 INSERT INTO ESTADOCIVIL (CODCIVIL, NUMCIVIL, DESCIVIL) VALUES (2, '2', 'CASADO')

@@ -3,7 +3,8 @@ Imports SentCierreCaja
 Imports SentCierreTicket
 Imports TalsaTra
 
-' Per-PC counters (081), authorisation requests (060), cash-box closing (061), ticket Z closing (062).
+' Per-PC counters (TalsaTra), authorisation requests (SentAutorizacion), cash-box closing (SentCierreCaja),
+' ticket Z closing (SentCierreTicket).
 Public Class CajaTests
 
     <Fact>

@@ -2,7 +2,8 @@ Imports Sententregapendiente
 Imports sentEntregaMercaderia
 Imports SentPresupuesto
 
-' Sales waiting for delivery (014), deliveries against a sale (035) and quotations (021).
+' Sales waiting for delivery (Sententregapendiente), deliveries against a sale (sentEntregaMercaderia)
+' and quotations (SentPresupuesto).
 Public Class PedidosTests
 
     <Fact>

@@ -2,7 +2,8 @@ Imports SentReparto
 Imports SentFacturacionOt
 Imports sentconsultatpy
 
-' Delivery runs (082), work orders (020) and the trace of a stock item (012).
+' Delivery runs (SentReparto), work orders (SentFacturacionOt) and the trace of a stock item
+' (sentconsultatpy).
 Public Class RepartoTests
 
     <Fact>
