@@ -38,7 +38,7 @@ Public Class Ciudad
             ' The new CODCIUDAD is MAX + 1 (for example 41 when the highest is 40, or 1 on an
             ' empty table). It is computed in the same statement as the INSERT.
             sql = "DECLARE @CODIGO AS NUMERIC(18) " & _
-                  "SET @CODIGO = (SELECT ISNULL(MAX(CODCIUDAD), 0) + 1 FROM CIUDAD) " & _
+                  "SET @CODIGO = (SELECT ISNULL(MAX(CODCIUDAD), 0) + 1 FROM CIUDAD WITH (UPDLOCK, HOLDLOCK)) " & _
                   "INSERT INTO CIUDAD(CODCIUDAD, NUMCIUDAD, DESCIUDAD, CODDEPARTAMENTO, CODZONA, CODUSUARIO, CODEMPRESA, FECGRA) " & _
                   "VALUES(@CODIGO, @NUMCIUDAD, @DESCIUDAD, " & codDepartamento & ", NULL, " & codUsuario & ", " & codEmpresa & ", GETDATE() )"
 
@@ -177,9 +177,10 @@ Public Class Ciudad
             cmd.Connection = sqlc
             cmd.CommandText = (sql)
             da = New SqlDataAdapter(cmd)
-            ' Errors are swallowed, so a failed query looks like an empty result.
+            ' A failed query shows its error in a message box and returns the empty table.
             da.Fill(dtCodigo)
         Catch ex As Exception
+            MsgBox(ex.ToString)
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -202,6 +203,7 @@ Public Class Ciudad
             da = New SqlDataAdapter(cmd)
             da.Fill(dtDescripcion)
         Catch ex As Exception
+            MsgBox(ex.ToString)
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -227,6 +229,9 @@ Public Class Ciudad
             da = New SqlDataAdapter(cmd)
             da.Fill(dtDepartamento)
         Catch ex As Exception
+            MsgBox(ex.ToString)
+        Finally
+            ser.Cerrar(sqlc)
         End Try
 
         Return dtDepartamento
@@ -248,6 +253,9 @@ Public Class Ciudad
             da = New SqlDataAdapter(cmd)
             da.Fill(dtDepartamento)
         Catch ex As Exception
+            MsgBox(ex.ToString)
+        Finally
+            ser.Cerrar(sqlc)
         End Try
 
         Return dtDepartamento
