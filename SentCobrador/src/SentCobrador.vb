@@ -42,7 +42,7 @@ Public Class SentCobrador
             sql = ""
             ' The new CODCOBRADOR is MAX+1 over the whole table, computed inside the transaction:
             ' an empty table gives 1, a highest code of 41 gives 42.
-            sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODCOBRADOR), 0) + 1 FROM COBRADOR) INSERT INTO COBRADOR(CODCOBRADOR, NUMCOBRADOR, DESCOBRADOR, USUARIO,PORCENCOMI,NROPLANILLA,NROCUENTA,ESTADOCOBRADOR, CODUSUARIO, CODEMPRESA, FECGRA, ZONA) VALUES(@CODIGO, @NUMCOBRADOR, @DESCOBRADOR, @USUARIO, @PORCENCOMI, @NROPLANILLA, @NROCUENTA, " & inactivo & "," & codUsuario & ", " & codEmpresa & ", GETDATE(), " & zona & ")"
+            sql = "DECLARE @CODIGO AS NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODCOBRADOR), 0) + 1 FROM COBRADOR WITH (UPDLOCK, HOLDLOCK)) INSERT INTO COBRADOR(CODCOBRADOR, NUMCOBRADOR, DESCOBRADOR, USUARIO,PORCENCOMI,NROPLANILLA,NROCUENTA,ESTADOCOBRADOR, CODUSUARIO, CODEMPRESA, FECGRA, ZONA) VALUES(@CODIGO, @NUMCOBRADOR, @DESCOBRADOR, @USUARIO, @PORCENCOMI, @NROPLANILLA, @NROCUENTA, " & inactivo & "," & codUsuario & ", " & codEmpresa & ", GETDATE(), " & zona & ")"
             cmd.CommandText = sql
             cmd.Parameters.Clear()
             cmd.Parameters.AddWithValue("@NUMCOBRADOR", codigo)
@@ -158,6 +158,7 @@ Public Class SentCobrador
             da = New SqlDataAdapter(cmd)
             da.Fill(dtCodigo)
         Catch ex As Exception
+            MsgBox(ex.ToString)
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -177,6 +178,7 @@ Public Class SentCobrador
             da = New SqlDataAdapter(cmd)
             da.Fill(dtDescripcion)
         Catch ex As Exception
+            MsgBox(ex.ToString)
         Finally
             ser.Cerrar(sqlc)
         End Try
