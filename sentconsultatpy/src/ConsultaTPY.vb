@@ -97,11 +97,12 @@ Public Class ConsultaTPY
             cmd.Connection = sqlc
             cmd.CommandText = sql
             ' The Finally block leaves sqlc open because the returned reader still reads through
-            ' it. Whoever gets the reader is left to close it.
-            dr = cmd.ExecuteReader
+            ' it. Whoever gets the reader is left to close it, and closing it also closes sqlc.
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
         Catch ex As Exception
-            ' After an error the message box is shown and dr is still returned. That is Nothing on
-            ' the first call, otherwise the reader left from an earlier call.
+            ' After an error the message box is shown, sqlc is closed and Nothing is returned.
+            dr = Nothing
+            ser.Cerrar(sqlc)
             MsgBox(ex.ToString)
         Finally
 
@@ -136,8 +137,10 @@ Public Class ConsultaTPY
 
             cmd.Connection = sqlc
             cmd.CommandText = sql
-            dr = cmd.ExecuteReader
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
         Catch ex As Exception
+            dr = Nothing
+            ser.Cerrar(sqlc)
             MsgBox(ex.ToString)
         Finally
 
@@ -172,10 +175,11 @@ Public Class ConsultaTPY
 
             cmd.Connection = sqlc
             cmd.CommandText = sql
-            dr = cmd.ExecuteReader
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
         Catch ex As Exception
-            ' This method has no Finally, so sqlc is never passed to Cerrar here. On error it
-            ' returns whatever dr already held.
+            ' This method has no Finally, so on error sqlc is closed here and Nothing is returned.
+            dr = Nothing
+            ser.Cerrar(sqlc)
             MsgBox(ex.ToString)
         End Try
         Return dr
