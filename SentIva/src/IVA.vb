@@ -72,7 +72,7 @@ Public Class IVA
             ' computed inside the same statement as the insert. An empty table gives 1; a
             ' highest code of 7 gives 8.
             sql = "DECLARE @CODIGO AS NUMERIC(18) " & _
-                  "SET @CODIGO = (SELECT ISNULL(MAX(CODIVA), 0) + 1 FROM IVA) " & _
+                  "SET @CODIGO = (SELECT ISNULL(MAX(CODIVA), 0) + 1 FROM IVA WITH (UPDLOCK, HOLDLOCK)) " & _
                   "INSERT INTO IVA(CODIVA, NUMIVA, DESIVA, PORCENTAJEIVA, COHEFICIENTE, PRIORIDAD, CUENTADEBE, CUENTAHABER, CODUSUARIO, CODEMPRESA, FECGRA) " & _
                   "VALUES(@CODIGO, @NUMIVA, @DESIVA, @PORCENTAJEIVA, @COHEFICIENTE, " & prioridad & ", @CUENTADEBE, @CUENTAHABER, " & codUsuario & ", " & codEmpresa & ", GETDATE())"
 
@@ -243,8 +243,8 @@ Public Class IVA
     ' OPERACIONES PARA LLENAR DATAGRID, COMBOS, LITBOX
     Public Function DsRecorrerCodigo(ByVal codigo As Long) As DataTable
         ' The same DataTable instance is emptied and returned on every call, so a caller
-        ' holding the previous result sees it cleared. On any error the empty table is
-        ' returned.
+        ' holding the previous result sees it cleared. On any error the message is shown
+        ' and the empty table is returned.
         dtCodigo.Rows.Clear()
         ser.Abrir(sqlc)
 
@@ -260,6 +260,7 @@ Public Class IVA
             da.Fill(dtCodigo)
 
         Catch ex As Exception
+            MsgBox(ex.ToString())
 
         Finally
             ser.Cerrar(sqlc)
@@ -269,7 +270,7 @@ Public Class IVA
     End Function
 
     Public Function DsRecorrerDescripcion(ByVal codigo As Long, ByVal codigoEmpresa As Long) As DataTable
-        ' Like dtCodigo, this table is reused and comes back empty if the query fails.
+        ' Like dtCodigo, this table is reused, and a failed query shows its message.
         dtDescripcion.Rows.Clear()
         ser.Abrir(sqlc)
 
@@ -300,6 +301,7 @@ Public Class IVA
             da.Fill(dtDescripcion)
 
         Catch ex As Exception
+            MsgBox(ex.ToString())
 
         Finally
             ser.Cerrar(sqlc)
@@ -335,10 +337,12 @@ Public Class IVA
 
         da = New SqlDataAdapter(sql, cnn)
         ds = New DataSet()
-        ' Fill puts the rows in a table named "Table" inside the DataSet.
-        da.Fill(ds)
-
-        ser.Cerrar(cnn)
+        Try
+            ' Fill puts the rows in a table named "Table" inside the DataSet.
+            da.Fill(ds)
+        Finally
+            ser.Cerrar(cnn)
+        End Try
 
         Return ds
     End Function
