@@ -218,10 +218,10 @@ Public Class Sucursal
             cmd.Connection = sqlc
             cmd.CommandText = sql
             da = New SqlDataAdapter(cmd)
-            ' Errors are swallowed here, so a failed query returns an empty table.
+            ' Errors are shown in a message box, and the table comes back empty.
             da.Fill(dtCodigo)
         Catch ex As Exception
-
+            MsgBox(ex.ToString)
         Finally
             ser.Cerrar(sqlc)
 
