@@ -101,7 +101,7 @@ Public Class Presupuesto
                   "@CODIGO AS NUMERIC(18) " & _
                   "SET @CODIGO = (SELECT ISNULL(MAX(CODPRESUPUESTO), 0) + 1 FROM PRESUPUESTOVENTAS) " & _
                   "SET @CONDICION = 10 " & _
-                  "SET @NUMORDEN = (SELECT ISNULL(D.ULTIMO+1,1) AS ULTIMO FROM DETPC D WHERE D.CODEMPRESA = " & codEmpresa & " AND D.CODSUCURSAL = " & codSucursal & " AND D.IP = @IP AND D.CODCOMPROBANTE = " & codComprobante & ") " & _
+                  "SET @NUMORDEN = ISNULL((SELECT ISNULL(D.ULTIMO+1,1) AS ULTIMO FROM DETPC D WHERE D.CODEMPRESA = " & codEmpresa & " AND D.CODSUCURSAL = " & codSucursal & " AND D.IP = @IP AND D.CODCOMPROBANTE = " & codComprobante & "), 1) " & _
                   "WHILE @CONDICION = 10 " & _
                      vbTab & "BEGIN " & _
                      vbTab & vbTab & "SELECT @EXISTE=ISNULL(MAX(CODPRESUPUESTO), 0) FROM PRESUPUESTOVENTAS " & _
@@ -122,7 +122,7 @@ Public Class Presupuesto
                   "TOTALEXENTA, TOTALGRAVADA, TOTALIVA, TOTALDESCUENTO, ESTADO, FECGRA, DIRENVIO, CODLISTA) " & vbCrLf & _
                   "VALUES (@CODIGO," & codMoneda & ", " & codUsuario & ", " & vbCrLf & _
                   "" & codEmpresa & ", " & codSucursal & ", " & codCliente & ", " & vbCrLf & _
-                  "" & codComprobante & ", @NUMEROCOMPROBANTE, '" & fechaPresupuesto & "', " & vbCrLf & _
+                  "" & codComprobante & ", @NUMEROCOMPROBANTE, @FECHAPRESUPUESTO, " & vbCrLf & _
                   "@PORCENDESCUENTO, " & codvendedor & ", @TIPOPRESUPUESTO, " & vbCrLf & _
                   "@COTIZACION1, @COTIZACION2, @MODALIDAD, " & vbCrLf & _
                   "@TOTALEXENTA, @TOTALGRAVADA, @TOTALIVA, " & vbCrLf & _
@@ -137,6 +137,7 @@ Public Class Presupuesto
             ' Null text arguments become empty strings, because a parameter whose value is Nothing
             ' is not sent and the batch would fail.
             cmd.Parameters.AddWithValue("@IP", If(codigo_ip, ""))
+            cmd.Parameters.AddWithValue("@FECHAPRESUPUESTO", fechaPresupuesto)
             cmd.Parameters.AddWithValue("@MODALIDAD", If(modalidad, ""))
             cmd.Parameters.AddWithValue("@DIRENVIO", If(DirEnvio, ""))
             cmd.Parameters.AddWithValue("@PORCENDESCUENTO", If(porcendescuento, ""))
@@ -349,7 +350,7 @@ Public Class Presupuesto
 #Region "Metodos de Llenado de DataReader"
 
     ''' <summary>
-    ''' Returns every quotation code of the company. Errors are swallowed, so the table may come
+    ''' Returns every quotation code of the company. An error is shown, and the table may come
     ''' back empty or partly filled.
     ''' </summary>
     Public Function DsRecorrerCodigo(ByVal codigo_empresa As Long) As DataTable
@@ -366,7 +367,7 @@ Public Class Presupuesto
             da.Fill(dtCodigo)
 
         Catch ex As Exception
-
+            MsgBox(ex.ToString)
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -458,7 +459,7 @@ Public Class Presupuesto
 
     ''' <summary>
     ''' Because of the inner join with DESCUENTOPRODUCTO, a product without a matching discount row
-    ''' returns nothing. A NULL COSTOPP comes back as 0, and errors are swallowed.
+    ''' returns nothing. A NULL COSTOPP comes back as 0, and an error is shown.
     ''' </summary>
     Public Function ProductoDatos(ByVal codigoProducto As Long) As DataTable
         ser.Abrir(sqlc)
@@ -476,7 +477,7 @@ Public Class Presupuesto
             da = New SqlDataAdapter(cmd)
             da.Fill(dtProducto)
         Catch ex As Exception
-
+            MsgBox(ex.ToString)
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -502,7 +503,7 @@ Public Class Presupuesto
             da.Fill(dtPrioridad)
 
         Catch ex As Exception
-
+            MsgBox(ex.ToString)
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -579,7 +580,7 @@ Public Class Presupuesto
         Catch
             Return 0
         Finally
-            dr.Close()
+            If Not dr Is Nothing Then dr.Close()
             ser.Cerrar(sqlc)
         End Try
     End Function

@@ -157,4 +157,12 @@ Public Class PedidosTests
         Assert.Equal(0, Leer("SELECT * FROM PRESUPUESTOVENTASDETALLE WHERE CODPRESUPUESTO = " & cod).Rows.Count)
     End Sub
 
+    <Fact>
+    Public Sub Presupuesto_de_una_PC_sin_contador_toma_el_numero_1()
+        Empresa(2044)
+        Dim p As New Presupuesto
+        Dim cod As Long = p.Insertar(2044, 1, 2044, 2044, "001", 2044, 2044, "", #12/15/2026#, "1", "1", "0", "3000", "300", "0", "0", 2044, 0, "1", Lineas(2044, "2"), "1", "Calle 3", "PC9", 2044)
+        Assert.Equal(1D, CDec(p.DsRecorrerDescripcion(cod).Rows(0)("NUMPRESUPUESTO")))
+    End Sub
+
 End Class
