@@ -31,7 +31,7 @@ Public Class EjecutivoCta
             ' and a maximum of 41 gives 42.
             sql = "DECLARE @CODIGO AS NUMERIC(18)" & _
             " SET @CODIGO = (SELECT ISNULL(MAX(CODEJECUTIVOCTA), 0) + 1" & _
-            " FROM EJECUTIVOCTA)" & _
+            " FROM EJECUTIVOCTA WITH (UPDLOCK, HOLDLOCK))" & _
             " INSERT INTO EJECUTIVOCTA(CODEJECUTIVOCTA, NUMEJECUTIVO," & _
             " DESEJECUTIVO, CODUSUARIO, CODEMPRESA, FECGRA)" & _
             " VALUES(@CODIGO, @NUMEJECUTIVO, @DESEJECUTIVO," & _
@@ -145,7 +145,7 @@ Public Class EjecutivoCta
 
     Public Function DsRecorrerCodigo(ByVal codigo As Long) As DataTable
         ' The same DataTable instance is returned on every call, so this clears rows a caller
-        ' may still hold. If the query fails, the table comes back empty.
+        ' may still hold. If the query fails, the error is shown and the table comes back empty.
         dtCodigo.Rows.Clear()
         ser.Abrir(sqlc)
         sql = ""
@@ -159,6 +159,7 @@ Public Class EjecutivoCta
             da = New SqlDataAdapter(cmd)
             da.Fill(dtCodigo)
         Catch ex As Exception
+            MsgBox(ex.ToString)
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -180,6 +181,7 @@ Public Class EjecutivoCta
             da = New SqlDataAdapter(cmd)
             da.Fill(dtDescripcion)
         Catch ex As Exception
+            MsgBox(ex.ToString)
         Finally
             ser.Cerrar(sqlc)
         End Try
