@@ -58,11 +58,11 @@ Public Class IngresoDerivadosProductosTerminados
             "       @CODIGO AS NUMERIC(18) " & vbCrLf & _
             "       SET @CODIGO = (SELECT ISNULL(MAX(CODINGRESOPROTER), 0) + 1 FROM PRODUCCIONDERIVADOINGRESOPRODUCTO) " & vbCrLf & _
             "       SET @CONDICION = 10 " & vbCrLf & _
-            "       SET @NUMERO = (SELECT ISNULL(D.ULTIMO+1,1) AS ULTIMO FROM DETPC D " & vbCrLf & _
+            "       SET @NUMERO = ISNULL((SELECT ISNULL(D.ULTIMO+1,1) AS ULTIMO FROM DETPC D " & vbCrLf & _
             "       WHERE D.CODEMPRESA = " & codEmpresa & " " & vbCrLf & _
             "       AND D.CODSUCURSAL = " & codSucursalPertenece & " " & vbCrLf & _
             "       AND D.IP = @PIP " & vbCrLf & _
-            "       AND D.CODCOMPROBANTE = " & codComprobante & ") " & vbCrLf & _
+            "       AND D.CODCOMPROBANTE = " & codComprobante & "), 1) " & vbCrLf & _
             "       WHILE @CONDICION = 10 " & vbCrLf & _
             vbTab & "    BEGIN " & vbCrLf & _
             vbTab & vbTab & "    SELECT @EXISTE=ISNULL(MAX(CODINGRESOPROTER),0) " & vbCrLf & _
@@ -293,7 +293,7 @@ Public Class IngresoDerivadosProductosTerminados
 
                 myTrans.Rollback("EliminarIngresoProducto")
 
-            Catch ex2 As SqlException
+            Catch ex2 As Exception
 
                 If myTrans.Connection IsNot Nothing Then
 
@@ -503,7 +503,7 @@ Public Class IngresoDerivadosProductosTerminados
         Finally
 
             cmd.Parameters.Clear()
-            dr.Close()
+            If dr IsNot Nothing Then dr.Close()
             ser.Cerrar(sqlc)
 
         End Try

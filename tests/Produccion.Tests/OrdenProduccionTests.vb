@@ -121,6 +121,8 @@ Public Class OrdenProduccionTests
         Assert.True(i.Eliminar(codigo, "6", e, e, s, e, ci, Hoy, e, "1", "1", detalle))
         Assert.Equal(3D, Existencia(452201, s))
         Assert.Equal(0D, Existencia(452202, s))
+        ' A PC with no counter row yet starts at number 1.
+        Assert.Equal(1D, CDec(i.DsRecorrerDescripcion(i.Insertar(e, e, s, s, e, ci, Hoy, e, "1", "1", detalle, "OTRA")).Rows(0)("NUMERO")))
     End Sub
 
 End Class
