@@ -45,7 +45,7 @@ Public Class IngresoRecetaTerminada
             sql = ""
             ' This batch runs as one command. @CODIGO is MAX+1, so the first receipt gets 1 and a
             ' code is never 0. @NUMERO starts at DETPC.ULTIMO+1 for this company, branch, IP and
-            ' voucher type, or at 1 when ULTIMO is NULL. The loop skips numbers already used by
+            ' voucher type, or at 1 when ULTIMO is NULL or missing. The loop skips numbers already used by
             ' this voucher type, and ULTIMO is then set to the number taken. For example, with
             ' ULTIMO 41 and receipts 42 and 43 already present, 44 is used and ULTIMO becomes 44.
             sql = " DECLARE @EXISTE INTEGER, " & vbCrLf & _
@@ -53,13 +53,13 @@ Public Class IngresoRecetaTerminada
                    "       @NUMEROCOMPROBANTE INTEGER, " & vbCrLf & _
                    "       @NUMERO INTEGER, " & vbCrLf & _
                    "       @CODIGO AS NUMERIC(18) " & vbCrLf & _
-                   "       SET @CODIGO = (SELECT ISNULL(MAX(CODINGRESOPROTER), 0) + 1 FROM PRODRECETAINGRESOPROD) " & vbCrLf & _
+                   "       SET @CODIGO = (SELECT ISNULL(MAX(CODINGRESOPROTER), 0) + 1 FROM PRODRECETAINGRESOPROD WITH (UPDLOCK, HOLDLOCK)) " & vbCrLf & _
                    "       SET @CONDICION = 10 " & vbCrLf & _
-                   "       SET @NUMERO = (SELECT ISNULL(D.ULTIMO+1,1) AS ULTIMO FROM DETPC D " & vbCrLf & _
+                   "       SET @NUMERO = ISNULL((SELECT ISNULL(D.ULTIMO+1,1) AS ULTIMO FROM DETPC D " & vbCrLf & _
                    "       WHERE D.CODEMPRESA = " & codEmpresa & " " & vbCrLf & _
                    "       AND D.CODSUCURSAL = " & codSucursalPertenece & " " & vbCrLf & _
                    "       AND D.IP = @IP " & vbCrLf & _
-                   "       AND D.CODCOMPROBANTE = " & codComprobante & ") " & vbCrLf & _
+                   "       AND D.CODCOMPROBANTE = " & codComprobante & "), 1) " & vbCrLf & _
                    "       WHILE @CONDICION = 10 " & vbCrLf & _
                    vbTab & "    BEGIN " & vbCrLf & _
                    vbTab & vbTab & "    SELECT @EXISTE=ISNULL(MAX(CODINGRESOPROTER),0) " & vbCrLf & _
