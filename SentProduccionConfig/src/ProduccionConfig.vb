@@ -33,8 +33,8 @@ Public Class ProduccionConfig
         cmd.Transaction = myTrans
         ' The new key is the current highest code plus one; with a highest code of 41 the row gets
         ' 42.
-        Dim agregar As Long = sentFuncion.Maximo("CODCONFIGURACION", "PRODUCCIONCONFIG") + 1
         Try
+            Dim agregar As Long = sentFuncion.Maximo("CODCONFIGURACION", "PRODUCCIONCONFIG") + 1
             sql = ""
             sql = "INSERT INTO PRODUCCIONCONFIG(CODCONFIGURACION, CODUSUARIO, CODEMPRESA, CODPOLLITO, CODPOLLO, FECGRA) " & _
                   "VALUES (@agregar, @codUsuario, @codEmpresa, @codPollito, @codPollo, GETDATE())"
@@ -148,10 +148,11 @@ Public Class ProduccionConfig
             cmd.Parameters.Clear()
             cmd.Parameters.AddWithValue("@codEmpresa", codEmpresa)
             da = New SqlDataAdapter(cmd)
-            ' Errors are swallowed, and the empty table that comes back looks the same as a
-            ' company with no settings.
+            ' Errors are shown in a message box, and the empty table that comes back looks the
+            ' same as a company with no settings.
             da.Fill(dtCodigo)
         Catch ex As Exception
+            MsgBox(ex.ToString)
         Finally
             ser.Cerrar(sqlc)
         End Try
