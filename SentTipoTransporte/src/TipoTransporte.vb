@@ -30,8 +30,13 @@ Public Class TipoTransporte
         cnn = New SqlConnection
         cnn = ser.Abrir
         ' The code is computed on the same connection before the Try, so an error here is not
-        ' shown in a message box and skips the Finally close.
-        cod = max.MaximoMas1("CODTRANSPORTE", "TIPOTRANSPORTE", cnn)
+        ' shown in a message box; the connection is closed before the error propagates.
+        Try
+            cod = max.MaximoMas1("CODTRANSPORTE", "TIPOTRANSPORTE", cnn)
+        Catch
+            ser.Cerrar(cnn)
+            Throw
+        End Try
         ' A result of 0 is taken as an empty table, so the first entry gets code 1.
         If (cod = 0) Then
             cod = 1
@@ -109,8 +114,11 @@ Public Class TipoTransporte
         da = New SqlDataAdapter
         da = New SqlDataAdapter("SELECT CODTRANSPORTE FROM TIPOTRANSPORTE WHERE CODEMPRESA = " & cod_empresa & "", cnn)
         ds = New DataSet
-        da.Fill(ds)
-        ser.Cerrar(cnn)
+        Try
+            da.Fill(ds)
+        Finally
+            ser.Cerrar(cnn)
+        End Try
 
         Return ds
     End Function
