@@ -124,7 +124,7 @@ Public Class Envase
 
     Public Function DsRecorrerCodigo(ByVal codigo As Long) As DataTable
         ' The same DataTable instance is returned on every call. Clearing it changes any table a
-        ' caller already holds. On error it comes back empty, because exceptions are swallowed.
+        ' caller already holds. On error the message is shown and it comes back empty.
         dtCodigo.Rows.Clear()
         ser.Abrir(sqlc)
         sql = ""
@@ -136,6 +136,7 @@ Public Class Envase
             da.Fill(dtCodigo)
 
         Catch ex As Exception
+            MsgBox(ex.ToString())
 
         Finally
             ser.Cerrar(sqlc)
@@ -154,6 +155,7 @@ Public Class Envase
             da = New SqlDataAdapter(cmd)
             da.Fill(dtDescripcion)
         Catch ex As Exception
+            MsgBox(ex.ToString())
 
         Finally
             ser.Cerrar(sqlc)
