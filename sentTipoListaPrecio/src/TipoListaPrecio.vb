@@ -194,7 +194,7 @@ Public Class TipoListaPrecio
 
     Public Function DsRecorrerCodigo(ByVal codigo As Long) As DataTable
         ' The same table instance is cleared and refilled on each call, so a table returned
-        ' earlier changes too; on error it comes back empty.
+        ' earlier changes too; on error the message is shown and it comes back empty.
         dtCodigo.Rows.Clear()
         Call ser.Abrir(sqlc)
         sql = ""
@@ -205,7 +205,7 @@ Public Class TipoListaPrecio
             da = New SqlDataAdapter(cmd)
             da.Fill(dtCodigo)
         Catch ex As Exception
-
+            MsgBox(ex.ToString)
         Finally
             Call ser.Cerrar(sqlc)
         End Try
@@ -231,7 +231,7 @@ Public Class TipoListaPrecio
             da = New SqlDataAdapter(cmd)
             da.Fill(dtDescripcion)
         Catch ex As Exception
-
+            MsgBox(ex.ToString)
         Finally
             Call ser.Cerrar(sqlc)
         End Try
@@ -252,7 +252,9 @@ Public Class TipoListaPrecio
             da = New SqlDataAdapter(cmd)
             da.Fill(dtListaPrecio)
         Catch ex As Exception
-
+            MsgBox(ex.ToString)
+        Finally
+            Call ser.Cerrar(sqlc)
         End Try
         Return dtListaPrecio
     End Function
