@@ -91,7 +91,7 @@ Public Class ClienteCtaBancaria
             Try
             Catch exc As Exception
             End Try
-            ' Errors are swallowed without a message; the caller only sees False.
+            MsgBox(ex.ToString())
             Eliminar = False
             Exit Function
         Finally
@@ -117,7 +117,8 @@ Public Class ClienteCtaBancaria
             cmd.Parameters.AddWithValue("@pNumCuenta", If(numcuenta, String.Empty))
             cmd.ExecuteNonQuery()
             auditoria.InsertarTabla("ClientesCtaBancaria", "Codigo = " & numclientecta, descripcion, 0, 1, 0, codusuario, codempresa, cmd)
-        Catch
+        Catch ex As Exception
+            MsgBox(ex.ToString())
             Modificar = False
             Exit Function
         Finally
@@ -142,8 +143,11 @@ Public Class ClienteCtaBancaria
         sql = "SELECT CODCLIENTECTA FROM CLIENTESCTABANCARIA WHERE CODEMPRESA = " & codigo_empresa & ""
         da = New SqlDataAdapter(sql, cnn)
         ds = New DataSet
-        da.Fill(ds)
-        cnn.Close()
+        Try
+            da.Fill(ds)
+        Finally
+            cnn.Close()
+        End Try
         ' A company with no accounts gives a table with zero rows.
         Return ds
     End Function
@@ -166,8 +170,11 @@ Public Class ClienteCtaBancaria
               " N.CODCLIENTECTA = " & codigo_de_busqueda & ""
         da = New SqlDataAdapter(sql, cnn)
         ds = New DataSet
-        da.Fill(ds)
-        cnn.Close()
+        Try
+            da.Fill(ds)
+        Finally
+            cnn.Close()
+        End Try
         Return ds
     End Function
 End Class
