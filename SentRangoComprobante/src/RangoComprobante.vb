@@ -212,9 +212,6 @@ Public Class RangoComprobante
 
         Catch ex As Exception
 
-            ' The message box is modal, so the rollback waits until the user closes it.
-            MsgBox(ex.ToString)
-
             Try
 
                 myTrans.Rollback("ModificarPc")
@@ -226,6 +223,11 @@ Public Class RangoComprobante
                     Return False
 
                 End If
+
+            Finally
+
+                ' The message box is modal, so it is shown only after the rollback has run.
+                MsgBox(ex.ToString)
 
             End Try
             Return False
@@ -262,6 +264,7 @@ Public Class RangoComprobante
         Catch ex As Exception
 
             MsgBox(ex.ToString)
+            Throw
 
         Finally
 
@@ -269,7 +272,7 @@ Public Class RangoComprobante
 
         End Try
 
-        ' On error this still returns the table holding whatever rows were loaded, possibly none,
+        ' On error the exception is passed on after the message; otherwise this returns the table,
         ' and never Nothing.
         Return dtCodigo
 
@@ -283,7 +286,7 @@ Public Class RangoComprobante
         ser.Abrir(sqlc)
         sql = ""
 
-        ' The branch join matches on CODSUCURSAL alone, and this query does not filter by company.
+        ' The branch join matches on CODSUCURSAL, the branch's key, and this query filters by company.
         sql = "SELECT RTRIM(P.IP) AS IP, " & _
               "RTRIM(P.NOMBRE) AS NOMBRE, " & _
               "RTRIM(P.DESCRIPCION) AS DESCRIPCION, " & _
@@ -291,7 +294,7 @@ Public Class RangoComprobante
               "RTRIM(S.DESSUCURSAL) AS DESSUCURSAL, " & _
               "RTRIM(S.NUMSUCURSAL) AS NUMSUCURSAL " & _
               "FROM PC P INNER JOIN SUCURSAL S ON P.CODSUCURSAL = S.CODSUCURSAL " & _
-              "WHERE P.IP = @IP AND P.CODSUCURSAL = " & codSucursal & " "
+              "WHERE P.IP = @IP AND P.CODSUCURSAL = " & codSucursal & " AND P.CODEMPRESA = " & Codigo_De_Empresa & " "
 
         Try
             cmd.Parameters.Clear()
@@ -304,6 +307,7 @@ Public Class RangoComprobante
         Catch ex As Exception
 
             MsgBox(ex.ToString)
+            Throw
 
         Finally
 
