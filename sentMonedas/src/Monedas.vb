@@ -30,6 +30,7 @@ Public Class Monedas
         cmd.Connection = sqlc
         cmd.Transaction = myTrans
 
+        Try
         'Tratamos De Establecer los Valores De Prioridad
         If prioridad = 1 Then
             ' When this currency asks for priority 1, the company's existing priority is first
@@ -47,13 +48,12 @@ Public Class Monedas
         End If
 
         ' INSERT
-        Try
             sql = ""
             ' The new internal code is the highest CODMONEDA in the whole table plus one, not per
             ' company. For example, MAX 7 gives 8, and an empty table gives 1. NUMMONEDA keeps the
             ' user's own code.
             sql = "DECLARE @CODIGO AS NUMERIC(18) " & _
-                  "SET @CODIGO = (SELECT ISNULL(MAX(CODMONEDA), 0) + 1 FROM MONEDA) " & _
+                  "SET @CODIGO = (SELECT ISNULL(MAX(CODMONEDA), 0) + 1 FROM MONEDA WITH (UPDLOCK, HOLDLOCK)) " & _
                   "INSERT INTO MONEDA(CODMONEDA, " & _
                   "                   NUMMONEDA, " & _
                   "                   DESMONEDA, " & _
@@ -219,6 +219,7 @@ Public Class Monedas
             da = New SqlDataAdapter(cmd)
             da.Fill(dtCodigo)
         Catch ex As Exception
+            MsgBox(ex.ToString)
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -244,7 +245,7 @@ Public Class Monedas
             da = New SqlDataAdapter(cmd)
             da.Fill(dtDescripcion)
         Catch ex As Exception
-
+            MsgBox(ex.ToString)
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -274,7 +275,7 @@ Public Class Monedas
             da.Fill(ds)
 
         Catch ex As Exception
-
+            MsgBox(ex.ToString)
         Finally
             ser.Cerrar(sqlc)
         End Try
