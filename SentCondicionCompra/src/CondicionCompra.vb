@@ -48,7 +48,9 @@ Public Class CondicionCompra
                 "SET @CODIGO = (SELECT ISNULL(MAX(CODCONDICION), 0) + 1 FROM CONDICIONPAGO) " & _
                 "INSERT INTO CONDICIONPAGO (CODCONDICION,NUMCONDICION,DESCONDICION, PORCENTAJE , CODUSUARIO, CODEMPRESA, FECGRA,PLAZO) " & _
                 " VALUES (@CODIGO, @NUMCONDICION, @DESCONDICION, @PORCENTAJE, " & codusuario & "," & codempresa & ", GETDATE(), @PLAZO)"
+            mytrans = cnn.BeginTransaction()
             cmd = New SqlCommand(sql, cnn)
+            cmd.Transaction = mytrans
             ' A Nothing argument is stored as an empty string, not as NULL.
             cmd.Parameters.AddWithValue("@NUMCONDICION", If(numcondicion, String.Empty))
             cmd.Parameters.AddWithValue("@DESCONDICION", If(descripcion, String.Empty))
@@ -61,10 +63,15 @@ Public Class CondicionCompra
 
             'INSERTAR AUDITORIA
             auditoria.InsertarTabla("Condicion Venta", "Codigo = " & numcondicion, descripcion, 1, 0, 0, codusuario, codempresa, cmd)
+            mytrans.Commit()
 
             Return True
 
         Catch ex As Exception
+            Try
+                mytrans.Rollback()
+            Catch
+            End Try
             MsgBox(ex.ToString)
             Return False
 
@@ -82,19 +89,23 @@ Public Class CondicionCompra
 
             sql = "DELETE FROM CONDICIONPAGO WHERE CODCONDICION = " & codigo & " "
 
+            mytrans = cnn.BeginTransaction()
             cmd = New SqlCommand(sql, cnn)
+            cmd.Transaction = mytrans
             cmd.ExecuteNonQuery()
 
             'INSERTAR AUDITORIA
             auditoria.InsertarTabla("Condicion Venta", numcodigo, descripcion, 0, 0, 1, codUsuario, codEmpresa, cmd)
+            mytrans.Commit()
 
             Return True
         Catch ex As Exception
             Try
-
+                mytrans.Rollback()
             Catch
 
             End Try
+            MsgBox(ex.ToString)
             Return False
         Finally
             cnn.Close()
@@ -109,7 +120,9 @@ Public Class CondicionCompra
             ' NUMCONDICION is not changed here. numcondicion only goes into the audit text.
             sql = "UPDATE CONDICIONPAGO SET  CODUSUARIO = " & codusuario & ", DESCONDICION=@DESCONDICION, CODEMPRESA=" & codempresa & ", PORCENTAJE = @PORCENTAJE," & " PLAZO = @PLAZO, FECGRA = GETDATE() " & _
                 " WHERE CODCONDICION= " & codcondicioncompra & ""
+            mytrans = cnn.BeginTransaction()
             cmd = New SqlCommand(sql, cnn)
+            cmd.Transaction = mytrans
             cmd.Parameters.AddWithValue("@DESCONDICION", If(descripcion, String.Empty))
             cmd.Parameters.AddWithValue("@PORCENTAJE", If(porcentaje, String.Empty))
             cmd.Parameters.AddWithValue("@PLAZO", If(plazo, String.Empty))
@@ -118,9 +131,15 @@ Public Class CondicionCompra
 
             'INSERTAR AUDITORIA
             auditoria.InsertarTabla("Condicion Venta", "Codigo = " & numcondicion, descripcion, 0, 1, 0, codusuario, codempresa, cmd)
+            mytrans.Commit()
 
             Return True
         Catch ex As Exception
+            Try
+                mytrans.Rollback()
+            Catch
+            End Try
+            MsgBox(ex.ToString)
             Return False
         Finally
             cnn.Close()
@@ -130,7 +149,7 @@ Public Class CondicionCompra
 
     Function DsRecorrerCodigo(ByVal codigo_empresa As Long) As DataTable
         ' The same DataTable instance is returned on every call, so clearing it also changes
-        ' tables handed out earlier. On error it comes back empty.
+        ' tables handed out earlier. On error the message is shown and it comes back empty.
         dtcodigo.Rows.Clear()
         ser.Abrir(sqlc)
         sql = ""
@@ -142,7 +161,7 @@ Public Class CondicionCompra
             da = New SqlDataAdapter(cmd)
             da.Fill(dtcodigo)
         Catch ex As Exception
-
+            MsgBox(ex.ToString)
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -167,7 +186,7 @@ Public Class CondicionCompra
             da = New SqlDataAdapter(cmd)
             da.Fill(dtdescripcion)
         Catch ex As Exception
-
+            MsgBox(ex.ToString)
         Finally
             ser.Cerrar(sqlc)
         End Try
