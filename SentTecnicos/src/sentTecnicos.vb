@@ -141,14 +141,15 @@ Public Class sentTecnicos
         ser.Abrir(sqlc)
         sql = ""
         sql = "SELECT CODTECNICO FROM TECNICOS WHERE CODEMPRESA = " & codigo & ""
-        ' Errors are swallowed, so a failed query returns the table empty or partly filled instead
-        ' of throwing.
+        ' A failed query shows the error and returns the table empty or partly filled instead of
+        ' throwing.
         Try
             cmd.Connection = sqlc
             cmd.CommandText = sql
             da = New SqlDataAdapter(cmd)
             da.Fill(dtCodigo)
         Catch err As Exception
+            MsgBox(err.ToString)
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -166,6 +167,7 @@ Public Class sentTecnicos
             da = New SqlDataAdapter(cmd)
             da.Fill(dtDescripcion)
         Catch err As Exception
+            MsgBox(err.ToString)
         Finally
             ser.Cerrar(sqlc)
         End Try
