@@ -133,7 +133,7 @@ Public Class SentDescuentoClienteProducto
 
     Function DsRecorrerCodigo(ByVal codigo As Long) As DataTable
         ' The returned table is this shared field, so a table from an earlier call is emptied
-        ' and refilled here. If the query fails, it comes back empty.
+        ' and refilled here. If the query fails, the error is shown and it comes back empty.
         dtCodigo.Rows.Clear()
         ser.Abrir(sqlc)
         sql = ""
@@ -144,7 +144,7 @@ Public Class SentDescuentoClienteProducto
             da = New SqlDataAdapter(cmd)
             da.Fill(dtCodigo)
         Catch ex As Exception
-
+            MsgBox(ex.ToString)
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -172,7 +172,7 @@ Public Class SentDescuentoClienteProducto
             da = New SqlDataAdapter(cmd)
             da.Fill(dtDescripcion)
         Catch ex As Exception
-
+            MsgBox(ex.ToString)
         Finally
             ser.Cerrar(sqlc)
         End Try
