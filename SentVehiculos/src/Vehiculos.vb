@@ -129,8 +129,11 @@ Public Class Vehiculos
         Me.sql = "SELECT codVehiculo FROM Vehiculos WHERE CodEmpresa = " & Codigo_De_Empresa & " ORDER BY NumVehiculo"
         da = New System.Data.SqlClient.SqlDataAdapter(sql, cnn)
         ds = New System.Data.DataSet
-        da.Fill(ds)
-        ser.Cerrar(cnn)
+        Try
+            da.Fill(ds)
+        Finally
+            ser.Cerrar(cnn)
+        End Try
         Return ds
     End Function
     Public Function DsRecorrerDescripcion(ByVal Codigo_De_Vehiculo As Long, ByVal CODEMPRESA As Long) As DataSet
@@ -146,8 +149,11 @@ Public Class Vehiculos
         " WHERE  V.CODVEHICULO = " & Codigo_De_Vehiculo & " AND v.CODCHOFER = C.CODCHOFER "
         da = New System.Data.SqlClient.SqlDataAdapter(sql, cnn)
         ds = New System.Data.DataSet
-        da.Fill(ds)
-        ser.Cerrar(cnn)
+        Try
+            da.Fill(ds)
+        Finally
+            ser.Cerrar(cnn)
+        End Try
         Return ds
     End Function
 End Class
