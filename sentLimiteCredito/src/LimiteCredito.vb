@@ -90,6 +90,8 @@ Public Class LimiteCredito
             da.Fill(dtDetalle)
         Catch ex As Exception
             MsgBox(ex.ToString())
+        Finally
+            ser.Cerrar(sqlc)
         End Try
         Return dtDetalle
     End Function
