@@ -36,7 +36,7 @@ Public Class Contabilidad
                 cnn.Close()
             End Try
         Finally
-
+            cnn.Close()
         End Try
     End Function
 
