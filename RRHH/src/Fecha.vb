@@ -75,7 +75,7 @@ Partial Public Class Fecha
             ' The separator is appended before the typed digit is inserted, so typing after two or
             ' five characters builds dd/mm/yyyy. Backspace is excluded so deleting back to two or
             ' five characters does not add it again.
-            If Not NumeroAscii = 8 And (Text.Length = 2 Or Text.Length = 5) Then
+            If Not NumeroAscii = 8 And Not NumeroAscii = 13 And (Text.Length = 2 Or Text.Length = 5) Then
                 Me.AppendText(strSeparador)
             End If
         End If
@@ -208,8 +208,12 @@ Partial Public Class Fecha
             If IsDate(Text) Then
                 Dim Cadena As String = ""
                 ' Reads fixed positions from dd/mm/yyyy text, so dd/mm/yyyy becomes "yyyymmdd
-                ' 00:00:00".
-                Cadena = Cadena + Text.Substring(6, 4) + Text.Substring(3, 2) + Text.Substring(0, 2) + " 00:00:00"
+                ' 00:00:00". Shorter date text is converted through CDate instead.
+                If Text.Length = 10 Then
+                    Cadena = Cadena + Text.Substring(6, 4) + Text.Substring(3, 2) + Text.Substring(0, 2) + " 00:00:00"
+                Else
+                    Cadena = CDate(Text).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) + " 00:00:00"
+                End If
                 Return Cadena
             Else
                 Return ""
