@@ -806,6 +806,7 @@ System.Reflection.Assembly.GetExecutingAssembly()
         Try
             TextBox2.Focus()
             DeshabilitarBotones()
+            EstadoModificacion = False
             cmdGrabar.Text = "&Grabar Mod."
             Label2.Text = "Contraseña Actual"
             Label2.BackColor = Color.Red
@@ -890,6 +891,7 @@ System.Reflection.Assembly.GetExecutingAssembly()
                 Mensaje("El registro no se ha Eliminado")
             End If
         End If
+        msj.Dispose()
         cmdNuevo.Focus()
 
     End Sub

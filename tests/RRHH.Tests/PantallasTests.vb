@@ -134,6 +134,26 @@ Public Class PantallasTests
         Assert.Equal({"Acceso Denegado"}, visto)
     End Sub
 
+    ' Every modification asks for the current password before it takes a new one.
+    <Fact>
+    Public Sub Usuarios_pide_la_contrasena_actual_en_cada_modificacion()
+        Dim f As Form = Menu("MenuUsuarios")
+        Dim clave As TextBox = CType(Campo(f, "TextBox3"), TextBox)
+        Dim evento As Action(Of String, String) = Sub(m, texto)
+                                                      clave.Text = texto
+                                                      Responder(Sub() GetType(Control).GetMethod(m, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(clave, {EventArgs.Empty}))
+                                                  End Sub
+        For Each c As String() In {({"c1", "JEFE7"}), ({"c2", "CAJERO7"})}
+            Clic(f, "cmdModificar")
+            evento("OnGotFocus", "")
+            evento("OnValidated", "x")
+            Assert.Equal("La contraseña ingresada no es correcta", visto.Last)
+            evento("OnValidated", c(0))
+            Clic(f, "cmdGrabar", "TextBox3", "n" & c(0))
+            Assert.Equal("n" & c(0), Valor("SELECT PASSUSUARIO FROM USUARIO WHERE DESUSUARIO = '" & c(1) & "' AND CODEMPRESA = 7000"))
+        Next
+    End Sub
+
     <Fact>
     Public Sub Madre_y_Empresa_graban_modifican_navegan_y_eliminan()
         Dim f As Form = Menu("MenuMadre")
