@@ -116,8 +116,8 @@ Partial Public Class Compras
             cmd.ExecuteNonQuery()
 
             sql = ""
-            ' FECHACOMPRA is sent as text in the current culture's date format, so the server's
-            ' date setting must read it in the same order.
+            ' FECHACOMPRA is sent as a date parameter, so neither culture's date order
+            ' affects it.
             sql = "UPDATE COMPRAS " & _
                   "SET CODMONEDA = " & codigo_moneda & ", " & _
                   "CODUSUARIO = " & codigo_usuario & ", " & _
@@ -125,7 +125,7 @@ Partial Public Class Compras
                   "CODPROVEEDOR = " & codigo_proveedor & ", " & _
                   "CODCOMPROBANTE = " & codigo_comprobante & ", " & _
                   "NUMCOMPRA = @NUMCOMPRA, " & _
-                  "FECHACOMPRA = '" & fecha_compra & "', " & _
+                  "FECHACOMPRA = @FECHACOMPRA, " & _
                   "COTIZACION1 = @COTIZACION1, " & _
                   "COTIZACION2 = @COTIZACION2, " & _
                   "TOTALEXENTA = @TOTALEXENTA, " & _
@@ -146,6 +146,7 @@ Partial Public Class Compras
             ' A null purchase number is stored as empty text. AddWithValue with Nothing would
             ' leave the parameter unsupplied.
             cmd.Parameters.AddWithValue("@NUMCOMPRA", If(numero_compra, ""))
+            cmd.Parameters.Add("@FECHACOMPRA", SqlDbType.DateTime).Value = fecha_compra
             cmd.Parameters.AddWithValue("@COTIZACION1", cotizacion1)
             cmd.Parameters.AddWithValue("@COTIZACION2", cotizacion2)
             cmd.Parameters.AddWithValue("@TOTALEXENTA", total_exenta)
@@ -210,13 +211,14 @@ Partial Public Class Compras
                 sql = sql & "SET @CODIGO = (SELECT ISNULL(MAX(CODTPY),0) + 1 FROM TPY ) " & _
                             "INSERT INTO TPY(CODTPY, CODCOMPRA, CODSUCURSAL,CODPRODUCTO,NUMTPY, " & _
                             "CANTIDAD,FECGRA,CODUSUARIO,CODEMPRESA,ESTADO,FECHACOMPRA) " & _
-                            "VALUES(@CODIGO," & cod_compra & ", " & codigo_sucursal & ", @CODPRODUCTO, @NUMTPY, @CANTIDAD,GETDATE()," & codigo_usuario & ", " & "" & codigo_empresa & ",0,'" & fecha_compra & "')"
+                            "VALUES(@CODIGO," & cod_compra & ", " & codigo_sucursal & ", @CODPRODUCTO, @NUMTPY, @CANTIDAD,GETDATE()," & codigo_usuario & ", " & "" & codigo_empresa & ",0,@FECHACOMPRA)"
                 cmd.CommandText = sql
                 cmd.Parameters.Clear()
                 cmd.Parameters.AddWithValue("@CODPRODUCTO", detTarjeta.Rows(i).Item("CodProducto"))
                 ' A missing NumTpy is sent as empty text, not null.
                 cmd.Parameters.AddWithValue("@NUMTPY", detTarjeta.Rows(i).Item("NumTpy") & "")
                 cmd.Parameters.AddWithValue("@CANTIDAD", cantidad)
+                cmd.Parameters.Add("@FECHACOMPRA", SqlDbType.DateTime).Value = fecha_compra
                 cmd.ExecuteNonQuery()
                 cmd.Parameters.Clear()
             Next
@@ -445,7 +447,7 @@ Partial Public Class Compras
                 ' The rollback undoes the deletes as well, so the purchase keeps its previous
                 ' details.
                 myTrans.Rollback("ModificarCompras")
-            Catch ex1 As SqlException
+            Catch ex1 As Exception
                 ' If the rollback fails while the transaction still holds a connection, the
                 ' function returns False without showing the message. Finally still closes the
                 ' connection.
