@@ -204,7 +204,7 @@ Partial Public Class Compras
                 ' Rollback by the name given in BeginTransaction undoes the whole transaction. If
                 ' the rollback itself fails, the result is still False.
                 myTrans.Rollback("Producción")
-            Catch ex2 As SqlException
+            Catch ex2 As Exception
                 MsgBox(ex2.ToString)
                 If Not myTrans.Connection Is Nothing Then
                     Return False
@@ -227,7 +227,7 @@ Partial Public Class Compras
 
         ' Each method refills one DataTable held by the instance and returns that same object. A
         ' later call clears rows a caller may still be holding. When the query fails here, the
-        ' error is swallowed and the table comes back empty.
+        ' error is shown and the table comes back empty.
         dtCodigo.Rows.Clear()
         ser.Abrir(sqlc)
         sql = ""
@@ -240,6 +240,7 @@ Partial Public Class Compras
             da = New SqlDataAdapter(cmd)
             da.Fill(dtCodigo)
         Catch ex As Exception
+            MsgBox(ex.ToString)
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -324,6 +325,7 @@ Partial Public Class Compras
             da = New SqlDataAdapter(cmd)
             da.Fill(dtDetalle)
         Catch ex As Exception
+            MsgBox(ex.ToString)
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -425,6 +427,7 @@ Partial Public Class Compras
             da = New SqlDataAdapter(cmd)
             da.Fill(dtCuotas)
         Catch ex As Exception
+            MsgBox(ex.ToString)
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -452,6 +455,7 @@ Partial Public Class Compras
             da = New SqlDataAdapter(cmd)
             da.Fill(dtProducto)
         Catch ex As Exception
+            MsgBox(ex.ToString)
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -481,7 +485,7 @@ Partial Public Class Compras
         Catch
             Return 0.0
         Finally
-            dr.Close()
+            If dr IsNot Nothing Then dr.Close()
             ser.Cerrar(sqlc)
         End Try
 
