@@ -317,7 +317,8 @@ Partial Public Class Compras
             da = New SqlDataAdapter(cmd)
             da.Fill(dtDetalle)
         Catch ex As Exception
-
+            MsgBox(ex.ToString)
+            dtDetalle.Rows.Clear()
         Finally
             ser.Cerrar(sqlc)
         End Try
