@@ -114,7 +114,9 @@ Public Class ComprasImportacion
         Dim cod_ordencompra As Long
         ' First CODDETORDEN for the linked purchase orders. The loop below hands out consecutive
         ' numbers from here: a max of 40 gives 41, 42, 43 for three rows.
-        cod_ordencompra = max.Maximo("CODDETORDEN", "COMPRASORDENCOMPRA")
+        cmd.Parameters.Clear()
+        cmd.CommandText = "SELECT ISNULL(MAX(CODDETORDEN),0) FROM COMPRASORDENCOMPRA WITH (UPDLOCK, HOLDLOCK)"
+        cod_ordencompra = CLng(cmd.ExecuteScalar())
         If cod_ordencompra = 0 Then
             cod_ordencompra = 1
         Else
@@ -655,7 +657,9 @@ Public Class ComprasImportacion
         Dim cod_ordencompra As Long
         ' Linked orders are renumbered from MAX+1 on each edit, so their CODDETORDEN values change
         ' every time the purchase is saved.
-        cod_ordencompra = max.Maximo("CODDETORDEN", "COMPRASORDENCOMPRA")
+        cmd.Parameters.Clear()
+        cmd.CommandText = "SELECT ISNULL(MAX(CODDETORDEN),0) FROM COMPRASORDENCOMPRA WITH (UPDLOCK, HOLDLOCK)"
+        cod_ordencompra = CLng(cmd.ExecuteScalar())
         If cod_ordencompra = 0 Then
             cod_ordencompra = 1
         Else
@@ -708,6 +712,7 @@ Public Class ComprasImportacion
             ' bound again.
             cmd.Parameters.Clear()
             cmd.Parameters.AddWithValue("@NUMCOMPRA", If(numero_compra, ""))
+            cmd.Parameters.AddWithValue("@FECHACOMPRA", fecha_compra)
             cmd.Parameters.AddWithValue("@COTIZACION1", cotizacion1)
             cmd.Parameters.AddWithValue("@COTIZACION2", cotizacion2)
             cmd.Parameters.AddWithValue("@TOTALEXENTA", total_exenta)
@@ -723,7 +728,7 @@ Public Class ComprasImportacion
                     "CODPROVEEDOR = " & codigo_proveedor & ", " & _
                     "CODCOMPROBANTE = " & codigo_comprobante & ", " & _
                     "NUMCOMPRA = @NUMCOMPRA, " & _
-                    "FECHACOMPRA = '" & fecha_compra & "', " & _
+                    "FECHACOMPRA = @FECHACOMPRA, " & _
                     "COTIZACION1 = @COTIZACION1, " & _
                     "COTIZACION2 = @COTIZACION2, " & _
                     "TOTALEXENTA = @TOTALEXENTA, " & _
@@ -1016,7 +1021,7 @@ Public Class ComprasImportacion
 
     ''' <summary>
     ''' Returns the open purchases (ESTADO NULL) of one company. The same DataTable field is cleared
-    ''' and refilled on each call, so a table returned earlier changes too. Errors are swallowed and
+    ''' and refilled on each call, so a table returned earlier changes too. Errors are shown and
     ''' leave it empty.
     ''' </summary>
     Public Function DsRecorrerCodigo(ByVal codigo_empresa As Long) As DataTable
@@ -1030,6 +1035,7 @@ Public Class ComprasImportacion
             da = New SqlDataAdapter(cmd)
             da.Fill(dtCodigo)
         Catch ex As Exception
+            MsgBox(ex.ToString)
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -1067,7 +1073,7 @@ Public Class ComprasImportacion
             da = New SqlDataAdapter(cmd)
             da.Fill(dtDescripcion)
         Catch ex As Exception
-
+            MsgBox(ex.ToString)
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -1208,7 +1214,7 @@ Public Class ComprasImportacion
     ''' <summary>
     ''' Loads one product with its descriptions looked up per company. Each subquery yields '' or 0
     ''' when nothing matches, but more than one match makes SQL Server fail the whole query. The
-    ''' shared dt field is refilled on each call, and errors leave it empty.
+    ''' shared dt field is refilled on each call, and errors are shown and leave it empty.
     ''' </summary>
     Public Function Productos_Datos(ByVal codigo_de_producto As Long, ByVal codigo_empresa As Long) As DataTable
         dt.Rows.Clear()
@@ -1277,7 +1283,7 @@ Public Class ComprasImportacion
             da = New SqlDataAdapter(cmd)
             da.Fill(dt)
         Catch ex As Exception
-
+            MsgBox(ex.ToString)
         Finally
             ser.Cerrar(sqlc)
         End Try
