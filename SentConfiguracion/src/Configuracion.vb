@@ -32,13 +32,12 @@ Public Class Configuracion
 
         '>Para almacenar la fecha
         cnn = ser.Abrir()
-        codConfiguracion = max.MaximoMas1("CODCONFIGURACION", "CONFIGURACION", cnn)
-        If codConfiguracion = 0 Then codConfiguracion = 1
-
-        b = Date.Parse(Now, formato)
-        strFecha = CStr(b)
-
         Try
+            codConfiguracion = max.MaximoMas1("CODCONFIGURACION", "CONFIGURACION", cnn)
+            If codConfiguracion = 0 Then codConfiguracion = 1
+
+            b = Now
+            strFecha = b.ToString("yyyyMMdd HH:mm:ss", Globalization.CultureInfo.InvariantCulture)
 
             '>Para Columna CANDECIMALESIMPORTE de la tabla.
             If Val(canDecimalesImporte) = 0 Then
@@ -423,34 +422,38 @@ Public Class Configuracion
 
         '>Para almacenar la fecha
         cnn = ser.Abrir()
-        b = Date.Parse(Now, formato)
-        strFecha = CStr(b)
+        b = Now
+        strFecha = b.ToString("yyyyMMdd HH:mm:ss", Globalization.CultureInfo.InvariantCulture)
 
         Try
 
             '>Para Columna CANDECIMALESIMPORTE de la tabla.
-            If CDbl(canDecimalesImporte) = 0 Then
+            If ValorCultura(canDecimalesImporte) = 0 Then
                 canDecimalesImporte = "NULL"
             Else
+                canDecimalesImporte = ValorCultura(canDecimalesImporte).ToString(Globalization.CultureInfo.InvariantCulture)
             End If
 
             '>Para Columna CANDECIMALESCANTIDAD de la tabla.
-            If CDbl(canDecimalesCantidad) = 0 Then
+            If ValorCultura(canDecimalesCantidad) = 0 Then
                 canDecimalesCantidad = "NULL"
             Else
+                canDecimalesCantidad = ValorCultura(canDecimalesCantidad).ToString(Globalization.CultureInfo.InvariantCulture)
             End If
 
             '>Para Columna MONEDA1 de la tabla.
-            If CDbl(Moneda1) = 0 Then
+            If ValorCultura(Moneda1) = 0 Then
                 Moneda1 = "NULL"
             Else
+                Moneda1 = ValorCultura(Moneda1).ToString(Globalization.CultureInfo.InvariantCulture)
             End If
 
 
             '>Para Columna MONEDA2 de la tabla.
-            If CDbl(Moneda2) = 0 Then
+            If ValorCultura(Moneda2) = 0 Then
                 Moneda2 = "NULL"
             Else
+                Moneda2 = ValorCultura(Moneda2).ToString(Globalization.CultureInfo.InvariantCulture)
             End If
 
             '>Para Producto1
@@ -490,37 +493,42 @@ Public Class Configuracion
             End If
 
             '>Para Columna CALCIVA de la tabla.
-            If CDbl(CalcIva) = 0 Then
+            If ValorCultura(CalcIva) = 0 Then
                 CalcIva = "NULL"
             Else
+                CalcIva = ValorCultura(CalcIva).ToString(Globalization.CultureInfo.InvariantCulture)
             End If
 
 
             '>Para Columna CALCDESC de la tabla.
-            If CDbl(CalcDesc) = 0 Then
+            If ValorCultura(CalcDesc) = 0 Then
                 CalcDesc = "NULL"
             Else
+                CalcDesc = ValorCultura(CalcDesc).ToString(Globalization.CultureInfo.InvariantCulture)
             End If
 
 
             '>Para Columna PORCENDESC de la tabla.
-            If CDbl(PorcenDesc) = 0 Then
+            If ValorCultura(PorcenDesc) = 0 Then
                 PorcenDesc = "NULL"
             Else
+                PorcenDesc = ValorCultura(PorcenDesc).ToString(Globalization.CultureInfo.InvariantCulture)
             End If
 
 
             '>Para Columna COSTOPP de la tabla.
-            If CDbl(ConCostopp) = 0 Then
+            If ValorCultura(ConCostopp) = 0 Then
                 ConCostopp = "NULL"
             Else
+                ConCostopp = ValorCultura(ConCostopp).ToString(Globalization.CultureInfo.InvariantCulture)
             End If
 
 
             '>Para Columna COSTOUC de la tabla.
-            If CDbl(Costuc) = 0 Then
+            If ValorCultura(Costuc) = 0 Then
                 Costuc = "NULL"
             Else
+                Costuc = ValorCultura(Costuc).ToString(Globalization.CultureInfo.InvariantCulture)
             End If
 
 
@@ -597,39 +605,45 @@ Public Class Configuracion
             End If
 
             '>Para Columna TAMANO1 de la tabla.
-            If CDbl(Tamano1) = 0 Then
+            If ValorCultura(Tamano1) = 0 Then
                 Tamano1 = "NULL"
             Else
+                Tamano1 = ValorCultura(Tamano1).ToString(Globalization.CultureInfo.InvariantCulture)
             End If
 
             '>Para Columna TAMANO2 de la tabla.
-            If CDbl(Tamano2) = 0 Then
+            If ValorCultura(Tamano2) = 0 Then
                 Tamano2 = "NULL"
             Else
+                Tamano2 = ValorCultura(Tamano2).ToString(Globalization.CultureInfo.InvariantCulture)
             End If
 
             '>Para Columna TAMANO3 de la tabla.
-            If CDbl(Tamano3) = 0 Then
+            If ValorCultura(Tamano3) = 0 Then
                 Tamano3 = "NULL"
             Else
+                Tamano3 = ValorCultura(Tamano3).ToString(Globalization.CultureInfo.InvariantCulture)
             End If
 
             '>Para Columna TAMANO4 de la tabla.
-            If CDbl(Tamano4) = 0 Then
+            If ValorCultura(Tamano4) = 0 Then
                 Tamano4 = "NULL"
             Else
+                Tamano4 = ValorCultura(Tamano4).ToString(Globalization.CultureInfo.InvariantCulture)
             End If
 
             '>Para Columna TAMANO5 de la tabla.
-            If CDbl(Tamano5) = 0 Then
+            If ValorCultura(Tamano5) = 0 Then
                 Tamano5 = "NULL"
             Else
+                Tamano5 = ValorCultura(Tamano5).ToString(Globalization.CultureInfo.InvariantCulture)
             End If
 
             '>Para Columna TAMANO6 de la tabla.
-            If CDbl(Tamano6) = 0 Then
+            If ValorCultura(Tamano6) = 0 Then
                 Tamano6 = "NULL"
             Else
+                Tamano6 = ValorCultura(Tamano6).ToString(Globalization.CultureInfo.InvariantCulture)
             End If
 
             '>Para FormatoFecha
@@ -641,102 +655,118 @@ Public Class Configuracion
 
 
             '>Para Columna CONCOMPRAS de la tabla
-            If CDbl(ConCompras) = 0 Then
+            If ValorCultura(ConCompras) = 0 Then
                 ConCompras = "NULL"
             Else
+                ConCompras = ValorCultura(ConCompras).ToString(Globalization.CultureInfo.InvariantCulture)
             End If
 
             '>Para Columna CONVENTAS de la tabla
-            If CDbl(ConVentas) = 0 Then
+            If ValorCultura(ConVentas) = 0 Then
                 ConVentas = "NULL"
             Else
+                ConVentas = ValorCultura(ConVentas).ToString(Globalization.CultureInfo.InvariantCulture)
             End If
 
             '>Para Columna CONCAJA de la tabla.
-            If CDbl(ConCaja) = 0 Then
+            If ValorCultura(ConCaja) = 0 Then
                 ConCaja = "NULL"
             Else
+                ConCaja = ValorCultura(ConCaja).ToString(Globalization.CultureInfo.InvariantCulture)
             End If
 
             '>Para Columna CONCOBROS de la tabla.
-            If CDbl(ConCobros) = 0 Then
+            If ValorCultura(ConCobros) = 0 Then
                 ConCobros = "NULL"
             Else
+                ConCobros = ValorCultura(ConCobros).ToString(Globalization.CultureInfo.InvariantCulture)
             End If
 
             '>Para Columna CONPAGOS de la tabla.
-            If CDbl(ConPagos) = 0 Then
+            If ValorCultura(ConPagos) = 0 Then
                 ConPagos = "NULL"
             Else
+                ConPagos = ValorCultura(ConPagos).ToString(Globalization.CultureInfo.InvariantCulture)
             End If
 
             '>Para Columna CONBANCOS de la tabla.
-            If CDbl(ConBancos) = 0 Then
+            If ValorCultura(ConBancos) = 0 Then
                 ConBancos = "NULL"
             Else
+                ConBancos = ValorCultura(ConBancos).ToString(Globalization.CultureInfo.InvariantCulture)
             End If
 
             '>Para Columna CONDEVO de la tabla.
-            If CDbl(ConDevo) = 0 Then
+            If ValorCultura(ConDevo) = 0 Then
                 ConDevo = "NULL"
             Else
+                ConDevo = ValorCultura(ConDevo).ToString(Globalization.CultureInfo.InvariantCulture)
             End If
 
             '>Para Columna CONTRANSFER de la tabla.
-            If CDbl(ConTransfer) = 0 Then
+            If ValorCultura(ConTransfer) = 0 Then
                 ConTransfer = "NULL"
             Else
+                ConTransfer = ValorCultura(ConTransfer).ToString(Globalization.CultureInfo.InvariantCulture)
             End If
 
             '>Para Columna CONAJUSTE de la tabla.
-            If CDbl(ConAjuste) = 0 Then
+            If ValorCultura(ConAjuste) = 0 Then
                 ConAjuste = "NULL"
             Else
+                ConAjuste = ValorCultura(ConAjuste).ToString(Globalization.CultureInfo.InvariantCulture)
             End If
 
             '>Para Columna CONTARJE de la tabla.
-            If CDbl(ConTarje) = 0 Then
+            If ValorCultura(ConTarje) = 0 Then
                 ConTarje = "NULL"
             Else
+                ConTarje = ValorCultura(ConTarje).ToString(Globalization.CultureInfo.InvariantCulture)
             End If
 
             '>Para Columna CONNDEBITO de la tabla.
-            If CDbl(ConDebito) = 0 Then
+            If ValorCultura(ConDebito) = 0 Then
                 ConDebito = "NULL"
             Else
+                ConDebito = ValorCultura(ConDebito).ToString(Globalization.CultureInfo.InvariantCulture)
             End If
 
 
             '>Para Columna CONNCREDITO de la tabla.
-            If CDbl(ConCredito) = 0 Then
+            If ValorCultura(ConCredito) = 0 Then
                 ConCredito = "NULL"
             Else
+                ConCredito = ValorCultura(ConCredito).ToString(Globalization.CultureInfo.InvariantCulture)
             End If
 
             '>Para Columna CONRETENPRO de la tabla.
-            If CDbl(ConRetenPro) = 0 Then
+            If ValorCultura(ConRetenPro) = 0 Then
                 ConRetenPro = "NULL"
             Else
+                ConRetenPro = ValorCultura(ConRetenPro).ToString(Globalization.CultureInfo.InvariantCulture)
             End If
 
 
             '>Para Columna CONRETENCLI de la tabla.
-            If CDbl(ConRetenCli) = 0 Then
+            If ValorCultura(ConRetenCli) = 0 Then
                 ConRetenCli = "NULL"
             Else
+                ConRetenCli = ValorCultura(ConRetenCli).ToString(Globalization.CultureInfo.InvariantCulture)
             End If
 
 
             '>Para Columna CUEDIFCAMPAGO de la tabla.
-            If CDbl(CueDifCamPago) = 0 Then
+            If ValorCultura(CueDifCamPago) = 0 Then
                 CueDifCamPago = "NULL"
             Else
+                CueDifCamPago = ValorCultura(CueDifCamPago).ToString(Globalization.CultureInfo.InvariantCulture)
             End If
 
             '>Para Columna CUEDIFCAMCOBRO de la tabla.
-            If CDbl(CueDifCamCobro) = 0 Then
+            If ValorCultura(CueDifCamCobro) = 0 Then
                 CueDifCamCobro = "NULL"
             Else
+                CueDifCamCobro = ValorCultura(CueDifCamCobro).ToString(Globalization.CultureInfo.InvariantCulture)
             End If
 
             sql = ""
@@ -812,8 +842,11 @@ Public Class Configuracion
 
         da = New SqlClient.SqlDataAdapter("SELECT CODCONFIGURACION FROM CONFIGURACION WHERE CODEMPRESA = " & codigo_empresa & "", cnn)
         ds = New DataSet
-        da.Fill(ds)
-        cnn.Close()
+        Try
+            da.Fill(ds)
+        Finally
+            cnn.Close()
+        End Try
 
         Return ds
 
@@ -855,6 +888,8 @@ Public Class Configuracion
             Return ds
         Catch ex As Exception
             MsgBox(ex.ToString)
+        Finally
+            cnn.Close()
         End Try
     End Function
 
@@ -882,9 +917,11 @@ Public Class Configuracion
           " FROM CONFIGURACION C WHERE C.CODEMPRESA = " & Codigo_Empresa & ""
         Try
             cmd = New SqlClient.SqlCommand(sql, cnn)
-            dr = cmd.ExecuteReader
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
             Return dr
         Catch ex As Exception
+            cnn.Close()
+            MsgBox(ex.ToString)
 
         Finally
 
@@ -1024,9 +1061,11 @@ Public Class Configuracion
             " ISNULL(V.MAYORISTA,0) AS MAYORISTA, ISNULL(V.MINORISTA,0) AS MINORISTA, ISNULL(V.CLIENTE, 0) AS CLIENTES, ISNULL(V.RANGOCOMPROBANTE,0) AS RANGOCOMPROBANTE, ISNULL(V.RANGOTICKET,0) AS RANGOTICKET, ISNULL(V.PRODUCTODESCUENTO,0) AS PRODUCTODESCUENTO FROM VENTASCONFIG V WHERE V.CODEMPRESA = " & Codigo_Empresa & ""
         Try
             cmd = New SqlClient.SqlCommand(sql, cnn)
-            dr = cmd.ExecuteReader
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
             Return dr
         Catch ex As Exception
+            cnn.Close()
+            MsgBox(ex.ToString)
 
         Finally
 
@@ -1040,9 +1079,11 @@ Public Class Configuracion
         sql = "SELECT PC.CODPOLLITO, PC.CODPOLLO FROM PRODUCCIONCONFIG PC WHERE PC.CODEMPRESA = " & Codigo_Empresa & ""
         Try
             cmd = New SqlClient.SqlCommand(sql, cnn)
-            dr = cmd.ExecuteReader
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
             Return dr
         Catch ex As Exception
+            cnn.Close()
+            MsgBox(ex.ToString)
 
         Finally
 
@@ -1053,6 +1094,15 @@ Public Class Configuracion
     Private Function LiteralNumerico(ByVal valor As String) As String
         If valor = "NULL" Then Return valor
         Return Decimal.Parse(valor.Trim(), Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture).ToString(Globalization.CultureInfo.InvariantCulture)
+    End Function
+
+    ' Text with a dot for decimals, as the server gives it back ("5.00000"), is read as such;
+    ' other text ("1.234,5") is read in the local culture.
+    Private Function ValorCultura(ByVal valor As String) As Decimal
+        If valor Is Nothing OrElse valor.Trim() = "" Then Return 0
+        Dim numero As Decimal
+        If Decimal.TryParse(valor.Trim(), Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, numero) Then Return numero
+        Return CDec(valor)
     End Function
 
 #End Region

@@ -35,6 +35,18 @@ Public Class ConfiguracionTests
     End Sub
 
     <Fact>
+    Public Sub Modificar_deja_nulo_un_campo_vacio_y_guarda_el_porcentaje_como_lo_da_la_base()
+        Leer("INSERT INTO CONFIGURACION(CODCONFIGURACION, CODEMPRESA) VALUES(103601, 1036)")
+        ' PORCENDESC as the screen passes it back, read from DsRecorrerDescripcion; TAMANO6 left empty.
+        Dim datos() As String = {"2", "2", "1", "0", "", "", "", "", "", "1", "0", "2.50000", "1", "0",
+                                 "", "", "", "", "", "", "", "", "", "", "10", "8", "8", "8", "8", "", "dd/MM/yyyy",
+                                 "0", "0", "0", "0", "0", "0", "0", "0", "0", "0", "0", "0", "0", "0", "0", "0"}
+        Assert.True(CBool(CallByName(New SentConfiguracion.Configuracion, "Modificar", CallType.Method, New Object() {103601L, 1, 1036L}.Concat(datos).ToArray())))
+        Assert.Equal(2.5D, CDec(Valor("SELECT PORCENDESC FROM CONFIGURACION WHERE CODCONFIGURACION = 103601")))
+        Assert.True(IsDBNull(Valor("SELECT TAMANO6 FROM CONFIGURACION WHERE CODCONFIGURACION = 103601")))
+    End Sub
+
+    <Fact>
     Public Sub La_licencia_se_rechaza_siempre()
         Dim conf As New SentConfiguracion.Configuracion
         Assert.False(conf.InsertarLicencia("CLAVE", "00:11:22:33:44:55", "SERIE", 1, "20260101", "20991231"))
