@@ -265,6 +265,7 @@ Public Class FormulaDerivado
             da.Fill(dtDescripcion)
 
         Catch ex As Exception
+            MsgBox(ex.ToString)
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -275,10 +276,9 @@ Public Class FormulaDerivado
 
     Public Function DsRecorrerDetalle(ByVal codigo As Int64) As DataTable
 
-        ' This fills the same table instance that DsRecorrerDescripcion returns, so each call
-        ' empties the other's earlier result. Clearing rows keeps the columns, so the table
-        ' gathers the columns of both queries, and those not selected stay DBNull.
-        dtDescripcion.Rows.Clear()
+        ' Each call fills a new table of its own, so the table that DsRecorrerDescripcion
+        ' returns keeps its rows and columns.
+        Dim dtDetalle As New DataTable("DETALLE")
         ser.Abrir(sqlc)
         sql = ""
 
@@ -294,14 +294,15 @@ Public Class FormulaDerivado
             cmd.Connection = sqlc
             cmd.CommandText = sql
             da = New SqlClient.SqlDataAdapter(cmd)
-            da.Fill(dtDescripcion)
+            da.Fill(dtDetalle)
 
         Catch ex As Exception
+            MsgBox(ex.ToString)
         Finally
             ser.Cerrar(sqlc)
         End Try
 
-        Return dtDescripcion
+        Return dtDetalle
 
     End Function
 
@@ -319,6 +320,7 @@ Public Class FormulaDerivado
             da.Fill(dtProducto)
 
         Catch ex As Exception
+            MsgBox(ex.ToString)
         Finally
             ser.Cerrar(sqlc)
         End Try
