@@ -37,7 +37,7 @@ Public Class FormulaFabrica
             sql = ""
             'INSERCIÓN EN PRODUCCIONFORMULAFABRICA
             sql = "DECLARE @CODIGO AS NUMERIC(18) " & _
-                  "SET @CODIGO = (SELECT ISNULL(MAX(CODFORMULA), 0) + 1 FROM PRODUCCIONFORMULAFABRICA) " & _
+                  "SET @CODIGO = (SELECT ISNULL(MAX(CODFORMULA), 0) + 1 FROM PRODUCCIONFORMULAFABRICA WITH (UPDLOCK, HOLDLOCK)) " & _
                   "INSERT INTO PRODUCCIONFORMULAFABRICA(CODFORMULA, CODUSUARIO, CODEMPRESA, DESFORMULA, FECHAFORMULA, RENDIMIENTO, ESTADO, FECGRA, CODMONEDA, COTIZACION1, COTIZACION2) " & _
                   "VALUES(@CODIGO, " & codUsuario & ", " & codEmpresa & ", @DESFORMULA, @FECHAFORMULA, @RENDIMIENTO, " & estado & ", GETDATE(), " & codMoneda & ", @COTIZACION1, @COTIZACION2)" & "SELECT @CODIGO AS CODFORMULA"
             cmd.CommandText = sql
@@ -452,6 +452,7 @@ Public Class FormulaFabrica
             da = New SqlDataAdapter(cmd)
             da.Fill(dtDescripcion)
         Catch ex As Exception
+            MsgBox(ex.ToString)
         Finally
             ser.Cerrar(sqlc)
         End Try
