@@ -27,6 +27,7 @@ Public Class FormulaReceta
     Private da As SqlClient.SqlDataAdapter
     Private i As Integer
     Private cantidad As String
+    Private errorDetalle As Boolean
 
     Public Sub New()
         cmd = New SqlClient.SqlCommand
@@ -44,7 +45,7 @@ Public Class FormulaReceta
             ' The new code is the highest CODRECETA plus one, or 1 when the table is empty, worked
             ' out and inserted in the same batch, which then selects it back.
             Me.sql = "DECLARE @CODIGO AS NUMERIC(18) " + _
-                   "SET @CODIGO = (SELECT ISNULL(MAX(CODRECETA), 0) + 1 FROM PRODUCCIONRECETA) " + _
+                   "SET @CODIGO = (SELECT ISNULL(MAX(CODRECETA), 0) + 1 FROM PRODUCCIONRECETA WITH (UPDLOCK, HOLDLOCK)) " + _
                    "INSERT INTO PRODUCCIONRECETA(CODRECETA, NUMRECETA, CODUSUARIO, CODEMPRESA, CODPRODUCTO, FECHARECETA, RENDIMIENTO, ESTADO, FECGRA, CODMONEDA, COTIZACION1, COTIZACION2) " + _
                    "VALUES(@CODIGO, @NUMRECETA, " + CStr(codUsuario) + ", " + CStr(codEmpresa) + ", " + CStr(codProducto) + ", @FECHARECETA, @RENDIMIENTO, " + CStr(estado) + ", " + "GETDATE(), " + CStr(codMoneda) + ", @COTIZACION1, @COTIZACION2)" + _
                    "SELECT @CODIGO AS CODRECETA"
@@ -285,6 +286,7 @@ Public Class FormulaReceta
         ' clears the table the other returned. ControlRecetaDet reads the result through this
         ' field.
         Me.dtDescripcion.Rows.Clear()
+        Me.errorDetalle = False
         Me.ser.Abrir(Me.sqlc)
         Me.sql = ""
         Me.sql = "SELECT PFD.CODLINEA, " + _
@@ -300,7 +302,7 @@ Public Class FormulaReceta
             Me.da = New SqlClient.SqlDataAdapter(cmd)
             Me.da.Fill(Me.dtDescripcion)
         Catch ex As Exception
-
+            Me.errorDetalle = True
         Finally
             Me.ser.Cerrar(Me.sqlc)
         End Try
@@ -451,6 +453,7 @@ Public Class FormulaReceta
             CodigoRecetaPrincipal = funcion.Descripcion_Tabla("CODRECETA", "PRODUCCIONRECETA", "NUMRECETA", NumeroReceta, CodEmpresa)
             If CodigoRecetaPrincipal <> "0" Then
                 Me.DsRecorrerDetalle(CodigoRecetaPrincipal)
+                If Me.errorDetalle Then Return False
                 ' A match needs the same line count and the same product at each position. Two
                 ' empty detail lists never match, because the loop body does not run and the
                 ' result stays 0.
@@ -473,6 +476,7 @@ Public Class FormulaReceta
                     CodigoRecetaSecundaria = funcion.Descripcion_Tabla("CODRECETA", "PRODUCCIONRECETA", "NUMRECETA", NumeroReceta + "/" + CStr(i), CodEmpresa)
                     If CodigoRecetaSecundaria <> "0" Then
                         Me.DsRecorrerDetalle(CodigoRecetaSecundaria)
+                        If Me.errorDetalle Then Return False
                         If dtdetalle.Rows.Count = Me.dtDescripcion.Rows.Count Then
                             For j As Integer = 0 To dtdetalle.Rows.Count - 1
                                 If dtdetalle.Rows(j).Item("CodProducto") <> Me.dtDescripcion.Rows(j).Item("CODPRODUCTO") Then
