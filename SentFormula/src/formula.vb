@@ -31,18 +31,18 @@ Public Class formula
         cnn = ser.Abrir
         Dim iCmd As SqlCommand = cnn.CreateCommand
         Dim cuenta As Integer = 0
-
-
-        ' Rollback below passes this same transaction name.
-        myTrans = cnn.BeginTransaction(IsolationLevel.ReadCommitted, "InsertarFórmula")
-
-        iCmd.Connection = cnn
-        iCmd.Transaction = myTrans
-
-        ' The new code is the current maximum plus one, so a maximum of 41 gives 42.
-        Dim CODFORMULA As Long = sentFuncion.Maximo("codformula", "produccionformula") + 1
+        myTrans = Nothing
 
         Try
+            ' Rollback below passes this same transaction name.
+            myTrans = cnn.BeginTransaction(IsolationLevel.ReadCommitted, "InsertarFórmula")
+
+            iCmd.Connection = cnn
+            iCmd.Transaction = myTrans
+
+            ' The new code is the current maximum plus one, so a maximum of 41 gives 42.
+            iCmd.CommandText = "SELECT ISNULL(MAX(CODFORMULA), 0) FROM PRODUCCIONFORMULA WITH (UPDLOCK, HOLDLOCK)"
+            Dim CODFORMULA As Long = CLng(iCmd.ExecuteScalar()) + 1
 
             sql = ""
             sql = "INSERT INTO PRODUCCIONFORMULA(CodFormula, CodUsuario, Codempresa, CodProductoTerminado,Fecha, FecGra) VALUES (" & CODFORMULA & ", " & CODUSUARIO & ", '" & CODEMPRESA & "', @CodProducto, @Fecha, GETDATE())"
@@ -89,7 +89,7 @@ Public Class formula
         Catch ex As Exception
             ' Every failure ends as False. The exception itself is not passed to the caller.
             Try
-                myTrans.Rollback("InsertarFórmula")
+                If Not myTrans Is Nothing Then myTrans.Rollback("InsertarFórmula")
             Catch ex2 As SqlException
                 If Not myTrans.Connection Is Nothing Then
                     Return False
@@ -111,12 +111,13 @@ Public Class formula
         cnn = New SqlConnection
         cnn = ser.Abrir
         Dim iCmd As SqlCommand = cnn.CreateCommand
+        myTrans = Nothing
 
-        myTrans = cnn.BeginTransaction(IsolationLevel.ReadCommitted, "EliminarFamilia")
-
-        iCmd.Connection = cnn
-        iCmd.Transaction = myTrans
         Try
+            myTrans = cnn.BeginTransaction(IsolationLevel.ReadCommitted, "EliminarFamilia")
+
+            iCmd.Connection = cnn
+            iCmd.Transaction = myTrans
 
             sql = ""
             ' Lines are deleted before the header so that no line is left without its header, even
@@ -135,7 +136,7 @@ Public Class formula
 
         Catch ex As Exception
             Try
-                myTrans.Rollback("EliminarFamilia")
+                If Not myTrans Is Nothing Then myTrans.Rollback("EliminarFamilia")
             Catch ex2 As SqlException
                 If Not myTrans.Connection Is Nothing Then
                     Return False
@@ -158,11 +159,13 @@ Public Class formula
         Dim cuenta As Integer = 0
 
         Dim iCmd As SqlCommand = cnn.CreateCommand
-        myTrans = cnn.BeginTransaction(IsolationLevel.ReadCommitted, "ModificarFamilia")
+        myTrans = Nothing
 
-        iCmd.Connection = cnn
-        iCmd.Transaction = myTrans
         Try
+            myTrans = cnn.BeginTransaction(IsolationLevel.ReadCommitted, "ModificarFamilia")
+
+            iCmd.Connection = cnn
+            iCmd.Transaction = myTrans
 
             sql = ""
             sql = "UPDATE PRODUCCIONFORMULA SET CODPRODUCTOTERMINADO = '" & Codigo_producto & "', FECHA = @Fecha, FECGRA = GETDATE ()  WHERE CODFORMULA = " & Codigo_Formula & " AND CODEMPRESA = " & CODEMPRESA & ""
@@ -206,7 +209,7 @@ Public Class formula
 
         Catch ex As Exception
             Try
-                myTrans.Rollback("ModificarFamilia")
+                If Not myTrans Is Nothing Then myTrans.Rollback("ModificarFamilia")
             Catch ex2 As SqlException
                 If Not myTrans.Connection Is Nothing Then
                     Return False
@@ -228,10 +231,13 @@ Public Class formula
 
         sql = ""
         sql = "SELECT CODFORMULA FROM PRODUCCIONFORMULA WHERE CODEMPRESA = " & Codigo_de_la_Empresa & " ORDER BY CODFORMULA"
-        da = New SqlDataAdapter(sql, cnn)
-        ds = New DataSet
-        da.Fill(ds)
-        cnn.Close()
+        Try
+            da = New SqlDataAdapter(sql, cnn)
+            ds = New DataSet
+            da.Fill(ds)
+        Finally
+            cnn.Close()
+        End Try
         Return ds
     End Function
 
@@ -253,10 +259,13 @@ Public Class formula
                      " and PF.codempresa =  " & Codigo_Empresa & " " & _
                      "AND P.CODPRODUCTO = PF.CODPRODUCTOTERMINADO  "
 
-        da = New SqlDataAdapter(sql, cnn)
-        ds = New DataSet
-        da.Fill(ds)
-        cnn.Close()
+        Try
+            da = New SqlDataAdapter(sql, cnn)
+            ds = New DataSet
+            da.Fill(ds)
+        Finally
+            cnn.Close()
+        End Try
         Return ds
     End Function
 
@@ -273,7 +282,7 @@ Public Class formula
 
         Try
             cmd = New SqlCommand(sql, cnn)
-            dr = cmd.ExecuteReader
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
 
             Return dr
         Finally
@@ -298,7 +307,7 @@ Public Class formula
 
         Try
             cmd = New SqlCommand(sql, cnn)
-            dr = cmd.ExecuteReader
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
 
             Return dr
         Finally
@@ -326,10 +335,13 @@ Public Class formula
                 "AND UM.CODMEDIDA = PFD.CODMEDIDA " & _
                 "and p.codproducto = pfd.codproducto "
 
-        da = New SqlDataAdapter(sql, cnn)
-        ds = New DataSet
-        da.Fill(ds)
-        cnn.Close()
+        Try
+            da = New SqlDataAdapter(sql, cnn)
+            ds = New DataSet
+            da.Fill(ds)
+        Finally
+            cnn.Close()
+        End Try
         Return ds
 
     End Function
@@ -350,10 +362,13 @@ Public Class formula
                 " where P.codproducto = " & Codigo_Producto & _
                 "   and P.codempresa = " & Codigo_Empresa & " AND UM.CODMEDIDA = P.CODMEDIDA "
 
-        da = New SqlDataAdapter(sql, cnn)
-        ds = New DataSet
-        da.Fill(ds)
-        cnn.Close()
+        Try
+            da = New SqlDataAdapter(sql, cnn)
+            ds = New DataSet
+            da.Fill(ds)
+        Finally
+            cnn.Close()
+        End Try
         Return ds
     End Function
 End Class
