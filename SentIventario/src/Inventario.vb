@@ -66,7 +66,7 @@ Public Class Inventario
             sql = "DECLARE @EXISTE NUMERIC(18), @CONDICION INTEGER, @NUMEROCOMPROBANTE NUMERIC(18), @NUMORDEN INTEGER, @CODIGO AS NUMERIC(18) " & _
             "SET @CODIGO = (SELECT ISNULL(MAX(CODINVENTARIO), 0) + 1 FROM INVENTARIO) " & _
             "SET  @CONDICION = 10 " & _
-            "SET @NUMORDEN = (SELECT ISNULL(D.ULTIMO+1,1) AS ULTIMO FROM DETPC D WHERE D.CODEMPRESA = " & codigoEmpresa & " AND D.CODSUCURSAL = " & codSucursalPertenece & " AND D.IP = @IP AND D.CODCOMPROBANTE = " & codigoComprobante & ") " & _
+            "SET @NUMORDEN = ISNULL((SELECT ISNULL(D.ULTIMO+1,1) AS ULTIMO FROM DETPC D WHERE D.CODEMPRESA = " & codigoEmpresa & " AND D.CODSUCURSAL = " & codSucursalPertenece & " AND D.IP = @IP AND D.CODCOMPROBANTE = " & codigoComprobante & "), 1) " & _
             "WHILE @CONDICION = 10 " & _
             "	BEGIN " & _
             "		SELECT @EXISTE=ISNULL(MAX(CODINVENTARIO),0) FROM INVENTARIO " & _
@@ -620,6 +620,7 @@ Public Class Inventario
         Dim cotizacionMonedaUno As String
         Dim cotizacionMonedaDos As String
 
+        Try
         ' capECM is the company's MONEDA1 setting; the adjustment vouchers are raised in that
         ' currency at today's selling rates.
         capECM = funcion.Validar_Tabla("MONEDA1", "CONFIGURACION", "CODEMPRESA", codigoEmpresa, codigoEmpresa)
@@ -634,8 +635,6 @@ Public Class Inventario
         cotizacionMonedaDos = Dt_Cotizacion.Rows(0).Item("Cotizacion2venta")
         cotizacionMonedaDos = cotizacionMonedaDos.Replace(".", "")
         cotizacionMonedaDos = cotizacionMonedaDos.Replace(",", ".")
-
-        Try
 
             sql = ""
             cmd.Parameters.Clear()

@@ -84,4 +84,13 @@ Public Class InventarioTests
         Assert.Equal(0, Leer($"SELECT * FROM INVENTARIODIFERENCIA WHERE CODEMPRESA = {e} AND ESTADO = 0 AND CODPRODUCTO <> 401203").Rows.Count)
     End Sub
 
+    <Fact>
+    Public Sub Hoja_de_una_PC_sin_contador_toma_el_numero_1()
+        Const e As Long = 4014, s As Long = 40141, c As Long = 40141
+        Empresa(e) : Producto(401401, e) : Comprobante(c, e, s)
+        Dim inv As New SentIventario.Inventario
+        Dim codigo As Long = inv.Insertar(s, e, e, e, s, c, "", Hoy, "0", "1", "1", 1, Lineas({401401, "5", "10", "10"}), "OTRA")
+        Assert.Equal(1D, CDec(inv.DsRecorrerDescripcion(codigo).Rows(0)("NUMINVENTARIO")))
+    End Sub
+
 End Class
