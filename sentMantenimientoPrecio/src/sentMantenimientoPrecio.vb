@@ -125,14 +125,14 @@ Public Class sentMantenimientoPrecio
                                  & " AND CODPRODUCTO = " & CodProducto & " AND CODLISTA = " & dtListas.Rows(f).Item("CODLISTA") _
                                  & " " & " AND CODMONEDA = " & CodMoneda & " " & vbCrLf
                 Else
-                    ' The new row takes its currency from the dependent list's CODMONEDA,
-                    ' while the existence check and the UPDATE branch filter on CodMoneda.
+                    ' The new row takes the caller's CodMoneda, the same currency the
+                    ' existence check and the UPDATE branch filter on.
                     sql = sql & "INSERT INTO PRECIO(CODPRODUCTO, CODSUCURSAL, CODLISTA, CODTIPOCLIENTE, " _
                             & " CODMONEDA,CODEMPRESA, PRECIOVENTA,CODPRIORIDAD,CODLISTABASE,PORCENTAJE,REDONDEO, " _
                             & " CODUSUARIO, FECGRA,ESTADO) " _
                             & vbCrLf _
                             & " VALUES(" & CodProducto & ", " & Codigo_Sucursal & " ," _
-                            & dtListas.Rows(f).Item("CODLISTA") & ", 1, " & dtListas.Rows(f).Item("CODMONEDA") & ", " _
+                            & dtListas.Rows(f).Item("CODLISTA") & ", 1, " & CodMoneda & ", " _
                             & " " & Codigo_Empresa & ", " _
                             & PreciobaseBruto & ",  " & CodPrioridad & ", " & CodLista & ", " & porcentajeListaBase & ", " _
                             & " " & dtListas.Rows(f).Item("REDONDEO") & ", " & Codigo_Usuario _
@@ -176,7 +176,7 @@ Public Class sentMantenimientoPrecio
                                     & " CODUSUARIO, FECGRA,ESTADO) " _
                                     & vbCrLf _
                                     & " VALUES(" & CodProducto & "," & Codigo_Sucursal & "," _
-                                    & dtDependientes.Rows(h).Item("CODLISTA") & ", 1, " & dtDependientes.Rows(h).Item("CODMONEDA") & ", " _
+                                    & dtDependientes.Rows(h).Item("CODLISTA") & ", 1, " & CodMoneda & ", " _
                                     & " " & Codigo_Empresa & ", " _
                                     & NuevoPrecio & ",  " & CodPrioridad & ", " & dtListas.Rows(f).Item("CODLISTA") & ", " & porcentajeListaBase & ", " _
                                     & " " & dtDependientes.Rows(h).Item("REDONDEO") & ", " & Codigo_Usuario _
@@ -206,9 +206,6 @@ Public Class sentMantenimientoPrecio
             myTrans.Commit()
             Insertar = True
         Catch ex As Exception
-            ' The message box is modal and comes before the rollback, so the transaction and
-            ' its locks stay open until the user closes it.
-            MsgBox(ex.ToString)
             Try
                 ' Rolling back by the name given to BeginTransaction undoes the whole
                 ' transaction, including every queued derived price.
@@ -218,6 +215,9 @@ Public Class sentMantenimientoPrecio
                     Insertar = False
                 End If
             End Try
+            ' The message box is modal and comes after the rollback, so the transaction and
+            ' its locks are released before it is shown.
+            MsgBox(ex.ToString)
             Insertar = False
         Finally
             cmd.Parameters.Clear()
@@ -348,7 +348,7 @@ Public Class sentMantenimientoPrecio
                             & " CODUSUARIO, FECGRA,ESTADO) " _
                             & vbCrLf _
                             & " VALUES(" & CodProducto & "," & Codigo_Sucursal & "," _
-                            & dtListas.Rows(f).Item("CODLISTA") & ", 1, " & dtListas.Rows(f).Item("CODMONEDA") & ", " _
+                            & dtListas.Rows(f).Item("CODLISTA") & ", 1, " & CodMoneda & ", " _
                             & " " & Codigo_Empresa & ", " _
                             & PreciobaseBruto & ",  " & CodPrioridad & ", " & CodLista & ", " & porcentajeListaBase & ", " _
                             & " " & dtListas.Rows(f).Item("REDONDEO") & ", " & Codigo_Usuario _
@@ -383,7 +383,7 @@ Public Class sentMantenimientoPrecio
                                     & " CODUSUARIO, FECGRA,ESTADO) " _
                                     & vbCrLf _
                                     & " VALUES(" & CodProducto & ", " & Codigo_Sucursal & " ," _
-                                    & dtDependientes.Rows(h).Item("CODLISTA") & ", 1, " & dtDependientes.Rows(h).Item("CODMONEDA") & ", " _
+                                    & dtDependientes.Rows(h).Item("CODLISTA") & ", 1, " & CodMoneda & ", " _
                                     & " " & Codigo_Empresa & ", " _
                                     & NuevoPrecio & ",  " & CodPrioridad & ", " & dtListas.Rows(f).Item("CODLISTA") & ", " & porcentajeListaBase & ", " _
                                     & " " & dtDependientes.Rows(h).Item("REDONDEO") & ", " & Codigo_Usuario _
@@ -420,7 +420,7 @@ Public Class sentMantenimientoPrecio
 
     Public Function DsRecorrerCodigo(ByVal Codigo_Empresa As Long) As DataTable
         ' The table is a field reused on every call, so a table returned earlier is emptied
-        ' and refilled. Any error is swallowed and the table comes back empty.
+        ' and refilled. Any error is shown in a message and the table comes back empty.
         dtCodigo.Rows.Clear()
         ser.Abrir(sqlc)
         sql = ""
@@ -431,6 +431,7 @@ Public Class sentMantenimientoPrecio
             da = New SqlDataAdapter(cmd)
             da.Fill(dtCodigo)
         Catch ex As Exception
+            MsgBox(ex.ToString)
 
         Finally
             ser.Cerrar(sqlc)
@@ -452,6 +453,7 @@ Public Class sentMantenimientoPrecio
             da = New SqlDataAdapter(cmd)
             da.Fill(dtDescripcion)
         Catch ex As Exception
+            MsgBox(ex.ToString)
 
         Finally
             ser.Cerrar(sqlc)
@@ -487,6 +489,7 @@ Public Class sentMantenimientoPrecio
                 ser.Cerrar(sqlc)
             End Try
         Finally
+            If sqlc.State <> ConnectionState.Closed Then ser.Cerrar(sqlc)
         End Try
     End Function
 
@@ -515,6 +518,7 @@ Public Class sentMantenimientoPrecio
                 ser.Cerrar(sqlc)
             End Try
         Finally
+            If sqlc.State <> ConnectionState.Closed Then ser.Cerrar(sqlc)
         End Try
     End Function
 

@@ -54,6 +54,19 @@ Public Class PreciosTests
     End Sub
 
     <Fact>
+    Public Sub Mantenimiento_guarda_las_dependientes_en_la_moneda_del_precio()
+        Const e As Long = 4043, s As Long = 40431
+        Empresa(e) : Producto(404301, e)
+        Lista(40431, e, "NULL", 0)
+        Ejecutar($"INSERT INTO TIPOLISTA(CODLISTA, NUMLISTA, DESLISTA, CODEMPRESA, CODLISTABASE, PORCENTAJE, CODMONEDA, REDONDEO) VALUES(40432, 'L40432', 'Lista 40432', {e}, 40431, 10, {e + 1}, 0)")
+        Dim m As New sentMantenimientoPrecio.sentMantenimientoPrecio
+        Assert.True(m.Insertar(404301, 40431, e, 1, s, "100", "0", "0", "0", e, e, 1))
+        Assert.True(m.Modificar(404301, 40431, e, 1, s, "200", "0", "0", "0", e, e, 0))
+        ' The dependent price is kept in the currency of the price it follows, so saving again updates it.
+        Assert.Equal({220D}, Precios(40432))
+    End Sub
+
+    <Fact>
     Public Sub Precio_de_venta_guarda_el_tipo_de_cliente_dado()
         Const e As Long = 4042, s1 As Long = 40421, s2 As Long = 40422
         Empresa(e) : Producto(404201, e)
