@@ -33,7 +33,7 @@ Public Class OrdenCompra
             ' then skips any number already used for the voucher type. For example, with ULTIMO 41
             ' and orders 42 and 43 already present, the order gets 44 and ULTIMO becomes 44.
             sql = "DECLARE @EXISTE INTEGER, @CONDICION INTEGER, @NUMEROCOMPROBANTE INTEGER, @NUMORDEN INTEGER, @CODIGO AS NUMERIC(18) " &
-                        "SET @CODIGO = (SELECT ISNULL(MAX(CODORDENCOMPRA), 0) + 1 FROM ORDENCOMPRA) SET  @CONDICION = 10 SET @NUMORDEN = (SELECT ISNULL(D.ULTIMO+1,1) AS ULTIMO FROM DETPC D WHERE D.CODEMPRESA = " & codEmpresa & " AND D.CODSUCURSAL = " & codSucursalPertenece & " AND D.IP = @IP AND D.CODCOMPROBANTE = " & codComprobante & ")" &
+                        "SET @CODIGO = (SELECT ISNULL(MAX(CODORDENCOMPRA), 0) + 1 FROM ORDENCOMPRA) SET  @CONDICION = 10 SET @NUMORDEN = ISNULL((SELECT ISNULL(D.ULTIMO+1,1) AS ULTIMO FROM DETPC D WHERE D.CODEMPRESA = " & codEmpresa & " AND D.CODSUCURSAL = " & codSucursalPertenece & " AND D.IP = @IP AND D.CODCOMPROBANTE = " & codComprobante & "), 1)" &
                         " WHILE @CONDICION = 10 " &
                         "	BEGIN " &
                         "		SELECT @EXISTE=ISNULL(MAX(CODORDENCOMPRA),0) FROM ORDENCOMPRA " &
@@ -236,8 +236,8 @@ Public Class OrdenCompra
     End Function
 
     ''' <summary>
-    ''' Returns the same DataTable object on every call, emptied first. Errors are swallowed, so an
-    ''' empty result can mean no orders or a failed query.
+    ''' Returns the same DataTable object on every call, emptied first. An error is shown, and the
+    ''' table comes back empty.
     ''' </summary>
     Public Function DsRecorrerCodigo(ByVal codigo_empresa As Long) As DataTable
         dtCodigo.Rows.Clear()
@@ -252,7 +252,7 @@ Public Class OrdenCompra
             da = New SqlClient.SqlDataAdapter(cmd)
             da.Fill(dtCodigo)
         Catch ex As Exception
-
+            MsgBox(ex.ToString)
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -281,6 +281,7 @@ Public Class OrdenCompra
             da = New SqlClient.SqlDataAdapter(cmd)
             da.Fill(dtDescripcion)
         Catch ex As Exception
+            MsgBox(ex.ToString)
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -306,6 +307,7 @@ Public Class OrdenCompra
             da = New SqlClient.SqlDataAdapter(cmd)
             da.Fill(dtDetalle)
         Catch ex As Exception
+            MsgBox(ex.ToString)
 
         Finally
             ser.Cerrar(sqlc)
@@ -328,6 +330,7 @@ Public Class OrdenCompra
             da = New SqlClient.SqlDataAdapter(cmd)
             da.Fill(dtProducto)
         Catch ex As Exception
+            MsgBox(ex.ToString)
 
         Finally
             ser.Cerrar(sqlc)

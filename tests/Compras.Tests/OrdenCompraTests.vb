@@ -57,4 +57,13 @@ Public Class OrdenCompraTests
         Assert.Equal(41D, Numero("SELECT ULTIMO FROM DETPC WHERE CODEMPRESA = 3210"))
     End Sub
 
+    <Fact>
+    Public Sub insertar_de_una_PC_sin_contador_toma_el_numero_1()
+        Preparar(3220)
+        Dim oc As New SentOrdenCompra.OrdenCompra
+        Dim cod As Long = oc.insertar(3220, 3220, 1, 3220, 3220, 3220, 0, 3220, 3220, "", "20/11/2026", "", "1", "1",
+                                      Renglones({"3221", "3220", "2", "100", "10"}), "OTRA", "200")
+        Assert.Equal(1D, CDec(oc.DsRecorrerDescripcion(cod).Rows(0)("NUMORDENCOMPRA")))
+    End Sub
+
 End Class
