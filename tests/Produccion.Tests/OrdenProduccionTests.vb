@@ -42,6 +42,9 @@ Public Class OrdenProduccionTests
         Assert.Equal(100D, Existencia(452002, s1))
         Assert.Equal(50D, Existencia(452003, s1))
         Assert.Equal(0, o.DsRecorrerCodigo(e).Rows.Count)
+        ' A PC with no counter row yet starts at number 1.
+        Dim otra As Long = o.Insertar(s1, s1, c, e, Hoy, "", e, "1", "1", productos, MateriaPrima({452002, s1, 1, "6", "3"}), "OTRA", e, e)
+        Assert.Equal(1D, CDec(o.DsRecorrerDescripcion(otra).Rows(0)("NUMERO")))
     End Sub
 
     <Fact>
