@@ -446,7 +446,7 @@ Public Class ProduccionMatadero
             da = New SqlDataAdapter(cmd)
             da.Fill(dtOrigenCosto)
         Catch ex As Exception
-
+            MsgBox(ex.ToString)
         Finally
             ser.Cerrar(sqlc)
         End Try
