@@ -119,7 +119,7 @@ Public Class ProduccionPollo
 
     Public Function DsProduccionActual(ByVal codProduccion As Long) As DataTable
         ser.Abrir(sqlc)
-        dtProduccionActual.Rows.Clear()
+        Dim dtProduccionActual As New DataTable("PRODUCCCIONACTUAL")
 
         sql = ""
         sql = " SELECT P.CANTIDADCOMPRADA, P.CANTIDADTRANSFERIDA, P.CANTIDADMUERTA, P.COSTOINICIAL " & _
@@ -142,7 +142,7 @@ Public Class ProduccionPollo
 
     Public Function DsProduccionActualDetalle(ByVal codProduccion As Long, ByVal CODPOLLITO As Long, ByVal CODPOLLO As Long) As DataTable
         ser.Abrir(sqlc)
-        dtProduccionActual.Rows.Clear()
+        Dim dtProduccionActual As New DataTable("PRODUCCCIONACTUAL")
 
         sql = ""
         sql = " SELECT ISNULL(PD.CODCOMPRA, 0) AS CODCOMPRA, ISNULL(PD.CODTRANSFERENCIA, 0) AS CODTRANSFERENCIA, ISNULL(PD.CODAJUSTE, 0) AS CODAJUSTE, CONVERT(VARCHAR(10), PD.FECHA, 103) AS FECHA, PD.FECHA AS FECHAORDEN, " & _
@@ -673,7 +673,7 @@ Public Class ProduccionPollo
             Dim codigoAjuste As Long
             For i As Long = 0 To detalles.Rows.Count - 1
 
-                cantidadFor = detalles.Rows(i).Item("CANTIDAD")
+                cantidadFor = Convert.ToDecimal(detalles.Rows(i).Item("CANTIDAD")).ToString(CultureInfo.InvariantCulture).Replace(".", ",")
                 cantidadFor = cantidadFor.Replace(".", "")
                 cantidadFor = cantidadFor.Replace(",", ".")
 
@@ -722,7 +722,7 @@ Public Class ProduccionPollo
             Dim codigoTransferencia As Long
             For i As Int32 = 0 To detalles.Rows.Count - 1
 
-                cantidadFor = detalles.Rows(i).Item("cantidad")
+                cantidadFor = Convert.ToDecimal(detalles.Rows(i).Item("cantidad")).ToString(CultureInfo.InvariantCulture).Replace(".", ",")
                 cantidadFor = cantidadFor.Replace(".", "")
                 cantidadFor = cantidadFor.Replace(",", ".")
 
@@ -777,7 +777,7 @@ Public Class ProduccionPollo
             Dim cantidadFor As String
             For i As Int32 = 0 To detalles.Rows.Count - 1
 
-                cantidadFor = detalles.Rows(i).Item("cantidad")
+                cantidadFor = Convert.ToDecimal(detalles.Rows(i).Item("cantidad")).ToString(CultureInfo.InvariantCulture).Replace(".", ",")
                 cantidadFor = cantidadFor.Replace(".", "")
                 cantidadFor = cantidadFor.Replace(",", ".")
 
