@@ -119,9 +119,9 @@ Public Class Producto
             co_codEmpresa = "NULL"
             numColor = "NULL"
         End If
-        If codCategoria = 0 Then codCategoria = "NULL"
-        If codSubCategoria = 0 Then codSubCategoria = "NULL"
-        If codMarca = 0 Then codMarca = "NULL"
+        Dim sCodCategoria As String = If(codCategoria = 0, "NULL", CStr(codCategoria))
+        Dim sCodSubCategoria As String = If(codSubCategoria = 0, "NULL", CStr(codSubCategoria))
+        Dim sCodMarca As String = If(codMarca = 0, "NULL", CStr(codMarca))
         ' Same pairing rule for the size number and its company.
         If numtalle = "" Then
             numtalle = "NULL"
@@ -152,7 +152,7 @@ Public Class Producto
             ' through a reader because the batch both inserts and selects.
             sql = "DECLARE @CODIGO AS NUMERIC(18) " & _
                   "SET @CODIGO = (SELECT ISNULL(MAX(CODPRODUCTO), 0) + 1 " & _
-                                "FROM PRODUCTOS) " & _
+                                "FROM PRODUCTOS WITH (UPDLOCK, HOLDLOCK)) " & _
                   "INSERT INTO PRODUCTOS(CODPRODUCTO, CODRUBRO, CODFAMILIA, " & _
                                         "CODLINEA, NUMCOLOR, COL_CODEMPRESA, " & _
                                         "NUMTALLE, TAL_CODEMPRESA, CODIVA, CODMEDIDA, " & _
@@ -201,8 +201,8 @@ Public Class Producto
                         "@ULTIMOCOSTO, @PORCENCOMI, GETDATE(), " & _
                         "" & codProveedor & ", @ORDPRE, @PESOMINIMO, " & _
                         "@PESOMAXIMO, @CANTIDADMAYORISTA, " & actualizarStock & ", " & _
-                        "@ULTIMOCOSTO, " & codCategoria & ", " & codSubCategoria & ", " & _
-                        "" & codMarca & ", @STOCKPAQUETE, @CANTIDAD, " & _
+                        "@ULTIMOCOSTO, " & sCodCategoria & ", " & sCodSubCategoria & ", " & _
+                        "" & sCodMarca & ", @STOCKPAQUETE, @CANTIDAD, " & _
                         " @PORCENCANTIDAD, " & garantia & ", " & opcionImprimir & ", "
             ' SqlClient binds parameters by name, so adding them after the text is built, and in
             ' any order, works.
@@ -251,7 +251,7 @@ Public Class Producto
             ' file throws, which rolls back the whole insert.
             If direccionImagen <> "" Then
                 file = New IO.FileStream(direccionImagen, IO.FileMode.Open)
-                ReDim datos(file.Length())
+                ReDim datos(file.Length() - 1)
                 file.Read(datos, 0, file.Length)
                 sql = ""
                 sql = "UPDATE PRODUCTOS SET IMAGEN = @IMAGEN WHERE CODPRODUCTO = " & codigo & " "
@@ -298,6 +298,7 @@ Public Class Producto
             ' This runs on success and on failure, so the next call starts with an empty parameter
             ' list and a closed connection.
             cmd.Parameters.Clear()
+            If file IsNot Nothing Then file.Close()
             ser.Cerrar(sqlc)
         End Try
 
@@ -367,9 +368,9 @@ Public Class Producto
         If cuentaVenta = 0 Then cuentaVenta = "NULL"
         If cuentaCosto = 0 Then cuentaCosto = "NULL"
         If codigoOriginal = "" Then codigoOriginal = ""
-        If codCategoria = 0 Then codCategoria = "NULL"
-        If codSubCategoria = 0 Then codSubCategoria = "NULL"
-        If codMarca = 0 Then codMarca = "NULL"
+        Dim sCodCategoria As String = If(codCategoria = 0, "NULL", CStr(codCategoria))
+        Dim sCodSubCategoria As String = If(codSubCategoria = 0, "NULL", CStr(codSubCategoria))
+        Dim sCodMarca As String = If(codMarca = 0, "NULL", CStr(codMarca))
         If numColor = "" Then
             numColor = "NULL"
             co_codEmpresa = "NULL"
@@ -442,9 +443,9 @@ Public Class Producto
                      "PESOMAXIMO = @PESOMAXIMO, " & _
                      "CANTIDADMAYORISTA =  @CANTIDADMAYORISTA, " & _
                      "ACTUALIZARSTOCK =  " & actualizarStock & ", " & _
-                     "CODCATEGORIA = " & codCategoria & ", " & _
-                     "CODSUBCATEGORIA =  " & codSubCategoria & ", " & _
-                     "CODMARCA = " & codMarca & ", " & _
+                     "CODCATEGORIA = " & sCodCategoria & ", " & _
+                     "CODSUBCATEGORIA =  " & sCodSubCategoria & ", " & _
+                     "CODMARCA = " & sCodMarca & ", " & _
                      "STOCKPAQUETE = @STOCKPAQUETE, " & _
                      "CANTIDAD = @CANTIDAD, " & _
                      "PORCENCANTIDAD = @PORCENCANTIDAD, " & _
@@ -481,7 +482,7 @@ Public Class Producto
             ' removes any picture the product had.
             If direccionImagen <> "" Then
                 file = New IO.FileStream(direccionImagen, IO.FileMode.Open)
-                ReDim datos(file.Length())
+                ReDim datos(file.Length() - 1)
                 file.Read(datos, 0, file.Length)
                 sql = ""
                 sql = "UPDATE PRODUCTOS SET IMAGEN = @IMAGEN WHERE CODPRODUCTO = " & codigo & ""
@@ -518,6 +519,7 @@ Public Class Producto
             Return False
         Finally
             cmd.Parameters.Clear()
+            If file IsNot Nothing Then file.Close()
             ser.Cerrar(sqlc)
         End Try
 

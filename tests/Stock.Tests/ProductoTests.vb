@@ -56,4 +56,16 @@ Public Class ProductoTests
         Assert.Equal(5, Leer($"SELECT * FROM AUDITORIATABLA WHERE MODULO = 'Producto' AND CODEMPRESA = {e}").Rows.Count)
     End Sub
 
+    <Fact>
+    Public Sub Producto_sin_categoria_guarda_su_imagen_entera()
+        Const e As Long = 4051
+        Empresa(e) : Clasificaciones(e)
+        Dim imagen As String = IO.Path.GetTempFileName()
+        IO.File.WriteAllBytes(imagen, {1, 2, 3})
+        Dim p As New SentProducto.Producto
+        Assert.True(p.Insertar("7840101", "ORIG", e, e, e, e, 0, 0, 0, "", "", "", "", e, e, CStr(e), e, e, "0", "0", "0",
+                               "Pollo entero", Hoy, 1, "100", "90", "5", "1", "50", "0", "0", "10", "0", "0", "0", 1, "", "F1", "L1", "RU1", "", e, e, 12, 0, imagen))
+        Assert.Equal(3, CType(Valor("SELECT IMAGEN FROM PRODUCTOS WHERE CODIGOBARRA = '7840101'"), Byte()).Length)
+    End Sub
+
 End Class
