@@ -69,10 +69,10 @@ Public Class TalsaTra
             myTrans.Commit()
             Return True
         Catch ex As Exception
-            ' Whether the rollback succeeds or throws a SqlException, the method ends in False.
+            ' Whether the rollback succeeds or throws, the method ends in False.
             Try
                 myTrans.Rollback("InsertarDetPc")
-            Catch ex2 As SqlException
+            Catch ex2 As Exception
                 If myTrans.Connection IsNot Nothing Then
                     Return False
                 End If
@@ -95,8 +95,8 @@ Public Class TalsaTra
             cmd.Connection = sqlc
             dr = cmd.ExecuteReader
             Try
-                ' If reading throws, the exception is swallowed and the function falls off its
-                ' end, which returns False.
+                ' If reading throws, the error is shown and the function falls off its end, which
+                ' returns False.
                 dr.Read()
                 If dr.Item("Existe") = "True" Then
                     Return True
@@ -104,11 +104,12 @@ Public Class TalsaTra
                     Return False
                 End If
             Catch ex As Exception
+                MsgBox(ex.ToString)
             Finally
                 dr.Close()
-                ser.Cerrar(sqlc)
             End Try
         Finally
+            ser.Cerrar(sqlc)
         End Try
     End Function
     
@@ -138,7 +139,7 @@ Public Class TalsaTra
         Catch ex As Exception
             Try
                 myTrans.Rollback("EliminarDetPc")
-            Catch ex2 As SqlException
+            Catch ex2 As Exception
                 If myTrans.Connection IsNot Nothing Then
                     Return False
                 End If
@@ -176,7 +177,7 @@ Public Class TalsaTra
             MsgBox(ex.ToString)
             Try
                 myTrans.Rollback("ModificarPc")
-            Catch ex2 As SqlException
+            Catch ex2 As Exception
                 If myTrans.Connection IsNot Nothing Then
                     Return False
                 End If
@@ -210,10 +211,10 @@ Public Class TalsaTra
             cmd.Connection = sqlc
             cmd.CommandText = sql
             da = New SqlDataAdapter(cmd)
-            ' A failed fill is swallowed, and the table is returned empty or partly filled.
+            ' A failed fill is shown, and the table is returned empty or partly filled.
             da.Fill(dt)
         Catch ex As Exception
-
+            MsgBox(ex.ToString)
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -264,7 +265,7 @@ Public Class TalsaTra
         Catch ex As Exception
             Try
                 myTrans.Rollback("ModificarUltimoPc")
-            Catch ex2 As SqlException
+            Catch ex2 As Exception
                 If myTrans.Connection IsNot Nothing Then
                     Return False
                 End If
@@ -298,7 +299,7 @@ Public Class TalsaTra
         Catch ex As Exception
             Try
                 myTrans.Rollback("ModificarDescuento")
-            Catch ex2 As SqlException
+            Catch ex2 As Exception
                 If myTrans.Connection IsNot Nothing Then
                     Return False
                 End If
@@ -329,12 +330,12 @@ Public Class TalsaTra
                     Return False
                 End If
             Catch ex As Exception
+                MsgBox(ex.ToString)
             Finally
                 dr.Close()
-                ser.Cerrar(sqlc)
             End Try
         Finally
-
+            ser.Cerrar(sqlc)
         End Try
     End Function
     ''' <summary>
@@ -359,12 +360,12 @@ Public Class TalsaTra
                     Return False
                 End If
             Catch ex As Exception
+                MsgBox(ex.ToString)
             Finally
                 dr.Close()
-                ser.Cerrar(sqlc)
             End Try
         Finally
-
+            ser.Cerrar(sqlc)
         End Try
     End Function
 
@@ -407,7 +408,7 @@ Public Class TalsaTra
         Catch ex As Exception
             Try
                 myTrans.Rollback("ModificarActivoDetpc")
-            Catch ex2 As SqlException
+            Catch ex2 As Exception
                 If myTrans.Connection IsNot Nothing Then
                     Return False
                 End If
@@ -435,12 +436,12 @@ Public Class TalsaTra
                     Return False
                 End If
             Catch ex As Exception
+                MsgBox(ex.ToString)
             Finally
                 dr.Close()
-                ser.Cerrar(sqlc)
             End Try
         Finally
-
+            ser.Cerrar(sqlc)
         End Try
     End Function
     ''' <summary>
