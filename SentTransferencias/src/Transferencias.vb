@@ -78,7 +78,7 @@ Public Class Transferencias
                 "@CODIGO AS NUMERIC(18) " & _
                 "SET @CODIGO = (SELECT ISNULL(MAX(CODTRANSFERENCIA), 0) + 1 FROM TRANFERENCIA) " & _
                 "SET @CONDICION = 10 " & _
-                "SET @NUMORDEN = (SELECT ISNULL(D.ULTIMO+1,1) AS ULTIMO FROM DETPC D WHERE D.CODEMPRESA = " & CodEmpresa & " AND D.CODSUCURSAL = " & SucursalOrigen & " AND D.IP = @IP AND D.CODCOMPROBANTE = " & TipoComprobante & ") " & _
+                "SET @NUMORDEN = ISNULL((SELECT ISNULL(D.ULTIMO+1,1) AS ULTIMO FROM DETPC D WHERE D.CODEMPRESA = " & CodEmpresa & " AND D.CODSUCURSAL = " & SucursalOrigen & " AND D.IP = @IP AND D.CODCOMPROBANTE = " & TipoComprobante & "), 1) " & _
                 "WHILE @CONDICION = 10 " & _
                 "	BEGIN " & _
                 "		SELECT @EXISTE=ISNULL(MAX(CODTRANSFERENCIA),0) FROM TRANFERENCIA  " & _
@@ -421,8 +421,8 @@ Public Class Transferencias
                 cmd.Parameters.AddWithValue("@COSTO" & i, costo)
 
                 Dim ban As Int32 = 0
-                ' ban = 0 means no stock row was found. The choice between INSERT and UPDATE is
-                ' made while the batch is built, before any of its statements run.
+                ' ban = 0 means no stock row was found. The batch then checks again before
+                ' inserting, since an earlier line may already have created the row.
                 ban = funcion.Validar_Tabla("CODPRODUCTO", "PRODUCTOSUCURSAL", "CODSUCURSAL", sucursalorigen & "'" & " AND CODPRODUCTO = " & CLng(detalles.Rows(i).Item("CodProducto")) & " ---", codigo_empresa)
                 cantidada = detalles.Rows(i).Item("Cantidad")
                 cantidada = cantidada.Replace(".", "")
@@ -434,6 +434,9 @@ Public Class Transferencias
 
                 If ban = 0 Then
                     sql = sql & _
+                        " IF EXISTS(SELECT CODPRODUCTO FROM PRODUCTOSUCURSAL WHERE CODSUCURSAL = " & sucursalorigen & " AND CODPRODUCTO = @CODPRODUCTO" & i & ") " & _
+                        "UPDATE PRODUCTOSUCURSAL SET CANTIDAD = CANTIDAD - @CANTIDADSTOCK" & i & " " & _
+                        "WHERE CODSUCURSAL = " & sucursalorigen & " AND CODPRODUCTO = @CODPRODUCTO" & i & " ELSE" & _
                         " INSERT INTO PRODUCTOSUCURSAL(CODPRODUCTO, CODSUCURSAL, CANTIDAD, STOCKINICIAL, ULTIMOINVENTARIO, FECGRA) " & _
                         "VALUES (@CODPRODUCTO" & i & ", " & sucursalorigen & ",@CANTIDADNEG" & i & ", 0,  @FECHATRANS,GETDATE())" & " " & vbCrLf
                 Else : sql = sql & _
@@ -446,6 +449,9 @@ Public Class Transferencias
 
                 If ban = 0 Then
                     sql = sql & _
+                        " IF EXISTS(SELECT CODPRODUCTO FROM PRODUCTOSUCURSAL WHERE CODSUCURSAL = " & sucursaldestino & " AND CODPRODUCTO = @CODPRODUCTO" & i & ") " & _
+                        "UPDATE PRODUCTOSUCURSAL SET CANTIDAD = CANTIDAD + @CANTIDADSTOCK" & i & " " & _
+                        "WHERE CODSUCURSAL = " & sucursaldestino & " AND CODPRODUCTO = @CODPRODUCTO" & i & " ELSE" & _
                         " INSERT INTO PRODUCTOSUCURSAL(CODPRODUCTO, CODSUCURSAL, CANTIDAD, STOCKINICIAL, ULTIMOINVENTARIO, FECGRA) " & _
                         "VALUES (@CODPRODUCTO" & i & ", " & sucursaldestino & ",@CANTIDADSTOCK" & i & " , 0, @FECHATRANS, GETDATE())" & " " & vbCrLf
                 Else
@@ -656,7 +662,7 @@ Public Class Transferencias
         Catch ex As Exception
             Return 0
         Finally
-            dr.Close()
+            If dr IsNot Nothing Then dr.Close()
             ser.Cerrar(sqlc)
         End Try
     End Function

@@ -37,6 +37,21 @@ Public Class TransferenciasTests
     End Sub
 
     <Fact>
+    Public Sub Modificar_con_un_producto_en_dos_lineas_crea_una_sola_fila_de_stock_en_destino()
+        Const e As Long = 4022, s1 As Long = 40221, s2 As Long = 40222, c As Long = 40221
+        Empresa(e) : Producto(402201, e) : Producto(402202, e)
+        Stock(402201, s1, 10) : Stock(402202, s1, 10)
+        Comprobante(c, e, s1)
+        Dim t As New SentTransferencias.Transferencias
+
+        Dim codigo As Long = t.Insertar(s1, s2, c, "", Hoy, e, "1", "1", e, e, Lineas({402201, "1", "10", "10"}), IP, "10", "")
+        Assert.True(t.Modificar(codigo, e, e, e, s1, s2, c, "1", Hoy, "1", "1", "30", Lineas({402202, "1", "10", "10"}, {402202, "2", "10", "10"}), ""))
+        Assert.Equal(7D, Existencia(402202, s1))
+        Assert.Equal(3D, Existencia(402202, s2))
+        Assert.Equal(10D, Existencia(402201, s1))
+    End Sub
+
+    <Fact>
     Public Sub Una_linea_que_falla_no_deja_transferencia_ni_stock_movido()
         Const e As Long = 4021, s1 As Long = 40211, s2 As Long = 40212, c As Long = 40211
         Empresa(e) : Producto(402101, e) : Stock(402101, s1, 10)
