@@ -94,7 +94,7 @@ Partial Public Class Ventas
             "@NUMSUCURSAL AS CHAR(3), " & vbCrLf & _
             "@NROTIMBRADO AS CHAR(3) " & vbCrLf & _
             "SET @NUMSUCURSAL = @PNUMSUCURSAL" & vbCrLf & _
-            "SET @CODVENTA = (SELECT ISNULL(MAX(CODVENTA),0)+1 FROM VENTAS) " & _
+            "SET @CODVENTA = (SELECT ISNULL(MAX(CODVENTA),0)+1 FROM VENTAS WITH (UPDLOCK, HOLDLOCK)) " & _
             "SET @CONDICION = 10 " & vbCrLf & _
             "SET @NROTIMBRADO = @PNROTIMBRADO " & vbCrLf & _
             "SET @NUMORDEN = (SELECT ISNULL(D.ULTIMO + 1,1) AS ULTIMO FROM DETPC D " & vbCrLf & _
@@ -102,6 +102,7 @@ Partial Public Class Ventas
             "AND D.CODSUCURSAL = " & codSucursal & " " & vbCrLf & _
             "AND D.IP = @PIP " & vbCrLf & _
             "AND D.CODCOMPROBANTE = " & codCompro & ") " & vbCrLf & _
+            "SET @NUMORDEN = ISNULL(@NUMORDEN, 1) " & vbCrLf & _
             "WHILE @CONDICION = 10 " & vbCrLf & _
             "	BEGIN " & vbCrLf & _
             "       SET @NUMEROCOMPROBANTE1 = @NUMSUCURSAL + @NROTIMBRADO + REPLICATE('0', 7 - LEN(@NUMORDEN)) + RTRIM(@NUMORDEN) " & vbCrLf & _
@@ -163,7 +164,7 @@ Partial Public Class Ventas
             codComprobante & ", " & _
             "@NUMEROCOMPROBANTE1, " & _
             "@NUMORDEN, " & _
-            "'" & fechaVenta & "', " & _
+            "@PFECHAVENTA, " & _
             "@PPORCENDESCUENTO, " & _
             "" & codvendedor & ", " & _
             "@PTIPOVENTA, " & _
@@ -217,6 +218,7 @@ Partial Public Class Ventas
             cms.Parameters.AddWithValue("@PPROMEDIOCOMISION", ValorParametroVenta(promedioComision))
             cms.Parameters.AddWithValue("@PCODPEDIDO", ValorParametroVenta(codPedido))
             cms.Parameters.AddWithValue("@PCUOTAS", ValorParametroVenta(cuotas))
+            cms.Parameters.AddWithValue("@PFECHAVENTA", fechaVenta)
             ' The final SELECT of the batch returns the new sale code and receipt number.
             ' numeroVenta is used again only in the audit entry.
             dr = cms.ExecuteReader()
@@ -403,7 +405,7 @@ Partial Public Class Ventas
                 If hayStock = 0 Then
 
                     sql = ""
-                    sql = "INSERT INTO PRODUCTOSUCURSAL(CODPRODUCTO, CODSUCURSAL, CANTIDAD, STOCKINICIAL, ULTIMOINVENTARIO, FECGRA) VALUES (@PCODPRODUCTO, " & codSucursal & ", @PCANTIDAD *-1, 0, '" & fechaVenta & "', GETDATE())"
+                    sql = "INSERT INTO PRODUCTOSUCURSAL(CODPRODUCTO, CODSUCURSAL, CANTIDAD, STOCKINICIAL, ULTIMOINVENTARIO, FECGRA) VALUES (@PCODPRODUCTO, " & codSucursal & ", @PCANTIDAD *-1, 0, @PFECHAVENTA, GETDATE())"
 
                 Else
                     sql = ""
@@ -414,8 +416,9 @@ Partial Public Class Ventas
                 End If
                 cms.CommandText = sql
                 ' Parameters are not cleared here, so @PCODPRODUCTO from the SELECT above is
-                ' reused by this INSERT or UPDATE. Only @PCANTIDAD is added.
+                ' reused by this INSERT or UPDATE. Only @PCANTIDAD and @PFECHAVENTA are added.
                 cms.Parameters.AddWithValue("@PCANTIDAD", Decimal.Parse(canti, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture))
+                cms.Parameters.AddWithValue("@PFECHAVENTA", fechaVenta)
                 cms.ExecuteNonQuery()
             Next
 
@@ -474,7 +477,7 @@ Partial Public Class Ventas
                 sql = ""
 
                 sql = "" & _
-                "DECLARE @CODIGO NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODINGRESO),0) + 1 FROM CAJAINGRESOS )" & vbCrLf & _
+                "DECLARE @CODIGO NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODINGRESO),0) + 1 FROM CAJAINGRESOS WITH (UPDLOCK, HOLDLOCK) )" & vbCrLf & _
                 "INSERT INTO CAJAINGRESOS(CODINGRESO, " & _
                 "TIPOINGRESO, " & _
                 "CODUSUARIO, " & _
@@ -496,7 +499,7 @@ Partial Public Class Ventas
                 "@PCOTIZACION1, " & _
                 "@PCOTIZACION2, " & _
                 "@PVUELTO, " & _
-                "'" & fechaVenta & "', " & _
+                "@PFECHAVENTA, " & _
                 "GETDATE(), '') " & vbCrLf & _
                 "INSERT INTO CAJAFACTURASCOBRADAS(CODINGRESO, CODVENTA) " & _
                 "VALUES(@CODIGO, " & codventaFac & ") " & _
@@ -507,6 +510,7 @@ Partial Public Class Ventas
                 cms.Parameters.AddWithValue("@PCOTIZACION1", ValorParametroVenta(cotizacion1))
                 cms.Parameters.AddWithValue("@PCOTIZACION2", ValorParametroVenta(cotizacion2))
                 cms.Parameters.AddWithValue("@PVUELTO", ValorParametroVenta(vuelto))
+                cms.Parameters.AddWithValue("@PFECHAVENTA", fechaVenta)
                 dr = cms.ExecuteReader()
 
                 If dr.HasRows Then
