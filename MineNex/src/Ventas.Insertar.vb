@@ -75,14 +75,14 @@ Partial Public Class Ventas
                   "@NUMSUCURSAL AS CHAR(3), " & vbCrLf & _
                   "@NROTIMBRADO AS CHAR(3) " & vbCrLf & _
                   "SET @NUMSUCURSAL = @PSUCURSAL" & vbCrLf & _
-                  "SET @CODVENTA = (SELECT ISNULL(MAX(CODVENTA),0)+1 FROM VENTAS) " & _
+                  "SET @CODVENTA = (SELECT ISNULL(MAX(CODVENTA),0)+1 FROM VENTAS WITH (UPDLOCK, HOLDLOCK)) " & _
                   "SET @CONDICION = 10 " & vbCrLf & _
                   "SET @NROTIMBRADO = @PEXPEDICION " & vbCrLf & _
-                  "SET @NUMORDEN = (SELECT ISNULL(D.ULTIMO + 1,1) AS ULTIMO FROM DETPC D " & vbCrLf & _
+                  "SET @NUMORDEN = ISNULL((SELECT ISNULL(D.ULTIMO + 1,1) AS ULTIMO FROM DETPC D " & vbCrLf & _
                   "WHERE D.CODEMPRESA = " & codEmpresa & " " & vbCrLf & _
                   "AND D.CODSUCURSAL = " & codSucursal & " " & vbCrLf & _
                   "AND D.IP = @IP " & vbCrLf & _
-                  "AND D.CODCOMPROBANTE = " & codCompro & ") " & vbCrLf & _
+                  "AND D.CODCOMPROBANTE = " & codCompro & "), 1) " & vbCrLf & _
                   "WHILE @CONDICION = 10 " & vbCrLf & _
                   vbTab & "BEGIN " & vbCrLf & _
                   "       SET @NUMEROCOMPROBANTE1 = @NUMSUCURSAL + @NROTIMBRADO + REPLICATE('0', 7 - LEN(@NUMORDEN)) + RTRIM(@NUMORDEN) " & vbCrLf & _
@@ -287,6 +287,8 @@ Partial Public Class Ventas
 
                     idventa = 0
 
+                    tran.Rollback("Comprobanteventas")
+
                     MsgBox("El producto: " + detalles.Rows(reg).Item("CODIGO") + " " + detalles.Rows(reg).Item("DESCRIPCION") + " no tiene suficiente stock!!!...", 16, "ADVERTENCIA !!!")
 
                     Exit Try
@@ -381,7 +383,7 @@ Partial Public Class Ventas
                 sql = ""
                 ' CODINGRESO is MAX+1 within the transaction. CAJAFACTURASCOBRADAS links this
                 ' receipt to the sale just created.
-                sql = "DECLARE @CODIGO NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODINGRESO),0) + 1 FROM CAJAINGRESOS )" & vbCrLf & _
+                sql = "DECLARE @CODIGO NUMERIC(18) SET @CODIGO = (SELECT ISNULL(MAX(CODINGRESO),0) + 1 FROM CAJAINGRESOS WITH (UPDLOCK, HOLDLOCK) )" & vbCrLf & _
                       "INSERT INTO CAJAINGRESOS(CODINGRESO, TIPOINGRESO, CODUSUARIO, CODEMPRESA, NUMCAJA, CODMONEDA, " & _
                       "COTIZACION1, COTIZACION2, VUELTO, FECINGRESO, FECGRA, OBSERVACION, CODCOBRADOR) " & _
                       "VALUES(@CODIGO, 0, " & codUsuario & ", " & _

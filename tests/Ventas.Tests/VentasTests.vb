@@ -92,6 +92,14 @@ Public Class VentasTests
     End Sub
 
     <Fact>
+    Public Sub Sin_contador_de_la_terminal_la_venta_se_numera_desde_1()
+        Empresa(2018)
+        Leer("DELETE FROM DETPC WHERE CODEMPRESA = 2018")
+        Dim cod As Long = Vender(2018, Lineas(2018, "1"), "1")
+        Assert.Equal("0010020000001", Valor("SELECT NUMVENTA FROM VENTAS WHERE CODVENTA = " & cod))
+    End Sub
+
+    <Fact>
     Public Sub Sin_stock_suficiente_la_venta_no_deja_nada()
         Empresa(2003)
         ' The second line asks for more than the branch holds and overselling is not allowed; the
