@@ -191,10 +191,11 @@ Partial Public Class Ventas
                 cmd.Parameters.AddWithValue("@cantidad" & i, Decimal.Parse(cantidad, Globalization.CultureInfo.InvariantCulture))
                 cmd.Parameters.AddWithValue("@codproducto" & i, detalles.Rows(i)("Codproducto"))
             Next
-            ' With no detail rows the text stays empty. ExecuteNonQuery then throws, and the void
-            ' is rolled back.
-            cmd.CommandText = sql
-            cmd.ExecuteNonQuery()
+            ' With no detail rows the text stays empty, so the batch is skipped.
+            If sql <> "" Then
+                cmd.CommandText = sql
+                cmd.ExecuteNonQuery()
+            End If
             cmd.Parameters.Clear()
             sql = ""
             If detcobranza.Rows.Count > 0 Then

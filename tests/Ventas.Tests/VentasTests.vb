@@ -150,6 +150,14 @@ Public Class VentasTests
     End Sub
 
     <Fact>
+    Public Sub Anular_una_venta_sin_lineas_la_deja_en_estado_1()
+        Empresa(2015)
+        Dim cod As Long = Vender(2015, Lineas(2015), "1")
+        Assert.True(New Venta().Anular(cod, 2015, Lineas(2015), New Venta().DsRecorrerCuotas(cod), 2015, 2015, "0010020000042", 2015, "1", "1", "15/12/2026", 2015, "Benítez, Ana", "0", 1))
+        Assert.Equal(1, CInt(Valor("SELECT ESTADO FROM VENTAS WHERE CODVENTA = " & cod)))
+    End Sub
+
+    <Fact>
     Public Sub Modificar_devuelve_el_stock_anterior_y_descuenta_el_nuevo()
         Empresa(2006)
         Dim cod As Long = Vender(2006, Lineas(2006, "3"), "1")
