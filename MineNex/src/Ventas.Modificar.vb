@@ -57,11 +57,11 @@ Partial Public Class Ventas
             Dim j As Integer
             For j = 0 To detanterior.Rows.Count - 1
                 sql = ""
-                ' Puts each old quantity back into the stock of branch codSucursal before the
-                ' lines are deleted. The later subtraction then starts from the stock as it was
-                ' before this sale.
+                ' Puts each old quantity back into the stock of the branch still stored on the
+                ' sale header before the lines are deleted. The later subtraction then starts
+                ' from the stock as it was before this sale.
                 sql = "UPDATE PRODUCTOSUCURSAL SET CANTIDAD = CANTIDAD + @CANTIDAD " & _
-                "WHERE CODSUCURSAL = " & codSucursal & " AND CODPRODUCTO = @CODPRODUCTO"
+                "WHERE CODSUCURSAL = (SELECT CODSUCURSAL FROM VENTAS WHERE CODVENTA = " & cod_venta & ") AND CODPRODUCTO = @CODPRODUCTO"
                 comm.CommandText = sql
                 comm.Parameters.AddWithValue("@CANTIDAD", Funcion.Cadenas.Reemplazar(detanterior.Rows(j)("Cantidad"), ",", "."))
                 comm.Parameters.AddWithValue("@CODPRODUCTO", detanterior.Rows(j)("Codproducto"))
@@ -234,7 +234,7 @@ Partial Public Class Ventas
                     ' The @CODPRODUCTO parameter added for the existence check is still on the
                     ' command here and serves the INSERT or UPDATE too. The Clear must therefore
                     ' stay after this execution.
-                    comm.Parameters.AddWithValue("@CANTIDAD", Funcion.Cadenas.Reemplazar(detalles.Rows(y)("Cantidad"), ",", "."))
+                    comm.Parameters.AddWithValue("@CANTIDAD", Convert.ToString(detalles.Rows(y)("Cantidad")).Replace(".", "").Replace(",", "."))
                     comm.ExecuteNonQuery()
                     comm.Parameters.Clear()
                 Next
@@ -285,7 +285,7 @@ Partial Public Class Ventas
             ' False.
             Try
                 transaccion.Rollback("Comprobanteventas")
-            Catch ex2 As SqlException
+            Catch ex2 As System.Exception
                 If transaccion.Connection IsNot Nothing Then
                     respuesta = False
                 End If
@@ -363,7 +363,7 @@ Partial Public Class Ventas
                 ' insert. With 41 as the highest key the new row gets 42, and an empty table gives
                 ' 1.
                 sql = "DECLARE @CODVTAGARANTIA NUMERIC(18) " & vbCrLf & _
-                      "SET @CODVTAGARANTIA = (SELECT ISNULL(MAX(CODVTAGARANTIA), 0) + 1 FROM VENTASGARANTIA)" & vbCrLf & _
+                      "SET @CODVTAGARANTIA = (SELECT ISNULL(MAX(CODVTAGARANTIA), 0) + 1 FROM VENTASGARANTIA WITH (UPDLOCK, HOLDLOCK))" & vbCrLf & _
                       "INSERT INTO VENTASGARANTIA(CODVTAGARANTIA, CODVENTA, CODPRODUCTO, CODEMPRESA, " & vbCrLf & _
                       "SERIE, GARANTIA, TIPOGARANTIA, FECINIGARANTIA, FECFINGARANTIA, CODUSUARIO, " & vbCrLf & _
                       "FECGRA, CODCLIENTEMAYORISTA, CODCLIENTEFINAL)" & vbCrLf & _
@@ -403,7 +403,7 @@ Partial Public Class Ventas
         Catch ex As System.Exception
             Try
                 transaccion.Rollback("Comprobanteventas")
-            Catch ex2 As SqlException
+            Catch ex2 As System.Exception
                 ' If the rollback fails while the transaction still has a connection, the method
                 ' returns False at once without showing the message. Finally still closes the
                 ' connection.

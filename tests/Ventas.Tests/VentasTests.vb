@@ -172,6 +172,19 @@ Public Class VentasTests
     End Sub
 
     <Fact>
+    Public Sub Modificar_a_otra_sucursal_devuelve_el_stock_a_la_sucursal_de_la_venta()
+        Empresa(2016)
+        Leer("INSERT INTO SUCURSAL(CODSUCURSAL, NUMSUCURSAL, DESSUCURSAL, CODEMPRESA) VALUES(2017, '002', 'Sucursal 2017', 2016) " &
+             "INSERT INTO PRODUCTOSUCURSAL(CODPRODUCTO, CODSUCURSAL, CANTIDAD, STOCKINICIAL) VALUES(201601, 2017, 10, 10)")
+        Dim cod As Long = Vender(2016, Lineas(2016, "3"), "1")
+        Dim cuotas As DataTable = Tabla("cuota vencimiento importe", New Object() {0L, "15/01/2027", "3.300"})
+        Assert.True(New Venta().Modificar(cod, 2016, 1, 2016, 2017, 2016, 2016, "0010020000042", Fecha, "1", "1", "0", "3000", "300", "0", "0", 2016, 0, "1",
+                                           Lineas(2016, "3"), cuotas, "1", "PC1", 1, "", "PC1", 2016, "0", "0", 2016, 2016, 2016, 2016, 1, "3", "001"))
+        Assert.Equal(10D, Stock(201601, 2016))
+        Assert.Equal(7D, Stock(201601, 2017))
+    End Sub
+
+    <Fact>
     Public Sub ModificaEstado_autoriza_y_reparte_el_total_en_cuotas_que_suman_el_total()
         Empresa(2007)
         Dim cod As Long = Vender(2007, Lineas(2007, "1"), "1")
