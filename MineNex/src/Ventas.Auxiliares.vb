@@ -74,7 +74,7 @@ Partial Public Class Ventas
                                 End If
 
                                 importe = ""
-                                importe = CStr(importeCuota)
+                                importe = importeCuota.ToString(CultureInfo.InvariantCulture).Replace(".", ",")
                                 importe = importe.Replace(".", "")
                                 importe = importe.Replace(",", ".")
 
@@ -117,7 +117,7 @@ Partial Public Class Ventas
 
     Public Function DevuelveMoneda(ByVal codVenta As Long) As Long
         Dim codMoneda As Long
-        Dim drDev As SqlDataReader
+        Dim drDev As SqlDataReader = Nothing
         Dim cmdDev As New SqlCommand
 
         ser = New BD.ABD
@@ -140,7 +140,7 @@ Partial Public Class Ventas
         Catch ex As Exception
             MsgBox(ex.ToString)
         Finally
-            drDev.Close()
+            If drDev IsNot Nothing Then drDev.Close()
             ser.Cerrar(cnn)
         End Try
 
@@ -170,6 +170,7 @@ Partial Public Class Ventas
             Return dr
         Catch ex As Exception
             MsgBox(ex.ToString)
+            ser.Cerrar(cnn)
         End Try
     End Function
 
@@ -196,11 +197,16 @@ Partial Public Class Ventas
             " then 3 " & _
             "end as Existe"
 
-        cmd = New SqlCommand(sql, cnn)
-        cmd.Parameters.AddWithValue("@valor", If(variable_ingresada, ""))
-        cmd.Parameters.AddWithValue("@empresa", If(codigo_empresa, ""))
+        Try
+            cmd = New SqlCommand(sql, cnn)
+            cmd.Parameters.AddWithValue("@valor", If(variable_ingresada, ""))
+            cmd.Parameters.AddWithValue("@empresa", If(codigo_empresa, ""))
 
-        dr = cmd.ExecuteReader
+            dr = cmd.ExecuteReader
+        Catch
+            ser.Cerrar(cnn)
+            Throw
+        End Try
 
         Try
             dr.Read()
@@ -238,10 +244,11 @@ Partial Public Class Ventas
             ds = New DataSet
             da.Fill(ds)
 
-            ser.Cerrar(cnn)
             Return ds
         Catch ex As Exception
-
+            MsgBox(ex.ToString)
+        Finally
+            ser.Cerrar(cnn)
         End Try
     End Function
 
@@ -296,10 +303,12 @@ Partial Public Class Ventas
 
         da = New SqlDataAdapter("SELECT PORCENTAJEIVA, COHEFICIENTE, 0.00 as IMPORTE FROM IVA WHERE CODEMPRESA = " & cod_empresa & "", cnn2)
 
-        ds = New DataSet
-        da.Fill(ds)
-
-        ser2.Cerrar(cnn2)
+        Try
+            ds = New DataSet
+            da.Fill(ds)
+        Finally
+            ser2.Cerrar(cnn2)
+        End Try
 
         Return ds
     End Function
@@ -312,10 +321,12 @@ Partial Public Class Ventas
 
         da = New SqlDataAdapter("SELECT PORCENTAJEDESCUENTO, 0.00 as IMPORTE FROM DESCUENTOPRODUCTO WHERE CODEMPRESA = " & cod_empresa & "", cnn2)
 
-        ds = New DataSet
-        da.Fill(ds)
-
-        ser2.Cerrar(cnn2)
+        Try
+            ds = New DataSet
+            da.Fill(ds)
+        Finally
+            ser2.Cerrar(cnn2)
+        End Try
 
         Return ds
     End Function
@@ -466,7 +477,7 @@ Partial Public Class Ventas
             da = New SqlDataAdapter(cmd)
             da.Fill(dtProducto)
         Catch ex As Exception
-
+            MsgBox(ex.ToString)
         Finally
             ser.Cerrar(sqlc)
         End Try
