@@ -273,13 +273,14 @@ Partial Public Class Ventas
              "INNER JOIN TIPOLISTA TL ON P.CODLISTA = TL.CODLISTA " & _
              "INNER JOIN USUARIO U ON U.CODUSUARIO = P.CODUSUARIO " & _
              "WHERE P.CODPEDIDO = " & codPedido & ""
-        ' Errors are swallowed, so an empty table can mean either no order or a failed query.
+        ' On error the message is shown and the table is returned as filled so far.
         Try
             cmd.Connection = sqlc
             cmd.CommandText = sql
             da = New SqlClient.SqlDataAdapter(cmd)
             da.Fill(dtDescripcion)
         Catch ex As System.Exception
+            MsgBox(ex.ToString)
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -315,6 +316,7 @@ Partial Public Class Ventas
             da = New SqlClient.SqlDataAdapter(cmd)
             da.Fill(dtDetalle)
         Catch ex As System.Exception
+            MsgBox(ex.ToString)
         Finally
             ser.Cerrar(sqlc)
         End Try
@@ -344,6 +346,7 @@ Partial Public Class Ventas
             da.Fill(dtTarjeta)
 
         Catch ex As System.Exception
+            MsgBox(ex.ToString)
 
         Finally
             ser.Cerrar(cnn)
@@ -379,6 +382,7 @@ Partial Public Class Ventas
             da.Fill(dtCheque)
 
         Catch ex As System.Exception
+            MsgBox(ex.ToString)
 
         Finally
             ser.Cerrar(cnn)
@@ -403,6 +407,7 @@ Partial Public Class Ventas
             da.Fill(dtNotaCredito)
 
         Catch ex As System.Exception
+            MsgBox(ex.ToString)
 
         Finally
             ser.Cerrar(cnn)
@@ -435,6 +440,7 @@ Partial Public Class Ventas
             da.Fill(dtFormaCobro)
 
         Catch ex As System.Exception
+            MsgBox(ex.ToString)
 
         Finally
             ser.Cerrar(sqlc)
