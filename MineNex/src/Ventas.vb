@@ -56,9 +56,9 @@ Partial Public Class Ventas
         comando = New SqlCommand()
         ser = New BD.ABD()
         cnn = New SqlConnection()
+        If CDbl(codClienteprofesional) = 0 Then codClienteprofesional = "NULL"
         cnn = ser.Abrir()
         costo_promedio = 0
-        If CDbl(codClienteprofesional) = 0 Then codClienteprofesional = "NULL"
         b = DateTime.Parse(CStr(Now), formato)
         strFecha = CStr(b)
         transaccion = cnn.BeginTransaction(IsolationLevel.ReadCommitted, "Comprobanteventas")
@@ -74,11 +74,11 @@ Partial Public Class Ventas
                 "SET @NUMSUCURSAL = @PNUMSUCURSAL" & vbCrLf &
                 "SET @CODVENTA = (SELECT ISNULL(MAX(CODVENTA),0)+1 FROM VENTAS) SET @CONDICION = 10 " & vbCrLf &
                 "SET @NROTIMBRADO = @PNROTIMBRADO " & vbCrLf &
-                "SET @NUMORDEN = (SELECT ISNULL(D.ULTIMO + 1,1) AS ULTIMO FROM DETPC D " & vbCrLf &
+                "SET @NUMORDEN = ISNULL((SELECT ISNULL(D.ULTIMO + 1,1) AS ULTIMO FROM DETPC D " & vbCrLf &
                 "WHERE D.CODEMPRESA = " & codEmpresa & " " & vbCrLf &
                 "AND D.CODSUCURSAL = " & codSucursal & " " & vbCrLf &
                 "AND D.IP = @PIP " & vbCrLf &
-                "AND D.CODCOMPROBANTE = " & codCompro & ") " & vbCrLf &
+                "AND D.CODCOMPROBANTE = " & codCompro & "), 1) " & vbCrLf &
                 "WHILE @CONDICION = 10 " & vbCrLf &
                 vbTab & "BEGIN " & vbCrLf &
                 "       SET @NUMEROCOMPROBANTE1 = @NUMSUCURSAL + @NROTIMBRADO + REPLICATE('0', 6 - LEN(@NUMORDEN)) + RTRIM(@NUMORDEN) " & vbCrLf &
@@ -98,11 +98,11 @@ Partial Public Class Ventas
                 vbTab & "END " & vbCrLf &
                 "INSERT INTO VENTAS(CODVENTA, CODMONEDA, CODUSUARIO, CODEMPRESA, CODSUCURSAL, CODCLIENTE, CODCOMPROBANTE, NUMVENTA, NUMVENTATIMBRADO, FECHAVENTA, PORCENTAJEDESCUENTO, CODVENDEDOR, TIPOVENTA, COTIZACION1, COTIZACION2, MODALIDADPAGO, TOTALEXENTA, TOTALGRAVADA, TOTALIVA, TOTALDESCUENTO, ESTADO, FECGRA, TIPOPRECIO, DIRENVIO, COMISIONPROFESIONAL, CODCLIENTEPROFESIONAL, CODRUTA, CODCONDICION, CODLISTA, CODCHOFER, PROMEDIOCOMISION, CODPEDIDO, ENTREGADO, CUOTAS)  VALUES (@CODVENTA, " &
                 codMoneda & ", " & codUsuario & ", " & codEmpresa & ", " & codSucursal & ", " & codCliente & ", " & codComprobante &
-                ", @NUMEROCOMPROBANTE1, @NUMORDEN, '" & fechaVenta & "', " & porcendescuento & ", " & codvendedor & ", " & tipoVenta &
-                ", " & cotizacion1 & ", " & cotizacion2 & ", @PMODALIDAD, " & total_exenta & ", " & total_gravada & ", " & total_iva &
-                ", " & total_descuento & ", " & estado & ", GETDATE(), " & tipoprecio & ", @PDIRENVIO, " & comisionprofesional &
+                ", @NUMEROCOMPROBANTE1, @NUMORDEN, @PFECHAVENTA, @PPORCENDESCUENTO, " & codvendedor & ", @PTIPOVENTA" &
+                ", @PCOTIZACION1, @PCOTIZACION2, @PMODALIDAD, @PTOTALEXENTA, @PTOTALGRAVADA, @PTOTALIVA" &
+                ", @PTOTALDESCUENTO, " & estado & ", GETDATE(), " & tipoprecio & ", @PDIRENVIO, @PCOMISIONPROFESIONAL" &
                 ", " & codClienteprofesional & ", " & codruta & ", " & codcondicion & ", " & codlista & ", " & codchofer &
-                ", " & promedioComision & ", " & codPedido & ", " & entregado & ", " & cuotas &
+                ", @PPROMEDIOCOMISION, @PCODPEDIDO, " & entregado & ", @PCUOTAS" &
                 ") UPDATE DETPC SET ULTIMO =  @NUMORDEN WHERE IP = @PIP AND CODEMPRESA = " & codEmpresa &
                 " AND CODSUCURSAL = " & codSucursal & " AND CODCOMPROBANTE = " & codCompro &
                 " SELECT @CODVENTA AS CODIGO, @NUMEROCOMPROBANTE AS NUMERO "
@@ -112,6 +112,19 @@ Partial Public Class Ventas
             comando.Parameters.AddWithValue("@PIP", If(codigo_ip, String.Empty))
             comando.Parameters.AddWithValue("@PMODALIDAD", If(modalidad, String.Empty))
             comando.Parameters.AddWithValue("@PDIRENVIO", If(direnvio, String.Empty))
+            comando.Parameters.AddWithValue("@PFECHAVENTA", fechaVenta)
+            comando.Parameters.AddWithValue("@PPORCENDESCUENTO", ValorSql(porcendescuento))
+            comando.Parameters.AddWithValue("@PTIPOVENTA", ValorSql(tipoVenta))
+            comando.Parameters.AddWithValue("@PCOTIZACION1", ValorSql(cotizacion1))
+            comando.Parameters.AddWithValue("@PCOTIZACION2", ValorSql(cotizacion2))
+            comando.Parameters.AddWithValue("@PTOTALEXENTA", ValorSql(total_exenta))
+            comando.Parameters.AddWithValue("@PTOTALGRAVADA", ValorSql(total_gravada))
+            comando.Parameters.AddWithValue("@PTOTALIVA", ValorSql(total_iva))
+            comando.Parameters.AddWithValue("@PTOTALDESCUENTO", ValorSql(total_descuento))
+            comando.Parameters.AddWithValue("@PCOMISIONPROFESIONAL", ValorSql(comisionprofesional))
+            comando.Parameters.AddWithValue("@PPROMEDIOCOMISION", ValorSql(promedioComision))
+            comando.Parameters.AddWithValue("@PCODPEDIDO", ValorSql(codPedido))
+            comando.Parameters.AddWithValue("@PCUOTAS", ValorSql(cuotas))
             dr = comando.ExecuteReader()
             If dr.HasRows Then
                 dr.Read()
@@ -191,13 +204,15 @@ Partial Public Class Ventas
                 If existe = 0 Then
                     sql = ""
                     sql = "INSERT INTO PRODUCTOSUCURSAL(CODPRODUCTO, CODSUCURSAL, CANTIDAD, STOCKINICIAL, ULTIMOINVENTARIO, FECGRA) VALUES (" &
-                        detalles.Rows(fila)("Codproducto") & ", " & codSucursal & ", " & strCantidad & " *-1, 0, '" & fechaVenta & "', GETDATE())"
+                        detalles.Rows(fila)("Codproducto") & ", " & codSucursal & ", " & strCantidad & " *-1, 0, @PFECHAVENTA, GETDATE())"
                 Else
                     sql = ""
                     sql = "UPDATE PRODUCTOSUCURSAL SET CANTIDAD = CANTIDAD - " & strCantidad & " " & "WHERE CODSUCURSAL = " & codSucursal &
                         " AND CODPRODUCTO = " & detalles.Rows(fila)("Codproducto") & ""
                 End If
                 comando.CommandText = sql
+                comando.Parameters.Clear()
+                comando.Parameters.AddWithValue("@PFECHAVENTA", fechaVenta)
                 comando.ExecuteNonQuery()
             Next
 
