@@ -379,11 +379,11 @@ Public Class MineNexConfig
 
             da = New SqlClient.SqlDataAdapter(cmd)
 
-            ' Exceptions are swallowed, so a failed query returns an empty table.
+            ' A failed query shows the error and returns an empty table.
             da.Fill(dtCodigo)
 
         Catch ex As Exception
-
+            MsgBox(ex.ToString)
         Finally
             ser.Cerrar(sqlc)
         End Try
