@@ -382,6 +382,7 @@ Public Class DiasHabilesMes
                     Principal.Mensaje("Registro no fue Eliminado")
                 End If
             End If
+            msg.Dispose()
         End If
         Me.cmdNuevo.Focus()
     End Sub
