@@ -441,6 +441,7 @@ Public Class EscalaVacaciones
                     Principal.Mensaje("Registro no fue Eliminado")
                 End If
             End If
+            frm.Dispose()
         End If
         Me.cmdNuevo.Focus()
     End Sub
