@@ -228,15 +228,15 @@ End Sub
 				msg.lblMensaje.Text = "¿Está seguro de eliminar todos los registros?"
 				msg.ShowDialog()
 				If msg.DialogResult = Windows.Forms.DialogResult.Yes Then
-					' The second argument is the note code in TextBox2.Tag, which is 0 unless a
-					' grid row was clicked.
-					If datosLegajo.Eliminar(Val(TextBox1.Tag), Val(TextBox2.Tag)) Then
+					' The second argument is 0, so every note of the employee is deleted.
+					If datosLegajo.Eliminar(Val(TextBox1.Tag), 0) Then
 						Mensaje("Registros Eliminados")
 						Me.CargarLegajo()
 					Else
 						Mensaje("Registro no fue Eliminado")
 					End If
 				End If
+				msg.Dispose()
 			End If
 			' The editor is reset whatever the answer or outcome.
 			Me.AgregarNuevoLegajo()
@@ -534,7 +534,7 @@ End Sub
 							Mensaje("Registro no fue Eliminado")
 						End If
 					Catch ex As Exception
-						Mensaje("Seleccione una Linea!")
+						Mensaje(ex.Message)
 					End Try
 					estadoDetalle = 0
 				Else

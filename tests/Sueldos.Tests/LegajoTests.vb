@@ -31,6 +31,13 @@ Public Class LegajoTests
         Assert.Equal("L2", Ctl(f, "TextBox1").Text)
         Pulsar(f, "cmdReporte")
         Assert.Equal(1, FilasDelInforme())
+        ' Eliminar deletes every note of the employee, also after a note was clicked.
+        Pulsar(f, "cmdPrimero")
+        Ctl(f, "TextBox2").Text = "Vuelve tarde"
+        Pulsar(f, "Volcar2")
+        Fila(f, "dgLegajo", 0)
+        Pulsar(f, "cmdEliminar")
+        Assert.Equal(0, CInt(Valor(notas)))
         f.Close()
     End Sub
 End Class
