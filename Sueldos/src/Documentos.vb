@@ -262,13 +262,14 @@ Public Class Documentos
             mensaje.lblMensaje.Text = "¿Está seguro de eliminar todos los registros?"
             mensaje.ShowDialog()
             If mensaje.DialogResult = Windows.Forms.DialogResult.Yes Then
-                If sentDocumento.Eliminar(Val(TextBox1.Tag), Val(TextBox2.Tag)) = True Then
+                If sentDocumento.Eliminar(Val(TextBox1.Tag), 0) = True Then
                     Principal.Mensaje("Registros Eliminados")
                     Me.CargarDocumento()
                 Else
                     Principal.Mensaje("Registro no fue Eliminado")
                 End If
             End If
+            mensaje.Dispose()
         End If
         ' Runs even when the deletion is declined, clearing the edit area.
         AgregarNuevoDocumento()
@@ -629,7 +630,7 @@ Public Class Documentos
                     Principal.Mensaje("Registro no fue Eliminado")
                 End If
             Catch ex As Exception
-                Principal.Mensaje("Seleccione una Linea!")
+                Principal.Mensaje(ex.Message)
             End Try
             estadoDetalle = 0
         Else

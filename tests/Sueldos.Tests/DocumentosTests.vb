@@ -39,6 +39,13 @@ Public Class DocumentosTests
         Assert.Equal("D2", Ctl(f, "TextBox1").Text)
         Pulsar(f, "cmdReporte")
         Assert.Equal(1, FilasDelInforme())
+        ' Eliminar deletes every document of the employee, also after a document was clicked.
+        Pulsar(f, "cmdPrimero")
+        Ctl(f, "TextBox2").Text = "Cédula"
+        Pulsar(f, "Volcar2")
+        Fila(f, "dgDocumento", 0)
+        Pulsar(f, "cmdEliminar")
+        Assert.Equal(0, Leer("SELECT * FROM DOCUMENTO WHERE CODEMPLEADO = " & e1).Rows.Count)
         f.Close()
     End Sub
 End Class
