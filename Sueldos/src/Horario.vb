@@ -231,6 +231,7 @@ Public Class Horario
                     Call Mensaje("Registro no fue Eliminado")
                 End If
             End If
+            formulario.Dispose()
         End If
         AgregarNuevosHorarios()
     End Sub
@@ -600,7 +601,7 @@ Public Class Horario
                     Call Mensaje("Registro no fue Eliminado")
                 End If
             Catch ex As Exception
-                Call Mensaje("Seleccione una Linea!")
+                Call Mensaje(ex.Message)
             End Try
             estadoDetalle = 0
         Else
