@@ -406,6 +406,7 @@ Public Class SalariosMinimos
                     Mensaje("Registro no fue Eliminado")
                 End If
             End If
+            frm.Dispose()
         End If
         cmdNuevo.Focus()
     End Sub
