@@ -411,6 +411,7 @@ Partial Public Class Empleado
                     Mensaje("Registro no fue Eliminado")
                 End If
             End If
+            F.Dispose()
         End If
         ' Focus returns to cmdNuevo whether the record was deleted, kept or never loaded.
         Me.cmdNuevo.Focus()
