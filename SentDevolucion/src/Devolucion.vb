@@ -71,8 +71,8 @@ Public Class Devolucion
             ' new code to the reader below.
             sql = "DECLARE @EXISTE INTEGER, @CONDICION INTEGER, @NUMEROCOMPROBANTE INTEGER, @NUMORDEN INTEGER, @CODIGO AS NUMERIC(18) " & _
                   "SET @CODIGO = (SELECT ISNULL(MAX(CODDEVOLUCION), 0) + 1 FROM DEVOLUCION) " & _
-                  "SET  @CONDICION = 10 SET @NUMORDEN = (SELECT ISNULL(D.ULTIMO+1,1) AS ULTIMO FROM DETPC D " & _
-                    "WHERE D.CODEMPRESA = " & codigo_empresa & " AND D.CODSUCURSAL = " & codigo_sucursal & " AND D.IP = @IP AND D.CODCOMPROBANTE = " & codigo_comprobante & ") " & _
+                  "SET  @CONDICION = 10 SET @NUMORDEN = ISNULL((SELECT ISNULL(D.ULTIMO+1,1) AS ULTIMO FROM DETPC D " & _
+                    "WHERE D.CODEMPRESA = " & codigo_empresa & " AND D.CODSUCURSAL = " & codigo_sucursal & " AND D.IP = @IP AND D.CODCOMPROBANTE = " & codigo_comprobante & "), 1) " & _
                     "WHILE @CONDICION = 10 " & _
                     "	BEGIN " & _
                     "		SELECT @EXISTE=ISNULL(MAX(CODDEVOLUCION),0) FROM DEVOLUCION " & _
