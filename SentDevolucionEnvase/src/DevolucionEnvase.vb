@@ -45,8 +45,8 @@ Public Class DevolucionEnvase
                   "@CODIGO AS NUMERIC(18) " &
                   "SET @CODIGO = (SELECT ISNULL(MAX(CODDEVOLUCION), 0) + 1 FROM DEVOLUCIONENVASE) " &
                   "SET  @CONDICION = 10 " &
-                  "SET @NUMORDEN = (SELECT ISNULL(D.ULTIMO+1,1) AS ULTIMO FROM DETPC D WHERE D.CODEMPRESA = " & codEmpresa & " " &
-                  "AND D.CODSUCURSAL = " & codSucursal & " AND D.IP = @IP AND D.CODCOMPROBANTE = " & codComprobante & ") " &
+                  "SET @NUMORDEN = ISNULL((SELECT ISNULL(D.ULTIMO+1,1) AS ULTIMO FROM DETPC D WHERE D.CODEMPRESA = " & codEmpresa & " " &
+                  "AND D.CODSUCURSAL = " & codSucursal & " AND D.IP = @IP AND D.CODCOMPROBANTE = " & codComprobante & "), 1) " &
                   "WHILE @CONDICION = 10 " &
                       "BEGIN " &
                            "SELECT @EXISTE=ISNULL(MAX(CODDEVOLUCION),0) FROM DEVOLUCIONENVASE " &
