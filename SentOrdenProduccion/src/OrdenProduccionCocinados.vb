@@ -57,11 +57,11 @@ Public Class OrdenProduccionCocinados
                   "       @CODIGO AS NUMERIC(18) " & vbCrLf & _
                   "       SET @CODIGO = (SELECT ISNULL(MAX(CODORDENPROD), 0) + 1 FROM ORDENPRODCOCINADO) " & vbCrLf & _
                   "       SET @CONDICION = 10 " & vbCrLf & _
-                  "       SET @NUMORDEN = (SELECT ISNULL(D.ULTIMO+1, 1) AS ULTIMO FROM DETPC D " & vbCrLf & _
+                  "       SET @NUMORDEN = ISNULL((SELECT ISNULL(D.ULTIMO+1, 1) AS ULTIMO FROM DETPC D " & vbCrLf & _
                   "       WHERE D.CODEMPRESA = " & codEmpresa & " " & vbCrLf & _
                   "       AND D.CODSUCURSAL = " & codSucursalPertenece & " " & vbCrLf & _
                   "       AND D.IP = @IP " & vbCrLf & _
-                  "       AND D.CODCOMPROBANTE = " & codComprobante & ") " & vbCrLf & _
+                  "       AND D.CODCOMPROBANTE = " & codComprobante & "), 1) " & vbCrLf & _
                   "       WHILE @CONDICION = 10 " & vbCrLf & _
                   "	    BEGIN " & vbCrLf & _
                   "		    SELECT @EXISTE=ISNULL(MAX(CODORDENPROD),0) FROM ORDENPRODCOCINADO " & vbCrLf & _
