@@ -87,6 +87,13 @@ Public Class Funcion
         Return Numero(cmd.ExecuteScalar())
     End Function
 
+    ' The highest code of tabla, read inside the caller's transaction and locked until it ends, so
+    ' that two saves at once can't both take the next code.
+    Public Function MaximoBloqueado(ByVal campo As String, ByVal tabla As String, ByVal tr As SqlTransaction) As Long
+        Dim cmd As New SqlCommand("SELECT ISNULL(MAX(" & campo & "), 0) FROM " & tabla & " WITH (UPDLOCK, HOLDLOCK)", tr.Connection, tr)
+        Return Numero(cmd.ExecuteScalar())
+    End Function
+
     Private Function Numero(ByVal valor As Object) As Long
         If valor Is Nothing OrElse IsDBNull(valor) Then Return 0
         Return CLng(valor)

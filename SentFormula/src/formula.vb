@@ -41,8 +41,7 @@ Public Class formula
             iCmd.Transaction = myTrans
 
             ' The new code is the current maximum plus one, so a maximum of 41 gives 42.
-            iCmd.CommandText = "SELECT ISNULL(MAX(CODFORMULA), 0) FROM PRODUCCIONFORMULA WITH (UPDLOCK, HOLDLOCK)"
-            Dim CODFORMULA As Long = CLng(iCmd.ExecuteScalar()) + 1
+            Dim CODFORMULA As Long = sentFuncion.MaximoBloqueado("CODFORMULA", "PRODUCCIONFORMULA", myTrans) + 1
 
             sql = ""
             sql = "INSERT INTO PRODUCCIONFORMULA(CodFormula, CodUsuario, Codempresa, CodProductoTerminado,Fecha, FecGra) VALUES (" & CODFORMULA & ", " & CODUSUARIO & ", '" & CODEMPRESA & "', @CodProducto, @Fecha, GETDATE())"

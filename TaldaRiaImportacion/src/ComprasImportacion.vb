@@ -114,9 +114,7 @@ Public Class ComprasImportacion
         Dim cod_ordencompra As Long
         ' First CODDETORDEN for the linked purchase orders. The loop below hands out consecutive
         ' numbers from here: a max of 40 gives 41, 42, 43 for three rows.
-        cmd.Parameters.Clear()
-        cmd.CommandText = "SELECT ISNULL(MAX(CODDETORDEN),0) FROM COMPRASORDENCOMPRA WITH (UPDLOCK, HOLDLOCK)"
-        cod_ordencompra = CLng(cmd.ExecuteScalar())
+        cod_ordencompra = max.MaximoBloqueado("CODDETORDEN", "COMPRASORDENCOMPRA", myTrans)
         If cod_ordencompra = 0 Then
             cod_ordencompra = 1
         Else
@@ -657,9 +655,7 @@ Public Class ComprasImportacion
         Dim cod_ordencompra As Long
         ' Linked orders are renumbered from MAX+1 on each edit, so their CODDETORDEN values change
         ' every time the purchase is saved.
-        cmd.Parameters.Clear()
-        cmd.CommandText = "SELECT ISNULL(MAX(CODDETORDEN),0) FROM COMPRASORDENCOMPRA WITH (UPDLOCK, HOLDLOCK)"
-        cod_ordencompra = CLng(cmd.ExecuteScalar())
+        cod_ordencompra = max.MaximoBloqueado("CODDETORDEN", "COMPRASORDENCOMPRA", myTrans)
         If cod_ordencompra = 0 Then
             cod_ordencompra = 1
         Else
