@@ -20,6 +20,7 @@ Public Class FormulaBalanceado
     Dim ser As New ABD
     Dim dtCodigo As New DataTable("CODIGO")
     Dim dtDescripcion As New DataTable("DESCRIPCION")
+    Dim dtDetalle As New DataTable("DETALLE")
     Dim dtProducto As New DataTable("PRODUCTO")
     Dim sql As String
     Dim cmd As New SqlCommand
@@ -349,7 +350,7 @@ Public Class FormulaBalanceado
     ''' <returns>Retorna Datatable</returns>
     ''' <remarks></remarks>
     Public Function DsRecorrerDetalle(ByVal codigo As Long) As DataTable
-        dtDescripcion.Rows.Clear()
+        dtDetalle.Rows.Clear()
         ser.Abrir(sqlc)
         sql = ""
         ' A null average cost is returned as 0. Lines come back in CODLINEA order, which matches
@@ -363,13 +364,13 @@ Public Class FormulaBalanceado
             cmd.Connection = sqlc
             cmd.CommandText = sql
             da = New SqlDataAdapter(cmd)
-            da.Fill(dtDescripcion)
+            da.Fill(dtDetalle)
         Catch ex As Exception
 
         Finally
             ser.Cerrar(sqlc)
         End Try
-        Return dtDescripcion
+        Return dtDetalle
     End Function
 
     ''' <summary>

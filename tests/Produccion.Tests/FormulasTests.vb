@@ -64,6 +64,21 @@ Public Class FormulasTests
     End Sub
 
     <Fact>
+    Public Sub Balanceado_conserva_la_cabecera_al_leer_el_detalle()
+        Const e As Long = 4514
+        Empresa(e) : Producto(451401, e) : Producto(451402, e) : Producto(451403, e)
+        Dim b As New SentFormula.FormulaBalanceado
+        Assert.True(b.Insertar(451401, Hoy, "97", 1, e, e, Lineas({451402, "60", e}, {451403, "40", e}), e, "1", "1"))
+        Dim codigo As Long = CLng(b.DsRecorrerCodigo(e).Rows(0)(0))
+        Dim cabecera As DataTable = b.DsRecorrerDescripcion(codigo)
+        Dim detalle As DataTable = b.DsRecorrerDetalle(codigo)
+        Assert.Equal(1, cabecera.Rows.Count)
+        Assert.Equal(97D, CDec(cabecera.Rows(0)("RENDIMIENTO")))
+        Assert.Equal(2, detalle.Rows.Count)
+        Assert.False(detalle.Columns.Contains("RENDIMIENTO"))
+    End Sub
+
+    <Fact>
     Public Sub Formula_de_fabrica_se_activa_y_desactiva_en_su_propia_tabla()
         Const e As Long = 4512
         Empresa(e) : Producto(451201, e) : Producto(451202, e) : Producto(451203, e)
