@@ -135,9 +135,10 @@ Public Class OrdenProduccion
                 cmd.Parameters.AddWithValue("@CODFORMULA", dtProductos.Rows(i)("CODFORMULA"))
                 cmd.ExecuteNonQuery()
 
-                ' Every raw-material row is inserted, and its stock deducted, once for each
-                ' product row. Two products and three raw materials give six inserts.
-                For ii = 0 To dtMateriaPrima.Rows.Count - 1
+                ' The raw materials are the whole order's, so each row is inserted, and its stock
+                ' deducted, once, with the first product row. Two products and three raw materials
+                ' give three inserts.
+                For ii = 0 To If(i = 0, dtMateriaPrima.Rows.Count - 1, -1)
 
                     '  ORDEN PRODUCCION MATERIA PRIMA
                     cantidad = dtMateriaPrima.Rows(ii)("CANTIDAD")

@@ -48,6 +48,24 @@ Public Class OrdenProduccionTests
     End Sub
 
     <Fact>
+    Public Sub Orden_con_dos_productos_consume_cada_materia_prima_una_vez()
+        Const e As Long = 4523, s As Long = 45231, c As Long = 45231
+        Empresa(e) : Producto(452301, e) : Producto(452302, e) : Producto(452303, e) : Producto(452304, e)
+        Stock(452303, s, 100) : Stock(452304, s, 50)
+        Comprobante(c, e, s)
+        Dim o As New SentOrdenProduccion.OrdenProduccion
+        Dim productos As DataTable = Tabla("CODPRODUCTO,LIN,CANTIDAD,COSTO,CODFORMULA", {452301, 1, "10", "2", 1}, {452302, 2, "5", "3", 2})
+        Dim codigo As Long = o.Insertar(s, s, c, e, Hoy, "", e, "1", "1", productos, MateriaPrima({452303, s, 1, "6", "3"}, {452304, s, 2, "4", "2"}), IP, e, e)
+        Assert.Equal(94D, Existencia(452303, s))
+        Assert.Equal(46D, Existencia(452304, s))
+        Dim usada As DataTable = o.DsRecorrerMateriaPrima(codigo)
+        Assert.Equal(2, usada.Rows.Count)
+        Assert.True(o.Eliminar(codigo, "1", s, c, e, Hoy, "", e, "1", "1", Nothing, usada, IP, e, e))
+        Assert.Equal(100D, Existencia(452303, s))
+        Assert.Equal(50D, Existencia(452304, s))
+    End Sub
+
+    <Fact>
     Public Sub Orden_de_cocinados_consume_materia_prima_y_su_ingreso_suma_el_producto()
         Const e As Long = 4521, s As Long = 45211, c As Long = 45211, ci As Long = 45212
         Empresa(e) : Producto(452101, e) : Producto(452102, e) : Producto(452103, e)
