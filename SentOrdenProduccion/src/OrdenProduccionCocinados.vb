@@ -137,10 +137,10 @@ Public Class OrdenProduccionCocinados
 
                 'INSERTAR EN TABLA DE MATERIAPRIMA
 
-                For ii = 0 To dtMateriaPrima.Rows.Count - 1
-                    ' The whole raw material table is written again for each product row, under
-                    ' that product's code. With 2 products and 3 materials that makes 6 material
-                    ' rows and 6 stock updates.
+                For ii = 0 To If(i = 0, dtMateriaPrima.Rows.Count - 1, -1)
+                    ' The raw materials are the whole order's, so each row is written, and its
+                    ' stock deducted, once, with the first product row. With 2 products and 3
+                    ' materials that makes 3 material rows and 3 stock updates.
                     cantidad = dtMateriaPrima.Rows(ii).Item("CANTIDAD")
                     cantidad = cantidad.Replace(".", "")
                     cantidad = cantidad.Replace(",", ".")

@@ -66,6 +66,20 @@ Public Class OrdenProduccionTests
     End Sub
 
     <Fact>
+    Public Sub Orden_de_cocinados_con_dos_productos_consume_cada_materia_prima_una_vez()
+        Const e As Long = 4524, s As Long = 45241, c As Long = 45241
+        Empresa(e) : Producto(452401, e) : Producto(452402, e) : Producto(452403, e)
+        Stock(452403, s, 100)
+        Comprobante(c, e, s)
+        Dim o As New SentOrdenProduccion.OrdenProduccionCocinados
+        Dim productos As DataTable = Tabla("CODPRODUCTO,LIN,CANTIDAD,COSTO,CODRECETA", {452401, 1, "8", "30", 1}, {452402, 2, "2", "30", 2})
+        Dim orden As Long = o.Insertar(s, s, c, e, Hoy, "", e, "1", "1", productos, MateriaPrima({452403, s, 1, "16", "10"}), IP, e, e, Nothing)
+        Assert.Equal(84D, Existencia(452403, s))
+        Assert.True(o.Eliminar(orden, "1", s, c, e, Hoy, "", e, "1", "1", productos, o.DsRecorrerMateriaPrima(orden), IP, e, e))
+        Assert.Equal(100D, Existencia(452403, s))
+    End Sub
+
+    <Fact>
     Public Sub Orden_de_cocinados_consume_materia_prima_y_su_ingreso_suma_el_producto()
         Const e As Long = 4521, s As Long = 45211, c As Long = 45211, ci As Long = 45212
         Empresa(e) : Producto(452101, e) : Producto(452102, e) : Producto(452103, e)
