@@ -18,6 +18,7 @@ Public Class FormulaFabrica
     Dim dr As SqlDataReader
     Dim da As SqlDataAdapter
     Dim dtDetalle As New DataTable("DETALLE")
+    Dim dtLinea As New DataTable("LINEA")
     Dim i As Integer
     Dim cantidad As String
 
@@ -485,10 +486,9 @@ Public Class FormulaFabrica
     End Function
 
     Function DsRecorrerDetalle(ByVal codigo As Long) As DataTable
-        ' This fills dtDescripcion, the same table DsRecorrerDescripcion returns, so calling one
-        ' empties the rows of the other's result. Only rows are cleared, so Fill adds the columns
-        ' of both queries to the one table.
-        dtDescripcion.Rows.Clear()
+        ' This and DsRecorrerDetalleFabrica share dtLinea, so the header that
+        ' DsRecorrerDescripcion returns is kept.
+        dtLinea.Rows.Clear()
         ser.Abrir(sqlc)
         sql = ""
         ' ISNULL turns a missing average cost into 0, while ULTIMOCOSTO passes through as stored
@@ -504,16 +504,16 @@ Public Class FormulaFabrica
             cmd.Connection = sqlc
             cmd.CommandText = sql
             da = New SqlDataAdapter(cmd)
-            da.Fill(dtDescripcion)
+            da.Fill(dtLinea)
         Catch ex As Exception
         Finally
             ser.Cerrar(sqlc)
         End Try
-        Return dtDescripcion
+        Return dtLinea
     End Function
 
     Function DsRecorrerDetalleFabrica(ByVal codigo As Long) As DataTable
-        dtDescripcion.Rows.Clear()
+        dtLinea.Rows.Clear()
         ser.Abrir(sqlc)
         sql = ""
         sql = "SELECT PFD.CODLINEA, " & _
@@ -527,12 +527,12 @@ Public Class FormulaFabrica
             cmd.Connection = sqlc
             cmd.CommandText = sql
             da = New SqlDataAdapter(cmd)
-            da.Fill(dtDescripcion)
+            da.Fill(dtLinea)
         Catch ex As Exception
         Finally
             ser.Cerrar(sqlc)
         End Try
-        Return dtDescripcion
+        Return dtLinea
     End Function
     Function DsRecorrerDetalleProductos(ByVal codigo As Long) As DataTable
         ' This and DsRecorrerDetalleProductosFabrica run the same query on

@@ -94,8 +94,9 @@ Public Class FormulasTests
         Assert.Equal({0}, Estados("PRODUCCIONFORMULAFABRICA", e))
 
         Assert.True(f.ModificarFabrica(codigo, "Terminador", Hoy, "90", 1, e, e, Lineas({451203, "70", e}, {451202, "5", e}), Tabla("CodProducto,Rendimiento", {451201, "100"}), e, "1", "1"))
-        Assert.Equal("Terminador", f.DsRecorrerDescripcionFabrica(codigo).Rows(0)("CODIGOBARRA"))
+        Dim cabecera As DataTable = f.DsRecorrerDescripcionFabrica(codigo)
         Assert.Equal(2, f.DsRecorrerDetalleFabrica(codigo).Rows.Count)
+        Assert.Equal("Terminador", cabecera.Rows(0)("CODIGOBARRA"))
         Assert.True(f.EliminarFabrica(codigo, 0, e, e))
         Assert.Equal(0, f.DsRecorrerCodigofabrica(e).Rows.Count)
         Assert.Equal(0, Leer("SELECT * FROM PRODUCCIONFORMULAPRODUCTOFABRICA WHERE CODFORMULA = " & codigo).Rows.Count)
