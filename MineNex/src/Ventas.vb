@@ -163,20 +163,32 @@ Partial Public Class Ventas
                 strPorcenComi = strPorcenComi.Replace(".", "")
                 strPorcenComi = strPorcenComi.Replace(",", ".")
                 sql = ""
-                sql = "INSERT INTO VENTASDETALLE(CODPRODUCTO, CODVENTA, CODMONEDA, CANTIDADVENTA, PRECIOVENTABRUTO, PRECIOVENTANETO, PRECIOVENTALISTA, COSTOPROMEDIO, COSTOULTIMO, IVA, [DESC], PORCENCOMI, LINEANUMERO, LINEAPEDIDO) VALUES (" &
-                    detalles.Rows(fila)("Codproducto") & ", " & codVenta & ", " & "" & detalles.Rows(fila)("codmoneda") & ", " & "" &
-                    strCantidad & ", " & "" & strPrecioBruto & ", " & "" & strPrecioNeto & ", " & "" & strPrecioLista & ", " & "" &
-                    strCostoPromedio & ", " & "" & strUltimoCosto & ", " & "" & strPorIva & ", " & "" & strPorDesc & ", " & "" &
-                    strPorcenComi & ", " & fila & " + 1, " & detalles.Rows(fila)("LINEAPEDIDO") & ") "
+                sql = "INSERT INTO VENTASDETALLE(CODPRODUCTO, CODVENTA, CODMONEDA, CANTIDADVENTA, PRECIOVENTABRUTO, PRECIOVENTANETO, PRECIOVENTALISTA, COSTOPROMEDIO, COSTOULTIMO, IVA, [DESC], PORCENCOMI, LINEANUMERO, LINEAPEDIDO) VALUES (@PCODPRODUCTO, " & codVenta & ", @PCODMONEDA, @PCANTIDAD, @PPRECIOBRUTO, @PPRECIONETO, @PPRECIOLISTA, " &
+                    "@PCOSTOPROMEDIO, @PCOSTOULTIMO, @PIVA, @PDESC, @PPORCENCOMI, " & fila & " + 1, @PLINEAPEDIDO) "
                 comando.CommandText = sql
+                comando.Parameters.Clear()
+                comando.Parameters.AddWithValue("@PCODPRODUCTO", detalles.Rows(fila)("Codproducto"))
+                comando.Parameters.AddWithValue("@PCODMONEDA", detalles.Rows(fila)("codmoneda"))
+                comando.Parameters.AddWithValue("@PCANTIDAD", ValorSql(strCantidad))
+                comando.Parameters.AddWithValue("@PPRECIOBRUTO", ValorSql(strPrecioBruto))
+                comando.Parameters.AddWithValue("@PPRECIONETO", ValorSql(strPrecioNeto))
+                comando.Parameters.AddWithValue("@PPRECIOLISTA", ValorSql(strPrecioLista))
+                comando.Parameters.AddWithValue("@PCOSTOPROMEDIO", ValorSql(strCostoPromedio))
+                comando.Parameters.AddWithValue("@PCOSTOULTIMO", ValorSql(strUltimoCosto))
+                comando.Parameters.AddWithValue("@PIVA", ValorSql(strPorIva))
+                comando.Parameters.AddWithValue("@PDESC", ValorSql(strPorDesc))
+                comando.Parameters.AddWithValue("@PPORCENCOMI", ValorSql(strPorcenComi))
+                comando.Parameters.AddWithValue("@PLINEAPEDIDO", detalles.Rows(fila)("LINEAPEDIDO"))
                 comando.ExecuteNonQuery()
             Next
 
             For fila = 0 To detalles.Rows.Count - 1
                 sql = ""
                 sql = "SELECT ISNULL(CODPRODUCTO,0) AS EXISTE, CANTIDAD AS EXISTENCIA FROM PRODUCTOSUCURSAL WHERE CODSUCURSAL = " & codSucursal &
-                    " AND CODPRODUCTO = " & detalles.Rows(fila)("CODPRODUCTO") & ""
+                    " AND CODPRODUCTO = @PCODPRODUCTO"
                 comando.CommandText = sql
+                comando.Parameters.Clear()
+                comando.Parameters.AddWithValue("@PCODPRODUCTO", detalles.Rows(fila)("CODPRODUCTO"))
                 dr = comando.ExecuteReader()
                 existe = 0
                 existencia = 0
@@ -204,15 +216,17 @@ Partial Public Class Ventas
                 If existe = 0 Then
                     sql = ""
                     sql = "INSERT INTO PRODUCTOSUCURSAL(CODPRODUCTO, CODSUCURSAL, CANTIDAD, STOCKINICIAL, ULTIMOINVENTARIO, FECGRA) VALUES (" &
-                        detalles.Rows(fila)("Codproducto") & ", " & codSucursal & ", " & strCantidad & " *-1, 0, @PFECHAVENTA, GETDATE())"
+                        "@PCODPRODUCTO, " & codSucursal & ", @PCANTIDAD *-1, 0, @PFECHAVENTA, GETDATE())"
                 Else
                     sql = ""
-                    sql = "UPDATE PRODUCTOSUCURSAL SET CANTIDAD = CANTIDAD - " & strCantidad & " " & "WHERE CODSUCURSAL = " & codSucursal &
-                        " AND CODPRODUCTO = " & detalles.Rows(fila)("Codproducto") & ""
+                    sql = "UPDATE PRODUCTOSUCURSAL SET CANTIDAD = CANTIDAD - @PCANTIDAD " & "WHERE CODSUCURSAL = " & codSucursal &
+                        " AND CODPRODUCTO = @PCODPRODUCTO"
                 End If
                 comando.CommandText = sql
                 comando.Parameters.Clear()
                 comando.Parameters.AddWithValue("@PFECHAVENTA", fechaVenta)
+                comando.Parameters.AddWithValue("@PCODPRODUCTO", detalles.Rows(fila)("Codproducto"))
+                comando.Parameters.AddWithValue("@PCANTIDAD", Decimal.Parse(strCantidad, Globalization.CultureInfo.InvariantCulture))
                 comando.ExecuteNonQuery()
             Next
 

@@ -239,6 +239,22 @@ Public Class VentasTests
     End Sub
 
     <Fact>
+    Public Sub Insertar_ANTES_guarda_la_linea_que_no_viene_de_un_pedido()
+        Empresa(2019)
+        ' A line typed on the sale, not taken from an order, has no order line.
+        Dim detalles As DataTable = Lineas(2019, "2,5")
+        detalles.Rows(0)("LINEAPEDIDO") = DBNull.Value
+        Dim cod As Long = New Venta().insertar_ANTES(2019, 1, 2019, 2019, 2019, 2019, "", Fecha, "1", "1", "0", "1000", "100", "0", "0", 2019, 0, "1", detalles, Tabla("cuota vencimiento importe"), "1", "PC1", 1, "", "PC1", 2019,
+                                                     "0", "0", 2019, 2019, 2019, 2019, "001", "0", "001", "003")
+        Assert.NotEqual(0L, cod)
+        Dim linea As DataRow = Leer("SELECT CANTIDADVENTA, PORCENCOMI, LINEAPEDIDO FROM VENTASDETALLE WHERE CODVENTA = " & cod).Rows(0)
+        Assert.Equal(2.5D, CDec(linea("CANTIDADVENTA")))
+        Assert.Equal(2.5D, CDec(linea("PORCENCOMI")))
+        Assert.True(IsDBNull(linea("LINEAPEDIDO")))
+        Assert.Equal(7.5D, Stock(201901, 2019))
+    End Sub
+
+    <Fact>
     Public Sub Consultas_de_precio_stock_y_listas()
         Empresa(2009)
         Leer("INSERT INTO PRECIO(CODPRODUCTO, CODEMPRESA, CODSUCURSAL, CODTIPOCLIENTE, CODMONEDA, CODPRIORIDAD, CODLISTA, PRECIOVENTA) VALUES(200901, 2009, 2009, 1, 2009, 1, 2009, 1500)")
