@@ -139,37 +139,43 @@ Partial Public Class Ventas
             ' The cash receipt linked to the sale is found first. Its dependent CAJA rows are
             ' deleted before the CAJAINGRESOS header.
             codingreso = sentFuncion.Validar_Tabla_Sin_Empresa("CODINGRESO", "CAJAFACTURASCOBRADAS", "CODVENTA", cod_venta)
+            ' A receipt that also paid other invoices keeps its payments and header; only this
+            ' sale's link to it is removed.
+            Dim sinOtras As String = " AND NOT EXISTS (SELECT * FROM CAJAFACTURASCOBRADAS WHERE CODINGRESO = @CODINGRESO AND CODVENTA <> @CODVENTA)"
+            cmd.Parameters.Clear()
+            cmd.Parameters.AddWithValue("@CODINGRESO", codingreso)
+            cmd.Parameters.AddWithValue("@CODVENTA", cod_venta)
 
 
             sql = ""
-            sql = "DELETE FROM CAJACHEQUESRECIBIDOS WHERE CODINGRESO = " & codingreso & " "
+            sql = "DELETE FROM CAJACHEQUESRECIBIDOS WHERE CODINGRESO = " & codingreso & sinOtras
             cmd.CommandText = sql
             cmd.ExecuteNonQuery()
 
             sql = ""
-            sql = "DELETE FROM CAJANOTACREDITO WHERE CODINGRESO = " & codingreso & " "
+            sql = "DELETE FROM CAJANOTACREDITO WHERE CODINGRESO = " & codingreso & sinOtras
             cmd.CommandText = sql
             cmd.ExecuteNonQuery()
 
             sql = ""
-            sql = "DELETE FROM CAJATARJETAS WHERE CODINGRESO = " & codingreso & " "
+            sql = "DELETE FROM CAJATARJETAS WHERE CODINGRESO = " & codingreso & sinOtras
             cmd.CommandText = sql
             cmd.ExecuteNonQuery()
 
             sql = ""
-            sql = "DELETE FROM CAJAFORMACOBRO WHERE CODINGRESO = " & codingreso & " "
+            sql = "DELETE FROM CAJAFORMACOBRO WHERE CODINGRESO = " & codingreso & sinOtras
             cmd.CommandText = sql
             cmd.ExecuteNonQuery()
 
             sql = ""
-            ' Rows go by receipt, so every invoice recorded under the same CODINGRESO is removed,
-            ' not only cod_venta.
-            sql = "DELETE FROM CAJAFACTURASCOBRADAS WHERE CODINGRESO = " & codingreso & " "
+            ' Only cod_venta's link is removed; other invoices recorded under the same CODINGRESO
+            ' stay linked to it.
+            sql = "DELETE FROM CAJAFACTURASCOBRADAS WHERE CODINGRESO = " & codingreso & " AND CODVENTA = @CODVENTA"
             cmd.CommandText = sql
             cmd.ExecuteNonQuery()
 
             sql = ""
-            sql = "DELETE FROM CAJAINGRESOS WHERE CODINGRESO = " & codingreso & " "
+            sql = "DELETE FROM CAJAINGRESOS WHERE CODINGRESO = " & codingreso & sinOtras
             cmd.CommandText = sql
             cmd.ExecuteNonQuery()
 

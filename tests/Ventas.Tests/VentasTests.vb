@@ -150,6 +150,24 @@ Public Class VentasTests
     End Sub
 
     <Fact>
+    Public Sub Anular_una_venta_deja_el_cobro_de_las_otras_facturas_del_mismo_recibo()
+        Empresa(2020)
+        Dim detalles As DataTable = Lineas(2020, "1")
+        Dim cod As Long = Vender(2020, detalles, "1", True)
+        Dim otra As Long = Vender(2020, Lineas(2020, "1"), "1")
+        ' The same receipt also paid the other invoice.
+        Dim ingreso As Long = CLng(Valor("SELECT CODINGRESO FROM CAJAFACTURASCOBRADAS WHERE CODVENTA = " & cod))
+        Leer("INSERT INTO CAJAFACTURASCOBRADAS(CODINGRESO, CODVENTA) VALUES(" & ingreso & ", " & otra & ")")
+        Assert.True(New Venta().Anular(cod, 2020, detalles, New Venta().DsRecorrerCuotas(cod), 2020, 2020, "0010020000042", 2020, "1", "1", "15/12/2026", 2020, "Benítez, Ana", "3300", 1))
+        Assert.Equal(1, CInt(Valor("SELECT ESTADO FROM VENTAS WHERE CODVENTA = " & cod)))
+        Assert.Equal(0, Leer("SELECT * FROM CAJAFACTURASCOBRADAS WHERE CODVENTA = " & cod).Rows.Count)
+        Assert.Equal(ingreso, CLng(Valor("SELECT CODINGRESO FROM CAJAFACTURASCOBRADAS WHERE CODVENTA = " & otra)))
+        Assert.Equal(1, Leer("SELECT * FROM CAJAINGRESOS WHERE CODINGRESO = " & ingreso).Rows.Count)
+        Assert.Equal(4, Leer("SELECT * FROM CAJAFORMACOBRO WHERE CODINGRESO = " & ingreso).Rows.Count)
+        Assert.Equal(1, Leer("SELECT * FROM CAJACHEQUESRECIBIDOS WHERE CODINGRESO = " & ingreso).Rows.Count)
+    End Sub
+
+    <Fact>
     Public Sub Anular_una_venta_sin_lineas_la_deja_en_estado_1()
         Empresa(2015)
         Dim cod As Long = Vender(2015, Lineas(2015), "1")
