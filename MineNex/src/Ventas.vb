@@ -72,7 +72,7 @@ Partial Public Class Ventas
                 "@NUMEROCOMPROBANTE VARCHAR(20), " & vbCrLf & "@NUMEROCOMPROBANTE1 AS VARCHAR(20), " & vbCrLf &
                 "@NUMORDEN NUMERIC(18), " & vbCrLf & "@NUMSUCURSAL AS CHAR(3), " & vbCrLf & "@NROTIMBRADO AS CHAR(3) " & vbCrLf &
                 "SET @NUMSUCURSAL = @PNUMSUCURSAL" & vbCrLf &
-                "SET @CODVENTA = (SELECT ISNULL(MAX(CODVENTA),0)+1 FROM VENTAS) SET @CONDICION = 10 " & vbCrLf &
+                "SET @CODVENTA = (SELECT ISNULL(MAX(CODVENTA),0)+1 FROM VENTAS WITH (UPDLOCK, HOLDLOCK)) SET @CONDICION = 10 " & vbCrLf &
                 "SET @NROTIMBRADO = @PNROTIMBRADO " & vbCrLf &
                 "SET @NUMORDEN = ISNULL((SELECT ISNULL(D.ULTIMO + 1,1) AS ULTIMO FROM DETPC D " & vbCrLf &
                 "WHERE D.CODEMPRESA = " & codEmpresa & " " & vbCrLf &
