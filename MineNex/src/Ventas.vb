@@ -237,9 +237,12 @@ Partial Public Class Ventas
                     importe = importe.Replace(",", ".")
                     sql = ""
                     sql = "INSERT INTO FACTURACOBRAR(CODVENTA, CODNUMEROCUOTA, CODUSUARIO, CODEMPRESA, FECHAVCTO, IMPORTECUOTA, SALDOCUOTA, FECGRA) VALUES (" & codVenta &
-                        ", " & detcobranza.Rows(fila)("cuota") & ", " & codUsuario & ", " & "" & codEmpresa & ", '" & detcobranza.Rows(fila)("vencimiento") &
-                        "', " & "" & importe & ", " & importe & ", " & "GETDATE())"
+                        ", @PCUOTA, " & codUsuario & ", " & "" & codEmpresa & ", @PVENCIMIENTO, @PIMPORTE, @PIMPORTE, " & "GETDATE())"
                     comando.CommandText = sql
+                    comando.Parameters.Clear()
+                    comando.Parameters.AddWithValue("@PCUOTA", detcobranza.Rows(fila)("cuota"))
+                    comando.Parameters.AddWithValue("@PVENCIMIENTO", detcobranza.Rows(fila)("vencimiento").ToString())
+                    comando.Parameters.AddWithValue("@PIMPORTE", ValorSql(importe))
                     comando.ExecuteNonQuery()
                 Next
             End If
