@@ -54,7 +54,7 @@ Public Class DevolucionCompra
                   " VALUES " & _
                   "(@CODIGO, " & codigo_moneda & ", " & codigo_usuario & ", " & codigo_empresa & ", " & _
                        codigo_sucursal & ", " & codigo_proveedor & ", " & codigo_comprobante & ", " & _
-                       "@NUMDEVOLUCION,'" & fecha_Devolucion & "', @CODCOMPRA, @COTIZACION1, " & _
+                       "@NUMDEVOLUCION, @FECHADEVOLUCION, @CODCOMPRA, @COTIZACION1, " & _
                        "@COTIZACION2, @TOTALEXENTA, @TOTALGRAVADA, " & _
                        "@TOTALIVA, @TOTALDEVOLUCION, @TOTALDESCUENTO, @PORCENDESCUENTO,GETDATE())" & _
                        "UPDATE DETPC SET ULTIMO =  @NUMDEVOLUCION" & _
@@ -66,6 +66,7 @@ Public Class DevolucionCompra
             cmd.Parameters.Clear()
             cmd.Parameters.AddWithValue("@NUMDEVOLUCION", If(numero_Devolucion, ""))
             cmd.Parameters.AddWithValue("@IP", If(codigo_ip, ""))
+            cmd.Parameters.AddWithValue("@FECHADEVOLUCION", fecha_Devolucion)
             If codcompra = "Null" Then
                 cmd.Parameters.AddWithValue("@CODCOMPRA", DBNull.Value)
             Else
@@ -146,12 +147,13 @@ Public Class DevolucionCompra
                       "BEGIN " & _
                       "   INSERT INTO PRODUCTOSUCURSAL(CODPRODUCTO,CODSUCURSAL,CANTIDAD, " & _
                       "   STOCKINICIAL,ULTIMOINVENTARIO,FECGRA) " & _
-                      "   VALUES(@CODPRODUCTO,@CODSUCURSAL,-1 * @CANTIDAD, 0, '" & fecha_Devolucion & "', GETDATE()) " & _
+                      "   VALUES(@CODPRODUCTO,@CODSUCURSAL,-1 * @CANTIDAD, 0, @FECHADEVOLUCION, GETDATE()) " & _
                       "END " & vbCrLf
 
                 cmd.CommandText = sql
                 cmd.Parameters.Clear()
                 cmd.Parameters.AddWithValue("@PRODUCTO", detalles.Rows(i).Item("Codproducto"))
+                cmd.Parameters.AddWithValue("@FECHADEVOLUCION", fecha_Devolucion)
                 ' An empty or unparsable value throws here. That rolls back the header and every
                 ' line already written.
                 cmd.Parameters.AddWithValue("@CANTIDAD", ValorNumerico(cantidad))

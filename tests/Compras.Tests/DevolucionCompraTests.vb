@@ -45,6 +45,24 @@ Public Class DevolucionCompraTests
     End Sub
 
     <Fact>
+    Public Sub insertar_guarda_la_fecha_de_devolucion_con_cualquier_cultura_del_cliente()
+        Preparar(3330)
+        Dim d As New DalneTix.DevolucionCompra
+        Dim cultura As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Dim cod As Long
+        ' A client with month-first short dates, against the server's day-first ones.
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+        Try
+            cod = d.insertar(3330, 1, 3330, 3330, 3330, 3330, "45", #11/5/2026#, "1", "1", "0", "900", "90", "990", "0", "0", "0",
+                             Renglones({"3332", "1", "990", "900", "900", "900", "10", "0", "0"}), IP)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = cultura
+        End Try
+        Assert.Equal("05/11/2026", d.DsRecorrerDescripcion(cod).Rows(0)("FECHADEVOLUCION"))
+        Assert.Equal("05/11/2026", Valor("SELECT CONVERT(VARCHAR(10), ULTIMOINVENTARIO, 103) FROM PRODUCTOSUCURSAL WHERE CODPRODUCTO = 3332 AND CODSUCURSAL = 3330"))
+    End Sub
+
+    <Fact>
     Public Sub insertar_con_un_importe_invalido_no_deja_nada()
         Preparar(3310)
         Dim d As New DalneTix.DevolucionCompra
