@@ -370,6 +370,8 @@ Public Class Proveedor
             da = New SqlDataAdapter(cmd)
             da.Fill(dtZona)
         Catch ex As Exception
+        Finally
+            ser.Cerrar(sqlc)
         End Try
         Return dtZona
     End Function

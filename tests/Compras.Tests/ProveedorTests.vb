@@ -73,4 +73,21 @@ Public Class ProveedorTests
         Assert.Equal("Vendedor", contactos.Rows(0)("CARGO"))
     End Sub
 
+    ' A lookup hands its connection back to the pool (at most 100 open), so a hundred suppliers kept
+    ' alive after their lookups leave room for the next one.
+    <Fact>
+    Public Sub Zona_devuelve_su_conexion_al_terminar()
+        Leer("INSERT INTO PAIS(CODPAIS, DESPAIS) VALUES(3130, 'Paraguay') " &
+             "INSERT INTO DEPARTAMENTO(CODDEPARTAMENTO, DESDEPARTAMENTO, CODPAIS, CODEMPRESA) VALUES(3130, 'Central', 3130, 3130) " &
+             "INSERT INTO ZONA(CODZONA, NUMZONA, DESZONA, CODDEPARTAMENTO, CODEMPRESA) VALUES(3130, 'Z1', 'Norte', 3130, 3130) " &
+             "INSERT INTO CIUDAD(CODCIUDAD, NUMCIUDAD, DESCIUDAD, CODZONA, CODEMPRESA) VALUES(3130, 'LU', 'Luque', 3130, 3130)")
+        Dim proveedores As New List(Of SentProiveedor.Proveedor)
+        For i As Integer = 1 To 100
+            proveedores.Add(New SentProiveedor.Proveedor)
+            proveedores(proveedores.Count - 1).Zona(3130)
+        Next
+        Assert.Equal("Luque / Norte / Central / Paraguay", New SentProiveedor.Proveedor().Zona(3130).Rows(0)("DESCRIPCION"))
+        GC.KeepAlive(proveedores)
+    End Sub
+
 End Class
