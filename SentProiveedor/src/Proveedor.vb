@@ -421,6 +421,8 @@ Public Class Proveedor
             da.Fill(dtContacto)
         Catch ex As Exception
             MsgBox(ex.ToString)
+        Finally
+            ser.Cerrar(sqlc)
         End Try
         Return dtContacto
     End Function

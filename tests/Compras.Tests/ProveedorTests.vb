@@ -90,4 +90,17 @@ Public Class ProveedorTests
         GC.KeepAlive(proveedores)
     End Sub
 
+    <Fact>
+    Public Sub CargoContacto_devuelve_su_conexion_al_terminar()
+        Leer("INSERT INTO CARGOCONTACTO(CODCARGO, DESCARGO) VALUES(3140, 'Cobrador') " &
+             "INSERT INTO NOMBRECONTACTO(NUMCONTACTO, DESNOMBRECONTACTO, CODCARGO, CODPROVEEDOR, CODEMPRESA) VALUES('1', 'Zulma', 3140, 3140, 3140)")
+        Dim proveedores As New List(Of SentProiveedor.Proveedor)
+        For i As Integer = 1 To 100
+            proveedores.Add(New SentProiveedor.Proveedor)
+            proveedores(proveedores.Count - 1).CargoContacto(3140, 3140)
+        Next
+        Assert.Equal("Zulma", New SentProiveedor.Proveedor().CargoContacto(3140, 3140).Rows(0)("NOMBRE"))
+        GC.KeepAlive(proveedores)
+    End Sub
+
 End Class
