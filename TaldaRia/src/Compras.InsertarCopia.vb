@@ -16,13 +16,22 @@ Partial Public Class Compras
                   "NUMCOMPRA, FECHACOMPRA, NUMRESPONSABLE, RES_CODEMPRESA, COTIZACION1, COTIZACION2, " & _
                   "TOTALEXENTA, TOTALGRAVADA, TOTALIVA, TOTALCOMPRA,TOTALDESCUENTO, BASEIMPONIBLE, " & _
                   "FECGRA, CODTIPOGASTODET, CODCENTRO, MODALIDADPAGO, IMPORTACION,NROTIMBRADO,IMPORTERETENCION)  " & _
-                  "VALUES (@CODCOMPRA," & codigo_moneda & ", " & codigo_usuario & ", " & codigo_empresa & ", " & codigo_sucursal & ", " & codigo_proveedor & ", " & codigo_comprobante & ", '" & Replace(numero_compra, "'", "''") & "', @P_FECHACOMPRA, '" & Replace(numresponsable, "'", "''") & "', " & codigo_empresa & ", " & cotizacion1 & ", " & cotizacion2 & ", " & total_exenta & ", " & total_gravada & ", " & total_iva & ", " & total_compra & ", " & total_descuento & ", " & baseImponible & ", GETDATE(), " & codigo_tipogastodet & ", " & codigo_centrocosto & ", " & modalidadPago & ", 0, @P_NROTIMBRADO, " & importeRetencion & ") SELECT @CODCOMPRA AS CODCOMPRA "
+                  "VALUES (@CODCOMPRA," & codigo_moneda & ", " & codigo_usuario & ", " & codigo_empresa & ", " & codigo_sucursal & ", " & codigo_proveedor & ", " & codigo_comprobante & ", '" & Replace(numero_compra, "'", "''") & "', @P_FECHACOMPRA, '" & Replace(numresponsable, "'", "''") & "', " & codigo_empresa & ", @P_COTIZACION1, @P_COTIZACION2, @P_TOTALEXENTA, @P_TOTALGRAVADA, @P_TOTALIVA, @P_TOTALCOMPRA, @P_TOTALDESCUENTO, @P_BASEIMPONIBLE, GETDATE(), " & codigo_tipogastodet & ", " & codigo_centrocosto & ", " & modalidadPago & ", 0, @P_NROTIMBRADO, @P_IMPORTERETENCION) SELECT @CODCOMPRA AS CODCOMPRA "
 
             Dim codcompra As Long = 0
 
             cmd.Parameters.Clear()
             cmd.Parameters.AddWithValue("@P_FECHACOMPRA", fecha_compra)
             cmd.Parameters.AddWithValue("@P_NROTIMBRADO", nrotimbrado)
+            cmd.Parameters.AddWithValue("@P_COTIZACION1", ValorDecimal(cotizacion1))
+            cmd.Parameters.AddWithValue("@P_COTIZACION2", ValorDecimal(cotizacion2))
+            cmd.Parameters.AddWithValue("@P_TOTALEXENTA", ValorDecimal(total_exenta))
+            cmd.Parameters.AddWithValue("@P_TOTALGRAVADA", ValorDecimal(total_gravada))
+            cmd.Parameters.AddWithValue("@P_TOTALIVA", ValorDecimal(total_iva))
+            cmd.Parameters.AddWithValue("@P_TOTALCOMPRA", ValorDecimal(total_compra))
+            cmd.Parameters.AddWithValue("@P_TOTALDESCUENTO", ValorDecimal(total_descuento))
+            cmd.Parameters.AddWithValue("@P_BASEIMPONIBLE", ValorDecimal(baseImponible))
+            cmd.Parameters.AddWithValue("@P_IMPORTERETENCION", ValorDecimal(importeRetencion))
             cmd.CommandText = sql
             dr = cmd.ExecuteReader
 
@@ -87,6 +96,18 @@ Partial Public Class Compras
                 If detalle = "" Then detalle = "0"
 
                 cmd.Parameters.AddWithValue("@P_FECHAVCTO" & i, detalles.Rows(i)("FechaVcto") & "")
+                cmd.Parameters.AddWithValue("@P_CODPRODUCTO" & i, detalles.Rows(i)("Codproducto"))
+                cmd.Parameters.AddWithValue("@P_COSTOBRUTO" & i, ValorDecimal(costoBruto))
+                cmd.Parameters.AddWithValue("@P_COSTOPROMEDIO" & i, ValorDecimal(costo_promedio))
+                cmd.Parameters.AddWithValue("@P_COSTOPPMAESTRO" & i, ValorDecimal(costoppmaestro))
+                cmd.Parameters.AddWithValue("@P_CANTIDAD" & i, ValorDecimal(cantidad))
+                cmd.Parameters.AddWithValue("@P_IVA" & i, ValorDecimal(poriva))
+                cmd.Parameters.AddWithValue("@P_COSTO" & i, ValorDecimal(costo))
+                cmd.Parameters.AddWithValue("@P_PRECIOMAY" & i, ValorDecimal(mayorista))
+                cmd.Parameters.AddWithValue("@P_PRECIOMIN" & i, ValorDecimal(detalle))
+                cmd.Parameters.AddWithValue("@P_ACTUALIZARSTOCK" & i, detalles.Rows(i)("ActualizarStock"))
+                cmd.Parameters.AddWithValue("@P_ULTIMOCOSTO" & i, ValorDecimal(ultimocosto))
+                cmd.Parameters.AddWithValue("@P_COSTOPP" & i, ValorDecimal(costopp1))
 
                 sql = sql & " " & "INSERT INTO COMPRASDETALLE(" & _
                                 "CODPRODUCTO, " & _
@@ -104,34 +125,34 @@ Partial Public Class Compras
                                 "ACTUALIZARSTOCK, " & _
                                 "FECHAVCTO) " & _
                                 "VALUES (" & _
-                                detalles.Rows(i)("Codproducto") & ", " & _
+                                "@P_CODPRODUCTO" & i & ", " & _
                                 codcompra & ", " & _
-                                "" & costoBruto & ", " & _
-                                costo_promedio & ", " & _
-                                costoppmaestro & "," & _
-                                "" & cantidad & ", " & _
-                                "" & poriva & ", " & _
-                                "" & costo & ",GETDATE(), " & _
-                                "" & mayorista & ", " & _
-                                "" & detalle & ", " & _
+                                "@P_COSTOBRUTO" & i & ", " & _
+                                "@P_COSTOPROMEDIO" & i & ", " & _
+                                "@P_COSTOPPMAESTRO" & i & "," & _
+                                "@P_CANTIDAD" & i & ", " & _
+                                "@P_IVA" & i & ", " & _
+                                "@P_COSTO" & i & ",GETDATE(), " & _
+                                "@P_PRECIOMAY" & i & ", " & _
+                                "@P_PRECIOMIN" & i & ", " & _
                                 "" & i & ", " & _
-                                detalles.Rows(i)("ActualizarStock") & "," & _
+                                "@P_ACTUALIZARSTOCK" & i & "," & _
                                 "@P_FECHAVCTO" & i & ") " & vbNewLine
 
                 'ACTUALIZAMOS ULTIMO COSTO Y COSTO PONDERADO
                 sql = sql & " " & _
                         "UPDATE PRODUCTOS SET COSTOANTERIOR = ULTIMOCOSTO, " & _
-                        "ULTIMOCOSTO = " & ultimocosto & ", " & _
-                        "COSTOPP = " & costopp1 & " " & _
-                        "WHERE CODPRODUCTO = " & detalles.Rows(i)("Codproducto") & " " & _
+                        "ULTIMOCOSTO = @P_ULTIMOCOSTO" & i & ", " & _
+                        "COSTOPP = @P_COSTOPP" & i & " " & _
+                        "WHERE CODPRODUCTO = @P_CODPRODUCTO" & i & " " & _
                         "" & vbNewLine
 
                 If detalles.Rows(i)("ActualizarStock") = "1" Then
                     sql = sql & " " & _
-                           "SET @CODPRODUCTO = " & detalles.Rows(i)("Codproducto") & " " & _
+                           "SET @CODPRODUCTO = @P_CODPRODUCTO" & i & " " & _
                            "SET @CODSUCURSAL = " & codigo_sucursal & " " & _
                            "SET @FECHA = @P_FECHACOMPRA " & _
-                           "SET @CANTIDAD  = " & cantidad & " " & _
+                           "SET @CANTIDAD  = @P_CANTIDAD" & i & " " & _
                            "IF EXISTS(SELECT CODPRODUCTO " & _
                            "         FROM PRODUCTOSUCURSAL " & _
                            "         WHERE CODPRODUCTO = @CODPRODUCTO AND CODSUCURSAL = @CODSUCURSAL) " & _
@@ -160,9 +181,11 @@ Partial Public Class Compras
                 sql = ""
                 sql = "INSERT INTO FACTURAPAGAR(CODCOMPRA, NUMEROCUOTA, CODUSUARIO, CODEMPRESA, FECHAVCTO, " & _
                       "IMPORTECUOTA, SALDOCUOTA, FECGRA) " & _
-                      "VALUES (" & codcompra & ", " & detpaganza.Rows(i)("cuota") & ", " & codigo_usuario & ", " & codigo_empresa & ", @P_VENCIMIENTO, " & importe & ", " & importe & ",GETDATE())"
+                      "VALUES (" & codcompra & ", @P_CUOTA, " & codigo_usuario & ", " & codigo_empresa & ", @P_VENCIMIENTO, @P_IMPORTE, @P_IMPORTE,GETDATE())"
                 cmd.Parameters.Clear()
                 cmd.Parameters.AddWithValue("@P_VENCIMIENTO", detpaganza.Rows(i)("vencimiento") & "")
+                cmd.Parameters.AddWithValue("@P_CUOTA", detpaganza.Rows(i)("cuota"))
+                cmd.Parameters.AddWithValue("@P_IMPORTE", ValorDecimal(importe))
                 cmd.CommandText = sql
                 cmd.ExecuteNonQuery()
             Next
@@ -179,9 +202,12 @@ Partial Public Class Compras
                      " SET @NUMERO = (SELECT ISNULL(MAX(NROORDEN), 0) + 1 FROM ORDENPAGO WHERE CODEMPRESA = " & codigo_empresa & " ) " & _
                       "INSERT INTO ORDENPAGO (NROORDEN, CODMONEDA, CODPROVEEDOR, CODSUCURSAL, FECORDEN, CONCEPTO, " & _
                   " IMPORTE, CODUSUARIO, CODEMPRESA, FECGRA, COTIZACION1, COTIZACION2, ESTADO, CODCOMPRA)  " & _
-                  "VALUES (@NUMERO, " & codigo_moneda & ", " & codigo_proveedor & ", " & codigo_sucursal & ",  @P_FECHACOMPRA, '', " & total_compra & ", " & codigo_usuario & "," & codigo_empresa & ", GETDATE(), " & cotizacion1 & ", " & cotizacion2 & ", 0, " & codcompra & ") SELECT @NUMERO AS NUMERO "
+                  "VALUES (@NUMERO, " & codigo_moneda & ", " & codigo_proveedor & ", " & codigo_sucursal & ",  @P_FECHACOMPRA, '', @P_TOTALCOMPRA, " & codigo_usuario & "," & codigo_empresa & ", GETDATE(), @P_COTIZACION1, @P_COTIZACION2, 0, " & codcompra & ") SELECT @NUMERO AS NUMERO "
                 cmd.Parameters.Clear()
                 cmd.Parameters.AddWithValue("@P_FECHACOMPRA", fecha_compra)
+                cmd.Parameters.AddWithValue("@P_TOTALCOMPRA", ValorDecimal(total_compra))
+                cmd.Parameters.AddWithValue("@P_COTIZACION1", ValorDecimal(cotizacion1))
+                cmd.Parameters.AddWithValue("@P_COTIZACION2", ValorDecimal(cotizacion2))
                 cmd.CommandText = sql
                 dr = cmd.ExecuteReader
 
@@ -212,8 +238,15 @@ Partial Public Class Compras
 
                 sql = ""
                 sql = "INSERT INTO COMPRASFORMAPAGO(CODPAGO, CODCOMPRA, CODTIPOPAGO, CODMONEDA, COTIZACION1, COTIZACION2, IMPORTE) " & _
-                      "VALUES(" & detFormaPago.Rows(i)("LIN") & ", " & codcompra & ", " & detFormaPago.Rows(i)("CODTIPOPAGO") & ", " & "" & detFormaPago.Rows(i)("CODMONEDA") & ", " & cotizacionPago1 & ", " & cotizacionPago2 & ", " & "" & importe & ") "
+                      "VALUES(@P_LIN, " & codcompra & ", @P_CODTIPOPAGO, @P_CODMONEDA, @P_COTIZACION1, @P_COTIZACION2, @P_IMPORTE) "
 
+                cmd.Parameters.Clear()
+                cmd.Parameters.AddWithValue("@P_LIN", detFormaPago.Rows(i)("LIN"))
+                cmd.Parameters.AddWithValue("@P_CODTIPOPAGO", detFormaPago.Rows(i)("CODTIPOPAGO"))
+                cmd.Parameters.AddWithValue("@P_CODMONEDA", detFormaPago.Rows(i)("CODMONEDA"))
+                cmd.Parameters.AddWithValue("@P_COTIZACION1", ValorDecimal(cotizacionPago1))
+                cmd.Parameters.AddWithValue("@P_COTIZACION2", ValorDecimal(cotizacionPago2))
+                cmd.Parameters.AddWithValue("@P_IMPORTE", ValorDecimal(importe))
                 cmd.CommandText = sql
                 cmd.ExecuteNonQuery()
             Next
@@ -262,8 +295,8 @@ Partial Public Class Compras
                     "	BEGIN " & _
                     "		SELECT @EXISTE=ISNULL(MAX(CODDEBITO),0) FROM DEBITOS " & _
                     "       WHERE NUMBOLETA = @NUMORDEN " & _
-                    "       AND CODTIPOCHEQUE = " & detCheque.Rows(i)("CODTIPOCHEQUE") & "  AND NUMCUENTA = @P_CUENTA " & _
-                    "       AND CODBANCO = " & detCheque.Rows(i)("CODBANCO") & "  AND CODEMPRESA = " & codigo_empresa & " " & _
+                    "       AND CODTIPOCHEQUE = @P_CODTIPOCHEQUE  AND NUMCUENTA = @P_CUENTA " & _
+                    "       AND CODBANCO = @P_CODBANCO  AND CODEMPRESA = " & codigo_empresa & " " & _
                     "		IF @EXISTE = 0 " & _
                     "			BEGIN " & _
                     "				SET @NUMEROCOMPROBANTE = @NUMORDEN " & _
@@ -277,12 +310,12 @@ Partial Public Class Compras
                     "INSERT INTO DEBITOS (CODDEBITO, NUMCUENTA, CODBANCO, CODTIPODEBITO, " & _
                     "NUMBOLETA, FECHA, IMPORTE, NUMCEDULA, NOMBRE, APELLIDO, AUTORIZADO, CIAUTORIZADO, " & _
                     " NOMBREBENE, COTIZACION1, COTIZACION2, CODUSUARIO, CODEMPRESA, FECGRA, CODTIPOCHEQUE, FECHAVENCIMIENTO, DEBITADO, ANULADO) " & _
-                    " VALUES ( @CODIGODEBITO, @P_CUENTA, " & detCheque.Rows(i)("CODBANCO") & " , " & detCheque.Rows(i)("CODTIPODEBITO") & " , @NUMEROCOMPROBANTE, @P_FECHACOMPRA, " & importe & ", '', " & _
-                    "'', '', '', '', '" & Replace(detCheque.Rows(i)("BENEFICIARIO") & "", "'", "''") & "', " & " " & cotizacionPago1 & ", " & cotizacionPago2 & ", " & codigo_usuario & ", " & codigo_empresa & ", GETDATE (), " & detCheque.Rows(i)("CODTIPOCHEQUE") & ",  " & " @P_VENCIMIENTO, " & adelantado & ", 0)"
+                    " VALUES ( @CODIGODEBITO, @P_CUENTA, @P_CODBANCO , @P_CODTIPODEBITO , @NUMEROCOMPROBANTE, @P_FECHACOMPRA, @P_IMPORTE, '', " & _
+                    "'', '', '', '', '" & Replace(detCheque.Rows(i)("BENEFICIARIO") & "", "'", "''") & "', " & " @P_COTIZACION1, @P_COTIZACION2, " & codigo_usuario & ", " & codigo_empresa & ", GETDATE (), @P_CODTIPOCHEQUE,  " & " @P_VENCIMIENTO, " & adelantado & ", 0)"
                     If imprimir = 1 Then
                         sql = sql & "UPDATE CHEQUERA SET ULTIMONUMERO =  @NUMEROCOMPROBANTE " & _
-                        "WHERE CODTIPOCHEQUE = " & detCheque.Rows(i)("CODTIPOCHEQUE") & " AND CODEMPRESA = " & codigo_empresa & " " & _
-                        "AND NUMCUENTA = @P_CUENTA AND CODBANCO = " & detCheque.Rows(i)("CODBANCO") & ""
+                        "WHERE CODTIPOCHEQUE = @P_CODTIPOCHEQUE AND CODEMPRESA = " & codigo_empresa & " " & _
+                        "AND NUMCUENTA = @P_CUENTA AND CODBANCO = @P_CODBANCO"
                     End If
 
                     sql = sql & " SELECT @CODIGODEBITO AS CODIGODEBITO "
@@ -292,6 +325,12 @@ Partial Public Class Compras
                     cmd.Parameters.AddWithValue("@P_CUENTA", detCheque.Rows(i)("CUENTA") & "")
                     cmd.Parameters.AddWithValue("@P_FECHACOMPRA", fecha_compra)
                     cmd.Parameters.AddWithValue("@P_VENCIMIENTO", detCheque.Rows(i)("VENCIMIENTO") & "")
+                    cmd.Parameters.AddWithValue("@P_CODTIPOCHEQUE", detCheque.Rows(i)("CODTIPOCHEQUE"))
+                    cmd.Parameters.AddWithValue("@P_CODBANCO", detCheque.Rows(i)("CODBANCO"))
+                    cmd.Parameters.AddWithValue("@P_CODTIPODEBITO", detCheque.Rows(i)("CODTIPODEBITO"))
+                    cmd.Parameters.AddWithValue("@P_IMPORTE", ValorDecimal(importe))
+                    cmd.Parameters.AddWithValue("@P_COTIZACION1", ValorDecimal(cotizacionPago1))
+                    cmd.Parameters.AddWithValue("@P_COTIZACION2", ValorDecimal(cotizacionPago2))
                     cmd.CommandText = sql
                     dr = cmd.ExecuteReader
                     While dr.Read()
@@ -300,8 +339,10 @@ Partial Public Class Compras
                     dr.Close()
 
                 Else
-                    sql = " UPDATE DEBITOS SET IMPORTE = IMPORTE + " & importe & " WHERE CODDEBITO = " & coddeb & "  "
+                    sql = " UPDATE DEBITOS SET IMPORTE = IMPORTE + @P_IMPORTE WHERE CODDEBITO = " & coddeb & "  "
                     codigoDebito = coddeb
+                    cmd.Parameters.Clear()
+                    cmd.Parameters.AddWithValue("@P_IMPORTE", ValorDecimal(importe))
                     cmd.CommandText = sql
                     cmd.ExecuteNonQuery()
 
@@ -312,16 +353,20 @@ Partial Public Class Compras
                 sql = "DECLARE @CODAFECTADA NUMERIC(18) " & _
                       "SET @CODAFECTADA = (SELECT ISNULL(MAX(CODAFECTADA),0) + 1 FROM ORDENPAGOCHEQUE) " & _
                       "INSERT INTO ORDENPAGOCHEQUE(CODAFECTADA, CODDEBITO, NROORDEN, CODEMPRESA, CODMONEDA, COTIZACION1, COTIZACION2, IMPORTE, IMPORTEPAGO) " & _
-                      "VALUES (@CODAFECTADA, " & codigoDebito & ", @P_NROORDEN, " & "" & codigo_empresa & ", " & result("CODMONEDA") & ", " & "" & cotizacionPago1 & ", " & cotizacionPago2 & ", " & "" & importe & ", " & importe & ")"
+                      "VALUES (@CODAFECTADA, " & codigoDebito & ", @P_NROORDEN, " & "" & codigo_empresa & ", @P_CODMONEDA, @P_COTIZACION1, @P_COTIZACION2, @P_IMPORTE, @P_IMPORTE)"
 
                 cmd.Parameters.Clear()
                 cmd.Parameters.AddWithValue("@P_NROORDEN", nroordenpago)
+                cmd.Parameters.AddWithValue("@P_CODMONEDA", result("CODMONEDA"))
+                cmd.Parameters.AddWithValue("@P_COTIZACION1", ValorDecimal(cotizacionPago1))
+                cmd.Parameters.AddWithValue("@P_COTIZACION2", ValorDecimal(cotizacionPago2))
+                cmd.Parameters.AddWithValue("@P_IMPORTE", ValorDecimal(importe))
                 cmd.CommandText = sql
                 cmd.ExecuteNonQuery()
 
                 sql = ""
                 sql = "INSERT INTO COMPRASCHEQUESEMITIDOS(CODPAGO, CODCOMPRA, CODDEBITO, CODMONEDA, IMPORTE, COTIZACION1, COTIZACION2) " & _
-                      "VALUES(" & linea & ", " & codcompra & ", " & codigoDebito & ", " & "" & result("CODMONEDA") & ", " & "" & importe & ", " & cotizacionPago1 & ", " & cotizacionPago2 & ") "
+                      "VALUES(" & linea & ", " & codcompra & ", " & codigoDebito & ", @P_CODMONEDA, @P_IMPORTE, @P_COTIZACION1, @P_COTIZACION2) "
 
                 cmd.CommandText = sql
                 cmd.ExecuteNonQuery()
@@ -354,10 +399,15 @@ Partial Public Class Compras
 
                 sql = " "
                 sql = "INSERT COMPRASTARJETAS(CODPAGO, CODCOMPRA, CODTARJETA, NUMTARJETA, IMPORTE, CODMONEDA, COTIZACION1, COTIZACION2) " & _
-                      "VALUES(" & linea & ", " & codcompra & ", " & detTarjeta.Rows(i)("CODTARJETA") & ", @P_NUMTARJETA, " & importe & ", " & result("CODMONEDA") & ", " & "" & cotizacionPago1 & ", " & cotizacionPago2 & ") "
+                      "VALUES(" & linea & ", " & codcompra & ", @P_CODTARJETA, @P_NUMTARJETA, @P_IMPORTE, @P_CODMONEDA, @P_COTIZACION1, @P_COTIZACION2) "
 
                 cmd.Parameters.Clear()
                 cmd.Parameters.AddWithValue("@P_NUMTARJETA", detTarjeta.Rows(i)("NUMERO") & "")
+                cmd.Parameters.AddWithValue("@P_CODTARJETA", detTarjeta.Rows(i)("CODTARJETA"))
+                cmd.Parameters.AddWithValue("@P_IMPORTE", ValorDecimal(importe))
+                cmd.Parameters.AddWithValue("@P_CODMONEDA", result("CODMONEDA"))
+                cmd.Parameters.AddWithValue("@P_COTIZACION1", ValorDecimal(cotizacionPago1))
+                cmd.Parameters.AddWithValue("@P_COTIZACION2", ValorDecimal(cotizacionPago2))
                 cmd.CommandText = sql
                 cmd.ExecuteNonQuery()
 
@@ -388,10 +438,14 @@ Partial Public Class Compras
 
                 sql = ""
                 sql = "INSERT COMPRASNOTACREDITO(CODPAGO, CODCOMPRA, CODCOMPROBANTE, NUMNOTACREDITO, IMPORTE, CODMONEDA, COTIZACION1, COTIZACION2) " & _
-                      "VALUES(" & linea & ", " & codcompra & ", " & codNCredito & ", @P_NUMNOTA, " & importe & ", " & result("CODMONEDA") & ", " & "" & cotizacionPago1 & ", " & cotizacionPago2 & ") "
+                      "VALUES(" & linea & ", " & codcompra & ", " & codNCredito & ", @P_NUMNOTA, @P_IMPORTE, @P_CODMONEDA, @P_COTIZACION1, @P_COTIZACION2) "
 
                 cmd.Parameters.Clear()
                 cmd.Parameters.AddWithValue("@P_NUMNOTA", detNotaCredito.Rows(i)("NUMERO") & "")
+                cmd.Parameters.AddWithValue("@P_IMPORTE", ValorDecimal(importe))
+                cmd.Parameters.AddWithValue("@P_CODMONEDA", result("CODMONEDA"))
+                cmd.Parameters.AddWithValue("@P_COTIZACION1", ValorDecimal(cotizacionPago1))
+                cmd.Parameters.AddWithValue("@P_COTIZACION2", ValorDecimal(cotizacionPago2))
                 cmd.CommandText = sql
                 cmd.ExecuteNonQuery()
 
@@ -409,8 +463,10 @@ Partial Public Class Compras
             For i = 0 To detOrdenCompra.Rows.Count - 1
                 sql = ""
                 sql = "INSERT INTO COMPRASORDENCOMPRA(CODDETORDEN, CODORDENCOMPRA, CODCOMPRA) " & _
-                      "VALUES(" & nid & ", " & detOrdenCompra.Rows(i)("CODORDENCOMPRA") & ", " & "" & codcompra & ")"
+                      "VALUES(" & nid & ", @P_CODORDENCOMPRA, " & "" & codcompra & ")"
 
+                cmd.Parameters.Clear()
+                cmd.Parameters.AddWithValue("@P_CODORDENCOMPRA", detOrdenCompra.Rows(i)("CODORDENCOMPRA"))
                 cmd.CommandText = sql
                 cmd.ExecuteNonQuery()
 
@@ -438,8 +494,14 @@ Partial Public Class Compras
                 sql = ""
                 sql = "INSERT INTO COMPRASGASTOS(CODCOMPRA, CODGASTO, CODMONEDA, " & _
                       "COTIZACION1, COTIZACION2, IMPORTE) " & _
-                      "VALUES(" & codcompra & ", " & detGastoCompra.Rows(i)("CODGASTO") & ", " & "" & detGastoCompra.Rows(i)("CODMONEDA") & ", " & "" & cotizacionGasto1 & ", " & cotizacionGasto2 & ", " & importe & ")"
+                      "VALUES(" & codcompra & ", @P_CODGASTO, @P_CODMONEDA, @P_COTIZACION1, @P_COTIZACION2, @P_IMPORTE)"
 
+                cmd.Parameters.Clear()
+                cmd.Parameters.AddWithValue("@P_CODGASTO", detGastoCompra.Rows(i)("CODGASTO"))
+                cmd.Parameters.AddWithValue("@P_CODMONEDA", detGastoCompra.Rows(i)("CODMONEDA"))
+                cmd.Parameters.AddWithValue("@P_COTIZACION1", ValorDecimal(cotizacionGasto1))
+                cmd.Parameters.AddWithValue("@P_COTIZACION2", ValorDecimal(cotizacionGasto2))
+                cmd.Parameters.AddWithValue("@P_IMPORTE", ValorDecimal(importe))
                 cmd.CommandText = sql
                 cmd.ExecuteNonQuery()
 
@@ -455,8 +517,11 @@ Partial Public Class Compras
                 sql = ""
                 sql = "INSERT INTO COMPRASPORCENPRECIO(CODCOMPRA, CODTIPOCLIENTE, PORCENTAJERECARGO, " & _
                       "CODUSUARIO, CODEMPRESA, FECGRA) " & _
-                      "VALUES(" & codcompra & ", " & detPorcentajePrecio.Rows(i)("CODTIPOCLIENTE") & ", " & "" & porcentaje & ", " & codigo_usuario & ", " & "" & codigo_empresa & ", GETDATE())"
+                      "VALUES(" & codcompra & ", @P_CODTIPOCLIENTE, @P_PORCENTAJE, " & codigo_usuario & ", " & "" & codigo_empresa & ", GETDATE())"
 
+                cmd.Parameters.Clear()
+                cmd.Parameters.AddWithValue("@P_CODTIPOCLIENTE", detPorcentajePrecio.Rows(i)("CODTIPOCLIENTE"))
+                cmd.Parameters.AddWithValue("@P_PORCENTAJE", ValorDecimal(porcentaje))
                 cmd.CommandText = sql
                 cmd.ExecuteNonQuery()
             Next
@@ -498,21 +563,21 @@ Partial Public Class Compras
                                            "@MONEDAPRODUCTO AS NUMERIC(9), " & _
                                            "@PRECIOVENTA AS NUMERIC(18,5), " & _
                                            "@COTIZACION AS NUMERIC(18,5) " & _
-                                   "SET @CODTIPOCLIENTE = " & detPorcentajePrecio.Rows(cli)("CODTIPOCLIENTE") & " " & _
+                                   "SET @CODTIPOCLIENTE = @P_CODTIPOCLIENTE " & _
                                    "SET @CODSUCURSAL	= " & codigo_sucursal & " " & _
-                                   "SET @CODPRODUCTO	= " & detalles.Rows(i)("CODPRODUCTO") & " " & _
+                                   "SET @CODPRODUCTO	= @P_CODPRODUCTO " & _
                                    "SET @CODUSUARIO	= " & codigo_usuario & " " & _
                                    "SET @CODEMPRESA	= " & codigo_empresa & " " & _
-                                   "SET @MONEDAPRODUCTO	= (SELECT CODMONEDA FROM PRODUCTOS WHERE CODPRODUCTO = " & detalles.Rows(i)("CODPRODUCTO") & ") " & _
-                                   "SET @PRECIOVENTA	= (" & precioMayor & " / " & coheficiente & ") " & _
-                                   "SET @COTIZACION	= " & cotizacion & " " & _
+                                   "SET @MONEDAPRODUCTO	= (SELECT CODMONEDA FROM PRODUCTOS WHERE CODPRODUCTO = @P_CODPRODUCTO) " & _
+                                   "SET @PRECIOVENTA	= (@P_PRECIOSUGERIDO / @P_COHEFICIENTE) " & _
+                                   "SET @COTIZACION	= @P_COTIZACIONPRODUCTO " & _
                                    "IF EXISTS(SELECT PRECIOVENTA FROM PRECIO  " & _
                            "		WHERE CODTIPOCLIENTE = @CODTIPOCLIENTE " & _
                            "		AND CODSUCURSAL = @CODSUCURSAL " & _
                            "		AND CODPRODUCTO = @CODPRODUCTO " & _
                            "		AND CODEMPRESA = @CODEMPRESA) " & _
                            "	BEGIN " & _
-                           "		UPDATE PRECIO SET PRECIOVENTA = ROUND(@PRECIOVENTA * " & cotizacion1 & " / @COTIZACION, 5) " & _
+                           "		UPDATE PRECIO SET PRECIOVENTA = ROUND(@PRECIOVENTA * @P_COTIZACION1 / @COTIZACION, 5) " & _
                            "		WHERE CODTIPOCLIENTE = @CODTIPOCLIENTE " & _
                            "		AND CODSUCURSAL = @CODSUCURSAL " & _
                            "		AND CODPRODUCTO = @CODPRODUCTO " & _
@@ -527,9 +592,16 @@ Partial Public Class Compras
                            "		INSERT INTO PRECIO(CODTIPOCLIENTE, CODSUCURSAL, CODPRIORIDAD,  " & _
                            "		CODPRODUCTO, CODMONEDA, CODUSUARIO, CODEMPRESA, PRECIOVENTA, FECGRA) " & _
                            "		VALUES(@CODTIPOCLIENTE, @CODSUCURSAL, @CODPRIORIDAD, " & _
-                           "		@CODPRODUCTO, @MONEDAPRODUCTO, @CODUSUARIO, @CODEMPRESA, ROUND(@PRECIOVENTA * " & cotizacion1 & " / @COTIZACION, " & canDecimales & "), GETDATE()) " & _
+                           "		@CODPRODUCTO, @MONEDAPRODUCTO, @CODUSUARIO, @CODEMPRESA, ROUND(@PRECIOVENTA * @P_COTIZACION1 / @COTIZACION, " & canDecimales & "), GETDATE()) " & _
                            "	END"
 
+                        cmd.Parameters.Clear()
+                        cmd.Parameters.AddWithValue("@P_CODTIPOCLIENTE", detPorcentajePrecio.Rows(cli)("CODTIPOCLIENTE"))
+                        cmd.Parameters.AddWithValue("@P_CODPRODUCTO", detalles.Rows(i)("CODPRODUCTO"))
+                        cmd.Parameters.AddWithValue("@P_PRECIOSUGERIDO", ValorDecimal(precioMayor))
+                        cmd.Parameters.AddWithValue("@P_COHEFICIENTE", ValorDecimal(coheficiente))
+                        cmd.Parameters.AddWithValue("@P_COTIZACIONPRODUCTO", ValorDecimal(cotizacion))
+                        cmd.Parameters.AddWithValue("@P_COTIZACION1", ValorDecimal(cotizacion1))
                         cmd.CommandText = sql
                         cmd.ExecuteNonQuery()
 
@@ -571,11 +643,11 @@ Partial Public Class Compras
                 " CONCEPTO, VALORRENTA, VALORRENTA2, EXENTA, VALORIVA, MONTO, BASE, IMPORTE, RESPONSABLE, RUCCI, FECGRA, " & vbNewLine & _
                 " CODPROVEEDOR, CODMONEDA, COTIZACION1, COTIZACION2, FECHAEMISION, NUMEROEMISION, ESTADO, MONTORENTA, MONTOIVA, CODCOMPROBANTE) " & vbNewLine & _
                 " VALUES (@CODIGO, " & codigo_usuario & ", " & codigo_empresa & ", " & codigo_sucursal & ", @P_NUMERORET, @P_FECHARET, " & vbNewLine & _
-                " 'RETENCION GENERADA POR COMPRA STOCK', 0, 0, " & total_exenta & ", " & total_iva & ", " & total_compra & ", " & total_gravada & ", " & importe & ", " & " '" & Replace(desResponsable, "'", "''") & "', '" & Replace(desUsuario, "'", "''") & "', GETDATE(), " & codigo_proveedor & " ," & codigo_moneda & ", " & cotizacionPago1 & ", " & cotizacionPago2 & ", " & vbNewLine & _
-                " @P_FECHARET, SUBSTRING(@P_NUMERORET, 7,7), 0, 0, " & importe & ", " & detRetencion.Rows(i)("CODCOMPROBANTERET") & " )" & vbNewLine & _
+                " 'RETENCION GENERADA POR COMPRA STOCK', 0, 0, @P_TOTALEXENTA, @P_TOTALIVA, @P_TOTALCOMPRA, @P_TOTALGRAVADA, @P_IMPORTE, " & " '" & Replace(desResponsable, "'", "''") & "', '" & Replace(desUsuario, "'", "''") & "', GETDATE(), " & codigo_proveedor & " ," & codigo_moneda & ", @P_COTIZACIONPAGO1, @P_COTIZACIONPAGO2, " & vbNewLine & _
+                " @P_FECHARET, SUBSTRING(@P_NUMERORET, 7,7), 0, 0, @P_IMPORTE, @P_CODCOMPROBANTERET )" & vbNewLine & _
                 "UPDATE DETPC SET ULTIMO =  SUBSTRING(@P_NUMERORET, 7,7) " & vbNewLine & _
                 "WHERE IP = @P_IP AND CODEMPRESA = " & codigo_empresa & "  " & vbNewLine & _
-                "AND CODSUCURSAL = " & CodSucursalLogin & " AND CODCOMPROBANTE = " & detRetencion.Rows(i)("CODCOMPROBANTERET") & "  " & vbNewLine & _
+                "AND CODSUCURSAL = " & CodSucursalLogin & " AND CODCOMPROBANTE = @P_CODCOMPROBANTERET  " & vbNewLine & _
                 "SELECT @CODIGO AS CODIGO "
 
 
@@ -583,6 +655,17 @@ Partial Public Class Compras
                 cmd.Parameters.AddWithValue("@P_NUMERORET", detRetencion.Rows(i)("NUMERORET") & "")
                 cmd.Parameters.AddWithValue("@P_FECHARET", detRetencion.Rows(i)("FECHARET") & "")
                 cmd.Parameters.AddWithValue("@P_IP", IPmaquina)
+                cmd.Parameters.AddWithValue("@P_TOTALEXENTA", ValorDecimal(total_exenta))
+                cmd.Parameters.AddWithValue("@P_TOTALIVA", ValorDecimal(total_iva))
+                cmd.Parameters.AddWithValue("@P_TOTALCOMPRA", ValorDecimal(total_compra))
+                cmd.Parameters.AddWithValue("@P_TOTALGRAVADA", ValorDecimal(total_gravada))
+                cmd.Parameters.AddWithValue("@P_IMPORTE", ValorDecimal(importe))
+                cmd.Parameters.AddWithValue("@P_COTIZACIONPAGO1", ValorDecimal(cotizacionPago1))
+                cmd.Parameters.AddWithValue("@P_COTIZACIONPAGO2", ValorDecimal(cotizacionPago2))
+                cmd.Parameters.AddWithValue("@P_CODCOMPROBANTERET", detRetencion.Rows(i)("CODCOMPROBANTERET"))
+                cmd.Parameters.AddWithValue("@P_COTIZACION1", ValorDecimal(cotizacion1))
+                cmd.Parameters.AddWithValue("@P_COTIZACION2", ValorDecimal(cotizacion2))
+                cmd.Parameters.AddWithValue("@P_PORCENTAJERET", ValorDecimal(porcentajeRet))
                 cmd.CommandText = sql
                 dr = cmd.ExecuteReader
                 If dr.HasRows Then
@@ -597,10 +680,10 @@ Partial Public Class Compras
                 sql = " INSERT INTO PAGORETENFACTURA (CODRETEN, CODTIPORETEN, CODCOMPRA, IMPMONEDACOMPRA, " & vbNewLine & _
                       " CODMONEDA, COTIZACION1, COTIZACION2, PORCENTAJEIVA, IMPORTEIVA, PORCENTAJERENTA, IMPORTERENTA, " & vbNewLine & _
                       " GRAVADAMR, IVAMR, EXENTAMR, TOTALMR, CUOTA)  " & vbNewLine & _
-                      " VALUES(" & CodPagoRetencion & ", NULL, " & codcompra & ", " & total_compra & ", " & vbNewLine & _
-                      " " & codigo_moneda & ", " & cotizacion1 & ", " & cotizacion2 & ", " & vbNewLine & _
-                      " " & porcentajeRet & ", " & importe & ", 0, 0, " & vbNewLine & _
-                      " " & total_gravada & "," & total_iva & ", " & total_exenta & ", " & total_compra & ", 0) "
+                      " VALUES(" & CodPagoRetencion & ", NULL, " & codcompra & ", @P_TOTALCOMPRA, " & vbNewLine & _
+                      " " & codigo_moneda & ", @P_COTIZACION1, @P_COTIZACION2, " & vbNewLine & _
+                      " @P_PORCENTAJERET, @P_IMPORTE, 0, 0, " & vbNewLine & _
+                      " @P_TOTALGRAVADA,@P_TOTALIVA, @P_TOTALEXENTA, @P_TOTALCOMPRA, 0) "
 
 
                 cmd.CommandText = sql
@@ -608,8 +691,9 @@ Partial Public Class Compras
 
                 sql = ""
                 sql = "INSERT COMPRASRETENCION(CODPAGO, CODCOMPRA, CODRETEN, IMPORTE, CODMONEDA, COTIZACION1, COTIZACION2) " & _
-                      "VALUES(" & linea & ", " & codcompra & ", " & CodPagoRetencion & ", " & "" & importe & ", " & resultFp("CODMONEDA") & ", " & "" & cotizacionPago1 & ", " & cotizacionPago2 & ") "
+                      "VALUES(" & linea & ", " & codcompra & ", " & CodPagoRetencion & ", @P_IMPORTE, @P_CODMONEDA, @P_COTIZACIONPAGO1, @P_COTIZACIONPAGO2) "
 
+                cmd.Parameters.AddWithValue("@P_CODMONEDA", resultFp("CODMONEDA"))
                 cmd.CommandText = sql
                 cmd.ExecuteNonQuery()
             Next
