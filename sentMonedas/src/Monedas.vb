@@ -36,7 +36,11 @@ Public Class Monedas
             ' When this currency asks for priority 1, the company's existing priority is first
             ' reset to 0, so only one currency keeps priority.
             If funcion.ExistePrioridad("MONEDA", "CODMONEDA", codEmpresa, "codempresa", "prioridad") = True Then
-                funcion.EstablerPrioridad("MONEDA", codUsuario, codEmpresa, "CODUSUARIO", "FECGRA", "codempresa", "prioridad", 0)
+                cmd.CommandText = "UPDATE MONEDA SET PRIORIDAD = 0, CODUSUARIO = @CODUSUARIO, FECGRA = GETDATE() WHERE CODEMPRESA = @CODEMPRESA"
+                cmd.Parameters.Clear()
+                cmd.Parameters.AddWithValue("@CODUSUARIO", codUsuario)
+                cmd.Parameters.AddWithValue("@CODEMPRESA", codEmpresa)
+                cmd.ExecuteNonQuery()
             End If
         End If
 

@@ -23,4 +23,13 @@ Public Class MonedasTests
         Assert.Equal(1, monedas.DsRecorrerCodigo(911).Rows.Count)
     End Sub
 
+    <Fact>
+    Public Sub Un_alta_con_prioridad_que_falla_deja_la_prioridad_anterior()
+        Dim monedas As New sentMonedas.Monedas
+        Assert.True(monedas.Insertar("GS", "Guaraníes", "Gs.", 1, False, 1, 912))
+        ' NUMMONEDA holds 20 characters, so this code makes the insert fail.
+        Assert.False(monedas.Insertar("DOLARES ESTADOUNIDENSES", "Dólares", "U$", 1, True, 1, 912))
+        Assert.Equal(1, CInt(Valor("SELECT PRIORIDAD FROM MONEDA WHERE CODEMPRESA = 912")))
+    End Sub
+
 End Class
