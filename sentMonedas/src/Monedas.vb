@@ -119,10 +119,15 @@ Public Class Monedas
         cmd.Connection = sqlc
         cmd.Transaction = myTrans
 
+        Try
         'Tratamos De Establecer los Valores De Prioridad
         If prioridad = 1 Then
             If funcion.ExistePrioridad("MONEDA", "CODMONEDA", codEmpresa, "codempresa", "prioridad") = True Then
-                funcion.EstablerPrioridad("MONEDA", codUsuario, codEmpresa, "CODUSUARIO", "FECGRA", "codempresa", "prioridad", 0)
+                cmd.CommandText = "UPDATE MONEDA SET PRIORIDAD = 0, CODUSUARIO = @CODUSUARIO, FECGRA = GETDATE() WHERE CODEMPRESA = @CODEMPRESA"
+                cmd.Parameters.Clear()
+                cmd.Parameters.AddWithValue("@CODUSUARIO", codUsuario)
+                cmd.Parameters.AddWithValue("@CODEMPRESA", codEmpresa)
+                cmd.ExecuteNonQuery()
             End If
         End If
 
@@ -133,7 +138,6 @@ Public Class Monedas
         End If
 
         'UPDATE
-        Try
             sql = ""
             sql = "UPDATE MONEDA SET " & _
                   "DESMONEDA = @DESMONEDA, " & _

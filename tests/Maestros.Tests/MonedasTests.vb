@@ -32,4 +32,19 @@ Public Class MonedasTests
         Assert.Equal(1, CInt(Valor("SELECT PRIORIDAD FROM MONEDA WHERE CODEMPRESA = 912")))
     End Sub
 
+    <Fact>
+    Public Sub Una_modificacion_con_prioridad_que_falla_deja_la_prioridad_anterior()
+        Dim monedas As New sentMonedas.Monedas
+        Assert.True(monedas.Insertar("GS", "Guaraníes", "Gs.", 1, False, 1, 913))
+        Assert.True(monedas.Insertar("US", "Dólares", "U$", 0, True, 1, 913))
+        Dim dolar As Long = Valor("SELECT CODMONEDA FROM MONEDA WHERE CODEMPRESA = 913 AND NUMMONEDA = 'US'")
+        ' DESMONEDA holds 100 characters, so this description makes the update fail.
+        Try
+            monedas.Modificar(dolar, "US", "Dólar de los Estados Unidos de América, moneda de curso legal usada en las importaciones y exportaciones", "U$", 1, True, 1, 913)
+        Catch
+            ' Without a display the error message box throws.
+        End Try
+        Assert.Equal(1, CInt(Valor("SELECT PRIORIDAD FROM MONEDA WHERE CODEMPRESA = 913 AND NUMMONEDA = 'GS'")))
+    End Sub
+
 End Class
