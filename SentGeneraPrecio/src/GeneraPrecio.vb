@@ -162,6 +162,7 @@ Public Class GeneraPrecio
                     " SET @LISTAPRECIO = " & Dt1.Rows(i)("CODLISTA") & " " & _
                     " SET @LISTAPRECIOBASE = " & Dt1.Rows(i)("CODLISTABASE") & " " & _
                     " SET @PORCENTAJEAUMENTO = " & porcentajesublista & " " & _
+                    " SET @REDONDEO = (SELECT REDONDEO FROM TIPOLISTA WHERE CODLISTA = @LISTAPRECIO) " & _
                     " SET @CODEMPRESA = " & Codigo_Empresa & " " & _
                     " SET @CODUSUARIO = " & Codigo_Usuario & " " & _
                     " SET @CODSUCURSALLISTA = " & codsucursal & " " & _
@@ -232,6 +233,7 @@ Public Class GeneraPrecio
                             " SET @LISTAPRECIO = " & Dt2.Rows(k)("CODLISTA") & " " & _
                             " SET @LISTAPRECIOBASE = " & Dt2.Rows(k)("CODLISTABASE") & " " & _
                             " SET @PORCENTAJEAUMENTO = " & porcentajesublista & " " & _
+                            " SET @REDONDEO = (SELECT REDONDEO FROM TIPOLISTA WHERE CODLISTA = @LISTAPRECIO) " & _
                             " SET @CODEMPRESA = " & Codigo_Empresa & " " & _
                             " SET @CODUSUARIO = " & Codigo_Usuario & " " & _
                             " SET @CODSUCURSALLISTA = " & codsucursal & " " & _

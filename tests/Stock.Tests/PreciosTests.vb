@@ -1,7 +1,7 @@
 Public Class PreciosTests
 
-    Private Sub Lista(ByVal codigo As Long, ByVal e As Long, ByVal base As String, ByVal porcentaje As Long)
-        Ejecutar($"INSERT INTO TIPOLISTA(CODLISTA, NUMLISTA, DESLISTA, CODEMPRESA, CODLISTABASE, PORCENTAJE, CODMONEDA, REDONDEO) VALUES({codigo}, 'L{codigo}', 'Lista {codigo}', {e}, {base}, {porcentaje}, {e}, 0)")
+    Private Sub Lista(ByVal codigo As Long, ByVal e As Long, ByVal base As String, ByVal porcentaje As Long, Optional ByVal redondeo As Long = 0)
+        Ejecutar($"INSERT INTO TIPOLISTA(CODLISTA, NUMLISTA, DESLISTA, CODEMPRESA, CODLISTABASE, PORCENTAJE, CODMONEDA, REDONDEO) VALUES({codigo}, 'L{codigo}', 'Lista {codigo}', {e}, {base}, {porcentaje}, {e}, {redondeo})")
     End Sub
 
     Private Function Precios(ByVal lista As Long) As Decimal()
@@ -29,6 +29,20 @@ Public Class PreciosTests
         Assert.Equal(2D, CDec(Valor("SELECT MAX(REDONDEO) FROM PRECIO WHERE CODLISTA = 40402 AND ESTADO = 2")))
         Assert.Equal(3, g.DsRecorrerCodigo(e).Rows.Count)
         Assert.Equal(2, g.DsRecorrerDescripcion(40403).Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub La_actualizacion_guarda_en_las_dependientes_su_propio_redondeo()
+        Const e As Long = 4044, s As Long = 40441
+        Empresa(e) : Producto(404401, e)
+        Lista(40441, e, "NULL", 0) : Lista(40442, e, "40441", 10) : Lista(40443, e, "40442", 50, 1) : Lista(40444, e, "40443", 20, 3)
+        Ejecutar($"INSERT INTO PRECIO(CODPRODUCTO, CODLISTA, CODMONEDA, CODSUCURSAL, CODEMPRESA, PRECIOVENTA) VALUES(404401, 40441, {e}, {s}, {e}, 100)")
+        Dim g As New SentGeneraPrecio.GeneraPrecio
+
+        Assert.True(g.ActualizarPrecio(e, e, 40442, s, "1", 40441, CStr(e), "10", "2"))
+        Assert.Equal({110D, 165D, 198D}, {Precios(40442)(0), Precios(40443)(0), Precios(40444)(0)})
+        Dim redondeos As DataTable = Leer("SELECT REDONDEO FROM PRECIO WHERE CODLISTA IN (40443, 40444) ORDER BY CODLISTA")
+        Assert.Equal({1D, 3D}, redondeos.Rows.Cast(Of DataRow)().Select(Function(r) If(IsDBNull(r(0)), -1D, CDec(r(0)))).ToArray())
     End Sub
 
     <Fact>
