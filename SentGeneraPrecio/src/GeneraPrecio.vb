@@ -131,7 +131,7 @@ Public Class GeneraPrecio
                 da = New SqlClient.SqlDataAdapter(cmd)
                 da.Fill(Dt1)
             Catch ex As Exception
-                MsgBox(ex.ToString)
+                Throw
             Finally
             End Try
 
@@ -214,7 +214,7 @@ Public Class GeneraPrecio
                     da = New SqlClient.SqlDataAdapter(cmd)
                     da.Fill(Dt2)
                 Catch ex As Exception
-                    MsgBox(ex.ToString)
+                    Throw
                 Finally
                 End Try
 
