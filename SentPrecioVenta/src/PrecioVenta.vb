@@ -33,7 +33,7 @@ Public Class PrecioVenta
         cnn = New SqlConnection
         cnn = ser.Abrir()
         Dim cmdInsert As SqlCommand = cnn.CreateCommand
-        hoy = Date.Parse(Now, formato)
+        hoy = Now
         strFecha = CStr(hoy)
         ' This local transaction hides the myTrans field, so the rollback below uses this one.
         ' Rolling back by the name given here undoes the whole transaction.

@@ -108,4 +108,21 @@ Public Class PreciosTests
         Assert.False(p.ExistePrecio("404201", e))
     End Sub
 
+    <Fact>
+    Public Sub Precio_de_venta_se_guarda_con_la_maquina_en_otra_cultura()
+        Const e As Long = 4045, s As Long = 40451
+        Empresa(e) : Producto(404501, e)
+        Lista(40451, e, "NULL", 0)
+        Dim p As New SentPrecioVenta.PrecioVenta
+        Dim cultura As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        ' ko-KR writes the clock as "2026-12-17 오전 5:48:29", which es-PY does not read back.
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("ko-KR")
+        Try
+            Assert.True(p.Insertar(e, 404501, s, 0, 40451, e, e, "900", e))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = cultura
+        End Try
+        Assert.Equal(900D, CDec(Valor($"SELECT PRECIOVENTA FROM PRECIO WHERE CODPRODUCTO = 404501 AND CODSUCURSAL = {s}")))
+    End Sub
+
 End Class
