@@ -34,8 +34,8 @@ Public Class ClienteCtaBancaria
     Public Function Insertar(ByVal numclientecta As String, ByVal descripcion As String, ByVal titular As String, ByVal codusuario As Integer, ByVal codempresa As Integer, ByVal codbanco As Integer, ByVal codcliente As Integer, ByVal numcuenta As String) As Integer
         cnn = New SqlConnection
         cnn = ser.Abrir()
-        b = DateTime.Parse(Now, formato)
-        strFecha = b
+        b = Now
+        strFecha = b.ToString("yyyyMMdd HH:mm:ss", CultureInfo.InvariantCulture)
     	Dim MaxRes As Long
     	MaxRes = max.MaximoMas1("CODCLIENTECTA", "CLIENTESCTABANCARIA", cnn)
     	If MaxRes = 0 Then
@@ -106,8 +106,8 @@ Public Class ClienteCtaBancaria
     Public Function Modificar(ByVal codclientecta As Integer, ByVal numclientecta As String, ByVal descripcion As String, ByVal titular As String, ByVal codusuario As Integer, ByVal codempresa As Integer, ByVal codbanco As Integer, ByVal codcliente As Integer,ByVal numcuenta As String) As Boolean
         cnn = New SqlConnection
         cnn = ser.Abrir()
-        b = DateTime.Parse(Now, formato)
-        strFecha = b
+        b = Now
+        strFecha = b.ToString("yyyyMMdd HH:mm:ss", CultureInfo.InvariantCulture)
         Try
             sql = ""
             ' NUMCLIENTECTA is not changed; numclientecta only feeds the audit text.

@@ -29,4 +29,20 @@ Public Class ClienteCtaBancariaTests
         Assert.Equal(4, CInt(Valor("SELECT COUNT(*) FROM AUDITORIATABLA WHERE MODULO = 'ClientesCtaBancaria' AND CODEMPRESA = 1020")))
     End Sub
 
+    <Fact>
+    Public Sub Insertar_y_Modificar_con_la_maquina_en_otra_cultura()
+        Dim cuenta As New SentClienteCtaBancaria.ClienteCtaBancaria
+        Dim cultura As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        ' ko-KR writes the clock as "2026-12-17 오전 5:48:29", which es-PY does not read back.
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("ko-KR")
+        Try
+            Assert.Equal(102201, cuenta.Insertar("CB1", "Sueldo", "Juan Pérez", 1, 1022, 102201, 102201, "001-1"))
+            Dim codigo As Long = Valor("SELECT CODCLIENTECTA FROM CLIENTESCTABANCARIA WHERE CODEMPRESA = 1022")
+            Assert.True(cuenta.Modificar(codigo, "CB1", "Sueldo", "Ana Pérez", 1, 1022, 102201, 102201, "001-9"))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = cultura
+        End Try
+        Assert.Equal(Today, CDate(Valor("SELECT FECGRA FROM CLIENTESCTABANCARIA WHERE CODEMPRESA = 1022")).Date)
+    End Sub
+
 End Class
