@@ -144,12 +144,12 @@ Public Class GeneraPrecio
             ' their dependents in the inner loop. A dependent is always rebuilt before its own
             ' dependents, which then read its new prices.
             For i = 0 To Dt1.Rows.Count - 1
-                ' A null PORCENTAJE cannot be converted to String, so the whole run is rolled
+                ' A null PORCENTAJE cannot be converted to Decimal, so the whole run is rolled
                 ' back.
-                porcentajesublista = Dt1.Rows(i)("PORCENTAJE")
-                ' The current culture must render PORCENTAJE with dots as thousands separators and
-                ' a comma as the decimal mark. Dropping the dots and turning the comma into a dot
-                ' gives a SQL literal, so "1.234,5" becomes "1234.5" and "12,5" becomes "12.5".
+                porcentajesublista = CDec(Dt1.Rows(i)("PORCENTAJE")).ToString(New Globalization.CultureInfo("es-PY"))
+                ' PORCENTAJE is rendered as es-PY does, with a comma as the decimal mark, whatever
+                ' the machine's culture. Dropping any dots and turning the comma into a dot gives a
+                ' SQL literal, so "12,5" becomes "12.5".
                 porcentajesublista = porcentajesublista.Replace(".", "")
                 porcentajesublista = porcentajesublista.Replace(",", ".")
 
@@ -220,7 +220,7 @@ Public Class GeneraPrecio
 
                 sql = ""
                 For k = 0 To Dt2.Rows.Count - 1
-                    porcentajesublista = Dt2.Rows(k)("PORCENTAJE")
+                    porcentajesublista = CDec(Dt2.Rows(k)("PORCENTAJE")).ToString(New Globalization.CultureInfo("es-PY"))
                     porcentajesublista = porcentajesublista.Replace(".", "")
                     porcentajesublista = porcentajesublista.Replace(",", ".")
 

@@ -46,6 +46,24 @@ Public Class PreciosTests
     End Sub
 
     <Fact>
+    Public Sub La_actualizacion_sigue_a_las_dependientes_con_la_maquina_en_otra_cultura()
+        Const e As Long = 4046, s As Long = 40461
+        Empresa(e) : Producto(404601, e)
+        Lista(40461, e, "NULL", 0) : Lista(40462, e, "40461", 10) : Lista(40463, e, "40462", 50) : Lista(40464, e, "40463", 20)
+        Ejecutar($"INSERT INTO PRECIO(CODPRODUCTO, CODLISTA, CODMONEDA, CODSUCURSAL, CODEMPRESA, PRECIOVENTA) VALUES(404601, 40461, {e}, {s}, {e}, 100)")
+        Dim g As New SentGeneraPrecio.GeneraPrecio
+        Dim cultura As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        ' en-US writes the percentage 50 of list 40463 as "50.00000", with a dot for decimals.
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+        Try
+            Assert.True(g.ActualizarPrecio(e, e, 40462, s, "1", 40461, CStr(e), "10", "2"))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = cultura
+        End Try
+        Assert.Equal({110D, 165D, 198D}, {Precios(40462)(0), Precios(40463)(0), Precios(40464)(0)})
+    End Sub
+
+    <Fact>
     Public Sub Mantenimiento_recalcula_las_listas_dependientes_del_producto()
         Const e As Long = 4041, s As Long = 40411
         Empresa(e) : Producto(404101, e)
