@@ -3,7 +3,8 @@ Imports System.Data.SqlClient
 
 ''' <summary>
 ''' Lookups and helpers shared by every part. Each one runs on its own connection (outside the
-''' caller's transaction), except MaximoMas1, which uses the connection it is given. Table and
+''' caller's transaction), except MaximoMas1, which uses the connection it is given, and
+''' EstablerPrioridad when it is given the caller's command. Table and
 ''' column names are spliced into the SQL as the callers pass them, expressions included.
 ''' </summary>
 Public Class Funcion
@@ -105,9 +106,20 @@ Public Class Funcion
     End Function
 
     ' Sets the priority of every row of the company to valor.
-    Public Sub EstablerPrioridad(ByVal tabla As String, ByVal codUsuario As Long, ByVal codEmpresa As Long, ByVal campoUsuario As String, ByVal campoFecha As String, ByVal campoEmpresa As String, ByVal campoPrioridad As String, ByVal valor As Integer)
-        Ejecutar("UPDATE " & tabla & " SET " & campoPrioridad & " = @VALOR, " & campoUsuario & " = @USUARIO, " & campoFecha & " = GETDATE() WHERE " & campoEmpresa & " = @EMPRESA", _
-                 "@VALOR", valor, "@USUARIO", codUsuario, "@EMPRESA", codEmpresa)
+    ' Given the caller's command, the update runs on it, inside the caller's transaction.
+    Public Sub EstablerPrioridad(ByVal tabla As String, ByVal codUsuario As Long, ByVal codEmpresa As Long, ByVal campoUsuario As String, ByVal campoFecha As String, ByVal campoEmpresa As String, ByVal campoPrioridad As String, ByVal valor As Integer, Optional ByVal cmd As SqlCommand = Nothing)
+        Dim sql As String = "UPDATE " & tabla & " SET " & campoPrioridad & " = @VALOR, " & campoUsuario & " = @USUARIO, " & campoFecha & " = GETDATE() WHERE " & campoEmpresa & " = @EMPRESA"
+        If cmd Is Nothing Then
+            Ejecutar(sql, "@VALOR", valor, "@USUARIO", codUsuario, "@EMPRESA", codEmpresa)
+            Exit Sub
+        End If
+        cmd.CommandText = sql
+        cmd.Parameters.Clear()
+        cmd.Parameters.AddWithValue("@VALOR", valor)
+        cmd.Parameters.AddWithValue("@USUARIO", codUsuario)
+        cmd.Parameters.AddWithValue("@EMPRESA", codEmpresa)
+        cmd.ExecuteNonQuery()
+        cmd.Parameters.Clear()
     End Sub
 
     ' The selling rates of the date for the currency and for the company's second currency.

@@ -44,12 +44,12 @@ Public Class IVA
         cmd.Connection = sqlc
         cmd.Transaction = myTrans
 
-        ' Only priority 1 triggers the priority helpers. They get neither sqlc nor myTrans, so
-        ' a rollback below does not undo what they do.
+        ' Only priority 1 triggers the priority helpers. The reset runs on cmd, inside myTrans,
+        ' so a rollback below undoes it.
         If prioridad = 1 Then
             Dim existe As Boolean = funcion.ExistePrioridad("IVA", "CODIVA", codEmpresa, "codempresa", "prioridad")
             If existe = True Then
-                funcion.EstablerPrioridad("IVA", codUsuario, codEmpresa, "CODUSUARIO", "FECGRA", "codempresa", "prioridad", 0)
+                funcion.EstablerPrioridad("IVA", codUsuario, codEmpresa, "CODUSUARIO", "FECGRA", "codempresa", "prioridad", 0, cmd)
             End If
         End If
 
@@ -139,7 +139,7 @@ Public Class IVA
         If prioridad = 1 Then
             Dim existe As Boolean = funcion.ExistePrioridad("IVA", "CODIVA", codempresa, "codempresa", "prioridad")
             If existe = True Then
-                funcion.EstablerPrioridad("IVA", codUsuario, codempresa, "CODUSUARIO", "FECGRA", "codempresa", "prioridad", 0)
+                funcion.EstablerPrioridad("IVA", codUsuario, codempresa, "CODUSUARIO", "FECGRA", "codempresa", "prioridad", 0, cmd)
             End If
         End If
 

@@ -36,11 +36,7 @@ Public Class Monedas
             ' When this currency asks for priority 1, the company's existing priority is first
             ' reset to 0, so only one currency keeps priority.
             If funcion.ExistePrioridad("MONEDA", "CODMONEDA", codEmpresa, "codempresa", "prioridad") = True Then
-                cmd.CommandText = "UPDATE MONEDA SET PRIORIDAD = 0, CODUSUARIO = @CODUSUARIO, FECGRA = GETDATE() WHERE CODEMPRESA = @CODEMPRESA"
-                cmd.Parameters.Clear()
-                cmd.Parameters.AddWithValue("@CODUSUARIO", codUsuario)
-                cmd.Parameters.AddWithValue("@CODEMPRESA", codEmpresa)
-                cmd.ExecuteNonQuery()
+                funcion.EstablerPrioridad("MONEDA", codUsuario, codEmpresa, "CODUSUARIO", "FECGRA", "codempresa", "prioridad", 0, cmd)
             End If
         End If
 
@@ -123,11 +119,7 @@ Public Class Monedas
         'Tratamos De Establecer los Valores De Prioridad
         If prioridad = 1 Then
             If funcion.ExistePrioridad("MONEDA", "CODMONEDA", codEmpresa, "codempresa", "prioridad") = True Then
-                cmd.CommandText = "UPDATE MONEDA SET PRIORIDAD = 0, CODUSUARIO = @CODUSUARIO, FECGRA = GETDATE() WHERE CODEMPRESA = @CODEMPRESA"
-                cmd.Parameters.Clear()
-                cmd.Parameters.AddWithValue("@CODUSUARIO", codUsuario)
-                cmd.Parameters.AddWithValue("@CODEMPRESA", codEmpresa)
-                cmd.ExecuteNonQuery()
+                funcion.EstablerPrioridad("MONEDA", codUsuario, codEmpresa, "CODUSUARIO", "FECGRA", "codempresa", "prioridad", 0, cmd)
             End If
         End If
 

@@ -44,7 +44,7 @@ Public Class TipoGasto
         ' company's current default is reset to 0.
         If Prioridad = 1 Then
             If sentFuncion.ExistePrioridad("TIPOGASTO", "CODTIPOGASTO", CodEmpresa, "codempresa", "prioridad") = True Then
-                sentFuncion.EstablerPrioridad("TIPOGASTO", CodUsuario, CodEmpresa, "CODUSUARIO", "FECGRA", "codempresa", "prioridad", 0)
+                sentFuncion.EstablerPrioridad("TIPOGASTO", CodUsuario, CodEmpresa, "CODUSUARIO", "FECGRA", "codempresa", "prioridad", 0, cmd)
             End If
         End If
 
@@ -127,7 +127,7 @@ Public Class TipoGasto
         ' Same single-default rule as in Insertar. It applies before the update below.
         If Prioridad = 1 Then
             If sentFuncion.ExistePrioridad("TIPOGASTO", "CODTIPOGASTO", CodEmpresa, "codempresa", "prioridad") = True Then
-                sentFuncion.EstablerPrioridad("TIPOGASTO", CodUsuario, CodEmpresa, "CODUSUARIO", "FECGRA", "codempresa", "prioridad", 0)
+                sentFuncion.EstablerPrioridad("TIPOGASTO", CodUsuario, CodEmpresa, "CODUSUARIO", "FECGRA", "codempresa", "prioridad", 0, cmd)
             End If
         End If
 

@@ -42,6 +42,14 @@ Public Class IvaTests
         prioridades = Leer("SELECT NUMIVA, PRIORIDAD FROM IVA WHERE CODEMPRESA = 1017 ORDER BY NUMIVA")
         Assert.Equal(1, CInt(prioridades.Rows(0)("PRIORIDAD")))
         Assert.Equal(0, CInt(prioridades.Rows(1)("PRIORIDAD")))
+
+        ' NUMIVA holds 20 characters, so this insert fails and the reset is rolled back with it.
+        Try
+            iva.Insertar("GRAVADA DIEZ POR CIENTO", "Gravada 10", "10", "11", 1, "0", "0", 1, 1017)
+        Catch
+            ' Without a display the error message box throws.
+        End Try
+        Assert.Equal(1, CInt(Valor("SELECT PRIORIDAD FROM IVA WHERE CODEMPRESA = 1017 AND NUMIVA = 'EX'")))
     End Sub
 
 End Class

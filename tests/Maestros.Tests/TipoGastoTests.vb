@@ -8,6 +8,9 @@ Public Class TipoGastoTests
         Assert.Equal(viaticos + 1, fletes)
         Assert.Equal(2, gasto.DsRecorrerCodigo(1028).Tables(0).Rows.Count)
         Assert.Equal(0, CInt(gasto.DsRecorrerDescripcion(viaticos, 1028).Tables(0).Rows(0)("PRIORIDAD")))
+        ' NUMTIPOGASTO holds 20 characters, so this insert fails and Fletes keeps its priority.
+        Assert.Equal(0L, gasto.Insertar("GASTOS DE REPRESENTACION", "Representación", 1, 1, 1028))
+        Assert.Equal(1, CInt(gasto.DsRecorrerDescripcion(fletes, 1028).Tables(0).Rows(0)("PRIORIDAD")))
 
         Assert.True(gasto.Modificar("G2", "Fletes y acarreos", 0, 1, 1028))
         Dim fila As DataRow = gasto.DsRecorrerDescripcion(fletes, 1028).Tables(0).Rows(0)
