@@ -117,7 +117,7 @@ Public Class TipoGasto
         cnn = New SqlConnection
         cnn = objCn.Abrir
         cmd = cnn.CreateCommand()
-        b = Date.Parse(Now, formato)
+        b = Now
         strFecha = b
 
         myTrans = cnn.BeginTransaction(IsolationLevel.ReadCommitted, "TipoGastoModificar")

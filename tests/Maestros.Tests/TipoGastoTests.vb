@@ -58,4 +58,19 @@ Public Class TipoGastoTests
         Assert.Equal(3D, CDec(Valor("SELECT COUNT(DISTINCT CODTIPOGASTODET) FROM TIPOGASTODET WHERE CODEMPRESA = 1019")))
     End Sub
 
+    <Fact>
+    Public Sub Modificar_con_la_maquina_en_otra_cultura()
+        Dim gasto As New sentTipoGasto.TipoGasto
+        Dim viaticos As Long = gasto.Insertar("G1", "Viáticos", 0, 1, 1031)
+        Dim cultura As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        ' ko-KR writes the clock as "2026-12-17 오전 5:48:29", which es-PY does not read back.
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("ko-KR")
+        Try
+            Assert.True(gasto.Modificar("G1", "Viáticos y comidas", 0, 1, 1031))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = cultura
+        End Try
+        Assert.Equal("Viáticos y comidas", gasto.DsRecorrerDescripcion(viaticos, 1031).Tables(0).Rows(0)("DESTIPOGASTO"))
+    End Sub
+
 End Class
