@@ -42,7 +42,7 @@ Partial Public Class Ventas
         ' becomes the "NULL" marker.
         If codClienteprofesional = 0 Then codClienteprofesional = "NULL"
 
-        fecha = DateTime.Parse(Now, formato)
+        fecha = Now
 
         strFecha = fecha
         Dim tran As SqlClient.SqlTransaction

@@ -328,4 +328,19 @@ Public Class VentasTests
         Assert.Equal("Minorista", v.OrdenPrioridad("CODPRIORIDAD", "NUMPRIORIDAD", "DESPRIORIDAD", "PRECIOPRIORIDAD", 2009).Tables(0).Rows(0)("DESPRIORIDAD"))
     End Sub
 
+    <Fact>
+    Public Sub Con_la_maquina_en_otra_cultura_se_graban_ventas_pendientes_y_autorizaciones()
+        Empresa(2045)
+        Dim cultura As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        ' ko-KR writes the clock as "2026-12-17 오전 5:48:29", which es-PY does not read back.
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("ko-KR")
+        Dim cod As Long
+        Try
+            cod = Vender(2045, Lineas(2045, "1"), "1")
+            Assert.NotEqual(0L, cod)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = cultura
+        End Try
+    End Sub
+
 End Class
