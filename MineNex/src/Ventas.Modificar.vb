@@ -25,8 +25,8 @@ Partial Public Class Ventas
         comm.Transaction = transaccion
         ' strFecha holds the moment of the call and is written to FECGRA of the header, new branch
         ' rows and instalments.
-        b = DateTime.Parse(Now, formato)
-        strFecha = b
+        b = Now
+        strFecha = b.ToString("yyyyMMdd HH:mm:ss", CultureInfo.InvariantCulture)
 
         Try
             '----------------------------devolver lo del anterior-----------------

@@ -331,6 +331,8 @@ Public Class VentasTests
     <Fact>
     Public Sub Con_la_maquina_en_otra_cultura_se_graban_ventas_pendientes_y_autorizaciones()
         Empresa(2045)
+        Dim cuotas As DataTable = Tabla("cuota vencimiento importe", New Object() {1L, "15/01/2027", "1.100"})
+        Dim v As New Venta
         Dim cultura As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
         ' ko-KR writes the clock as "2026-12-17 오전 5:48:29", which es-PY does not read back.
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("ko-KR")
@@ -338,9 +340,13 @@ Public Class VentasTests
         Try
             cod = Vender(2045, Lineas(2045, "1"), "1")
             Assert.NotEqual(0L, cod)
+            Assert.True(v.Modificar(cod, 2045, 1, 2045, 2045, 2045, 2045, "0010020000042", Fecha, "1", "1", "0", "1000", "100", "0", "0", 2045, 0, "1",
+                                    Lineas(2045, "1"), cuotas, "1", "PC1", 1, "", "PC1", 2045, "0", "0", 2045, 2045, 2045, 2045, 1, "0", "001"))
         Finally
             Threading.Thread.CurrentThread.CurrentCulture = cultura
         End Try
+        ' The moment goes in culture-free and is read back as today's.
+        Assert.Equal(Today, CDate(Valor("SELECT FECGRA FROM VENTAS WHERE CODVENTA = " & cod)).Date)
     End Sub
 
 End Class
