@@ -177,7 +177,7 @@ Partial Public Class Ventas
         Dim transaction As SqlClient.SqlTransaction = cnn.BeginTransaction(IsolationLevel.ReadCommitted, "Comisionventas")
         cmd.Connection = cnn
         cmd.Transaction = transaction
-        b = DateTime.Parse(Now, formato)
+        b = Now
         strFecha = b
 
         Try

@@ -342,6 +342,7 @@ Public Class VentasTests
             Assert.NotEqual(0L, cod)
             Assert.True(v.Modificar(cod, 2045, 1, 2045, 2045, 2045, 2045, "0010020000042", Fecha, "1", "1", "0", "1000", "100", "0", "0", 2045, 0, "1",
                                     Lineas(2045, "1"), cuotas, "1", "PC1", 1, "", "PC1", 2045, "0", "0", 2045, 2045, 2045, 2045, 1, "0", "001"))
+            Assert.True(v.ModificarComision(cod, 2045, 1, 2045, 2045, 2045, 2045, "1", Fecha, "1", "1", "0", "0", "0", "0", "0", 2045, 0, "1", Lineas(2045, "1"), cuotas, "1", "PC1", 1, "", "PC1", 2045, "0", "0", 0, 0, 0, 0, 1, "0", "001"))
         Finally
             Threading.Thread.CurrentThread.CurrentCulture = cultura
         End Try
