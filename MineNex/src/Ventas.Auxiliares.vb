@@ -22,8 +22,8 @@ Partial Public Class Ventas
         cmd.Connection = cnn
         cmd.Transaction = tran
 
-        b = DateTime.Parse(Now, formato)
-        strFecha = b
+        b = Now
+        strFecha = b.ToString("yyyyMMdd HH:mm:ss", CultureInfo.InvariantCulture)
         Try
             Dim fila, numeroCuota, diasVencimiento, cantDecimales, codNumeroCuota, g, i As Integer
             Dim importeTotal, importeCuota, diferencia, importeAcumulado, importeActual, excedente As Decimal
