@@ -59,7 +59,7 @@ Partial Public Class Ventas
         If CDbl(codClienteprofesional) = 0 Then codClienteprofesional = "NULL"
         cnn = ser.Abrir()
         costo_promedio = 0
-        b = DateTime.Parse(CStr(Now), formato)
+        b = Now
         strFecha = CStr(b)
         transaccion = cnn.BeginTransaction(IsolationLevel.ReadCommitted, "Comprobanteventas")
         comando.Connection = cnn

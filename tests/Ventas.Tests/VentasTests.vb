@@ -345,6 +345,8 @@ Public Class VentasTests
             Assert.True(v.ModificarComision(cod, 2045, 1, 2045, 2045, 2045, 2045, "1", Fecha, "1", "1", "0", "0", "0", "0", "0", 2045, 0, "1", Lineas(2045, "1"), cuotas, "1", "PC1", 1, "", "PC1", 2045, "0", "0", 0, 0, 0, 0, 1, "0", "001"))
             Assert.True(v.ModificaEstado(Tabla("autorizado codventa NumeroCuotas DiasVencimiento CantDecimales PrimerVencimiento TotalFactura",
                                                New Object() {True, cod, 1, 30, 0, #12/15/2026#, 1100D}), 1, 2045))
+            Assert.NotEqual(0L, v.insertar_ANTES(2045, 1, 2045, 2045, 2045, 2045, "", Fecha, "1", "1", "0", "1000", "100", "0", "0", 2045, 0, "1", Lineas(2045, "1"), cuotas, "1", "PC1", 1, "", "PC1", 2045,
+                                                 "0", "0", 2045, 2045, 2045, 2045, "001", "0", "001", "003"))
         Finally
             Threading.Thread.CurrentThread.CurrentCulture = cultura
         End Try
