@@ -45,7 +45,7 @@ Partial Public Class Ventas
             codClienteprofesional = "NULL"
         End If
 
-        Fecha = Date.Parse(CStr(Now), formato)
+        Fecha = Now
         strFecha = CStr(Fecha)
 
         Dim trans As SqlTransaction

@@ -332,6 +332,8 @@ Public Class VentasTests
     Public Sub Con_la_maquina_en_otra_cultura_se_graban_ventas_pendientes_y_autorizaciones()
         Empresa(2045)
         Dim cuotas As DataTable = Tabla("cuota vencimiento importe", New Object() {1L, "15/01/2027", "1.100"})
+        Dim formas As DataTable = Tabla("Linea")
+        formas.PrimaryKey = {formas.Columns(0)}
         Dim v As New Venta
         Dim cultura As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
         ' ko-KR writes the clock as "2026-12-17 오전 5:48:29", which es-PY does not read back.
@@ -347,6 +349,8 @@ Public Class VentasTests
                                                New Object() {True, cod, 1, 30, 0, #12/15/2026#, 1100D}), 1, 2045))
             Assert.NotEqual(0L, v.insertar_ANTES(2045, 1, 2045, 2045, 2045, 2045, "", Fecha, "1", "1", "0", "1000", "100", "0", "0", 2045, 0, "1", Lineas(2045, "1"), cuotas, "1", "PC1", 1, "", "PC1", 2045,
                                                  "0", "0", 2045, 2045, 2045, 2045, "001", "0", "001", "003"))
+            Assert.NotEqual(0L, v.insertar_15022013(2045, 1, 2045, 2045, 2045, 2045, "", Fecha, "1", "1", "0", "1000", "100", "0", "0", 2045, 0, "1", Lineas(2045, "1"), cuotas, "1", "PC1", 1, "", "PC1", 2045,
+                                                    "0", "0", 2045, 2045, 2045, 2045, "001", "0", "001", "003", 1, "0", formas, Tabla("Linea"), Tabla("Linea"), Tabla("Linea")))
         Finally
             Threading.Thread.CurrentThread.CurrentCulture = cultura
         End Try
