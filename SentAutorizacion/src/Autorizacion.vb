@@ -142,10 +142,8 @@ Public Class Autorizacion
                                 ByVal autorizadescuento As Boolean, ByVal descuento As String, _
                                 ByVal totaldescuento As String) As Boolean
 
-        ' Now is turned into text under the current culture and parsed back under es-PY. Both
-        ' cultures must read dates the same way, or Parse throws or swaps day and month.
-        b = DateTime.Parse(Now, formato)
-        strFecha = b
+        b = Now
+        strFecha = b.ToString("yyyyMMdd HH:mm:ss", CultureInfo.InvariantCulture)
 
         cnn = New SqlClient.SqlConnection
         cnn = ser.Abrir
@@ -190,8 +188,8 @@ Public Class Autorizacion
 
 
             comando.CommandText = sql
-            ' The date goes as text in the current culture's format, so the server must accept
-            ' that format.
+            ' The date goes as text in the culture-free form yyyyMMdd HH:mm:ss, which the server
+            ' reads the same under any date format.
             comando.Parameters.AddWithValue("@FECAUT", strFecha)
             comando.ExecuteNonQuery()
             mytrans.Commit()
@@ -217,7 +215,7 @@ Public Class Autorizacion
     Public Function Limpiar(ByVal codigo_ip As Long, ByVal codigo_empresa As Long, _
                             ByVal codigo_sucursal As Long, ByVal codigo_usuario As Long) As Boolean
 
-        b = DateTime.Parse(Now, formato)
+        b = Now
         strFecha = b
 
         cnn = New SqlClient.SqlConnection

@@ -331,6 +331,9 @@ Public Class VentasTests
     <Fact>
     Public Sub Con_la_maquina_en_otra_cultura_se_graban_ventas_pendientes_y_autorizaciones()
         Empresa(2045)
+        Leer("INSERT INTO PC(IP, NOMBRE, CODEMPRESA, CODSUCURSAL) VALUES('2045', 'Caja 1', 2045, 2045)")
+        Dim a As New SentAutorizacion.Autorizacion
+        Assert.True(a.Solicitud(2045, 2045, 2045, 2045, 1, "5000", True, True, False))
         Dim cuotas As DataTable = Tabla("cuota vencimiento importe", New Object() {1L, "15/01/2027", "1.100"})
         Dim formas As DataTable = Tabla("Linea")
         formas.PrimaryKey = {formas.Columns(0)}
@@ -351,11 +354,15 @@ Public Class VentasTests
                                                  "0", "0", 2045, 2045, 2045, 2045, "001", "0", "001", "003"))
             Assert.NotEqual(0L, v.insertar_15022013(2045, 1, 2045, 2045, 2045, 2045, "", Fecha, "1", "1", "0", "1000", "100", "0", "0", 2045, 0, "1", Lineas(2045, "1"), cuotas, "1", "PC1", 1, "", "PC1", 2045,
                                                     "0", "0", 2045, 2045, 2045, 2045, "001", "0", "001", "003", 1, "0", formas, Tabla("Linea"), Tabla("Linea"), Tabla("Linea")))
+
+            Assert.True(a.Autorizar(2045, 2045, 2045, 1, True, True, False, "0", "0"))
+            Assert.True(a.Limpiar(2045, 2045, 2045, 1))
         Finally
             Threading.Thread.CurrentThread.CurrentCulture = cultura
         End Try
         ' The moment goes in culture-free and is read back as today's.
         Assert.Equal(Today, CDate(Valor("SELECT FECGRA FROM VENTAS WHERE CODVENTA = " & cod)).Date)
+        Assert.Equal(Today, CDate(Valor("SELECT FECAUT FROM AUTORIZACION WHERE IP = '2045'")).Date)
     End Sub
 
 End Class
