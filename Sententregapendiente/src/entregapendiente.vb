@@ -75,8 +75,8 @@ Public Class entregapendiente
         If codClienteprofesional = 0 Then
             codClienteprofesional = "NULL"
         End If
-        b = Date.Parse(Now, formato)
-        strFecha = b
+        b = Now
+        strFecha = b.ToString("yyyyMMdd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture)
 
         Trans = cnn.BeginTransaction(IsolationLevel.ReadCommitted, "Comprobanteventas")
 
@@ -302,8 +302,8 @@ Public Class entregapendiente
         cmd.Connection = cnn
         cmd.Transaction = Trans
 
-        b = Date.Parse(Now, formato)
-        strFecha = b
+        b = Now
+        strFecha = b.ToString("yyyyMMdd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture)
 
         Try
             Try
@@ -805,8 +805,8 @@ Public Class entregapendiente
         cmd.Connection = cnn
         cmd.Transaction = Trans
 
-        b = Date.Parse(Now, formato)
-        strFecha = b
+        b = Now
+        strFecha = b.ToString("yyyyMMdd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture)
 
         Try
             Dim p As Integer

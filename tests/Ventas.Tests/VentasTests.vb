@@ -331,6 +331,7 @@ Public Class VentasTests
     <Fact>
     Public Sub Con_la_maquina_en_otra_cultura_se_graban_ventas_pendientes_y_autorizaciones()
         Empresa(2045)
+        Empresa(2046)
         Leer("INSERT INTO PC(IP, NOMBRE, CODEMPRESA, CODSUCURSAL) VALUES('2045', 'Caja 1', 2045, 2045)")
         Dim a As New SentAutorizacion.Autorizacion
         Assert.True(a.Solicitud(2045, 2045, 2045, 2045, 1, "5000", True, True, False))
@@ -338,10 +339,11 @@ Public Class VentasTests
         Dim formas As DataTable = Tabla("Linea")
         formas.PrimaryKey = {formas.Columns(0)}
         Dim v As New Venta
+        Dim p As New Sententregapendiente.entregapendiente
         Dim cultura As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
         ' ko-KR writes the clock as "2026-12-17 오전 5:48:29", which es-PY does not read back.
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("ko-KR")
-        Dim cod As Long
+        Dim cod, pendiente As Long
         Try
             cod = Vender(2045, Lineas(2045, "1"), "1")
             Assert.NotEqual(0L, cod)
@@ -357,12 +359,20 @@ Public Class VentasTests
 
             Assert.True(a.Autorizar(2045, 2045, 2045, 1, True, True, False, "0", "0"))
             Assert.True(a.Limpiar(2045, 2045, 2045, 1))
+
+            pendiente = p.insertar(2046, 1, 2046, 2046, 2046, 2046, "45", Fecha, "1", "1", "0", "1000", "100", "0", "0", 2046, 9, "1",
+                                   Lineas(2046, "1"), Tabla("cuota"), "1", "PC1", 1, "", "PC1", 2046, "0", "0")
+            Assert.NotEqual(0L, pendiente)
+            Assert.True(p.Modificar(pendiente, 2046, 1, 2046, 2046, 2046, 2046, "45", Fecha, "1", "1", "0", "1000", "100", "0", "0", 2046, "0", 1, Lineas(2046, "1"), cuotas, "1"))
+            Assert.True(p.ModificaEstado(Tabla("autorizado codventa NumeroCuotas DiasVencimiento CantDecimales PrimerVencimiento TotalFactura",
+                                               New Object() {True, pendiente, 1, 30, 0, #12/15/2026#, 1100D}), 1, 2046))
         Finally
             Threading.Thread.CurrentThread.CurrentCulture = cultura
         End Try
         ' The moment goes in culture-free and is read back as today's.
         Assert.Equal(Today, CDate(Valor("SELECT FECGRA FROM VENTAS WHERE CODVENTA = " & cod)).Date)
         Assert.Equal(Today, CDate(Valor("SELECT FECAUT FROM AUTORIZACION WHERE IP = '2045'")).Date)
+        Assert.Equal(Today, CDate(Valor("SELECT FECGRA FROM VENTAS WHERE CODVENTA = " & pendiente)).Date)
     End Sub
 
 End Class
