@@ -87,9 +87,11 @@ Partial Public Class Ventas
                                 sql = ""
                                 sql = "INSERT INTO FACTURACOBRAR(CODNUMEROCUOTA, CODUSUARIO, CODEMPRESA, CODVENTA, FECHAVCTO, SALDOCUOTA,IMPORTECUOTA, FECGRA)" & _
                                     "VALUES(" & codNumeroCuota & ", " & usuCodigo & ", " & empCodigo & ", " & _
-                                    dtGenerar.Rows(i).Item("codventa") & ", " & "'" & fecha & "', " & _
+                                    dtGenerar.Rows(i).Item("codventa") & ", @FECHAVCTO, " & _
                                     importe & ", " & importe & ", GETDATE())"
                                 cmd.CommandText = sql
+                                cmd.Parameters.Clear()
+                                cmd.Parameters.AddWithValue("@FECHAVCTO", fecha)
                                 cmd.ExecuteNonQuery()
                             Next
                         End If

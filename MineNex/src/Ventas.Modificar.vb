@@ -88,7 +88,7 @@ Partial Public Class Ventas
             sql = "UPDATE VENTAS SET CODMONEDA = " & codMoneda & ", CODUSUARIO = " & codUsuario & ", CODSUCURSAL = " & codSucursal & ", " & _
                   "CODCLIENTE = " & codCliente & ", CODCOMPROBANTE = " & codComprobante & ", NUMVENTA = @NUMVENTA, " & _
                   "PORCENTAJEDESCUENTO = @PORCENTAJEDESCUENTO, " & _
-                  "FECHAVENTA = '" & fechaVenta & "', TIPOVENTA = @TIPOVENTA, COTIZACION1 = @COTIZACION1, COTIZACION2 = @COTIZACION2, " & _
+                  "FECHAVENTA = @FECHAVENTA, TIPOVENTA = @TIPOVENTA, COTIZACION1 = @COTIZACION1, COTIZACION2 = @COTIZACION2, " & _
                   "MODALIDADPAGO = @MODALIDADPAGO, ESTADO = " & estado & ", " & _
                   "TOTALEXENTA = @TOTALEXENTA, TOTALGRAVADA = @TOTALGRAVADA, TOTALIVA = @TOTALIVA, CODRUTA = " & codruta & ", " & _
                   "TOTALDESCUENTO = @TOTALDESCUENTO, FECGRA = '" & strFecha & "', PROMEDIOCOMISION = @PROMEDIOCOMISION" & _
@@ -97,6 +97,7 @@ Partial Public Class Ventas
             ' A Nothing value would leave the parameter without a value and the statement would
             ' fail, so a null string is sent as an empty string.
             comm.Parameters.AddWithValue("@NUMVENTA", If(numVenta, ""))
+            comm.Parameters.AddWithValue("@FECHAVENTA", fechaVenta)
             comm.Parameters.AddWithValue("@PORCENTAJEDESCUENTO", porcendescuento)
             comm.Parameters.AddWithValue("@TIPOVENTA", If(tipoVenta, ""))
             comm.Parameters.AddWithValue("@COTIZACION1", Funcion.Cadenas.Reemplazar(cotizacion1, ",", "."))
@@ -222,7 +223,7 @@ Partial Public Class Ventas
                         ' A product without a branch row starts at minus the quantity sold. For
                         ' example, selling 3 creates CANTIDAD -3 with STOCKINICIAL 0.
                         sql = "INSERT INTO PRODUCTOSUCURSAL(CODPRODUCTO, CODSUCURSAL, CANTIDAD, STOCKINICIAL, ULTIMOINVENTARIO, FECGRA) " & _
-                              "VALUES (@CODPRODUCTO, " & codSucursal & ", @CANTIDAD *-1, 0, '" & fechaVenta & "', '" & strFecha & "')"
+                              "VALUES (@CODPRODUCTO, " & codSucursal & ", @CANTIDAD *-1, 0, @FECHAVENTA, '" & strFecha & "')"
                     Else
 
                         sql = ""
@@ -235,6 +236,7 @@ Partial Public Class Ventas
                     ' command here and serves the INSERT or UPDATE too. The Clear must therefore
                     ' stay after this execution.
                     comm.Parameters.AddWithValue("@CANTIDAD", Convert.ToString(detalles.Rows(y)("Cantidad")).Replace(".", "").Replace(",", "."))
+                    comm.Parameters.AddWithValue("@FECHAVENTA", fechaVenta)
                     comm.ExecuteNonQuery()
                     comm.Parameters.Clear()
                 Next

@@ -92,13 +92,14 @@ Public Class entregapendiente
             & "COTIZACION2, MODALIDADPAGO, TOTALEXENTA, TOTALGRAVADA, TOTALIVA, TOTALDESCUENTO, ESTADO, FECGRA, " _
             & "TIPOPRECIO, DIRENVIO, COMISIONPROFESIONAL, CODCLIENTEPROFESIONAL) " _
             & " VALUES (@CODVENTA, " & codMoneda & ", " & codUsuario & ", " & codEmpresa & ", " & codSucursal & ", " & codCliente & ", " _
-            & codComprobante & ", @NUMVENTA, '" & fechaVenta & "', @PORCENDESCUENTO, " & codvendedor & ", @TIPOVENTA, @COTIZACION1, " _
+            & codComprobante & ", @NUMVENTA, @FECHAVENTA, @PORCENDESCUENTO, " & codvendedor & ", @TIPOVENTA, @COTIZACION1, " _
             & "@COTIZACION2, @MODALIDAD, @TOTALEXENTA, @TOTALGRAVADA, @TOTALIVA, @TOTALDESCUENTO, " _
             & estado & ", '" & strFecha & "', " & tipoprecio & ", @DIRENVIO, @COMISIONPROFESIONAL, @CODCLIENTEPROFESIONAL) " _
             & "UPDATE DETPC SET ULTIMO = @NUMVENTA WHERE IP = @IP AND CODEMPRESA = " & codEmpresa & " AND CODSUCURSAL = " & codSucursal & " AND CODCOMPROBANTE = " & codCompro & " " _
             & "SELECT @CODVENTA AS CODIGO "
 
             cmd.Parameters.AddWithValue("@NUMVENTA", If(numVenta, ""))
+            cmd.Parameters.AddWithValue("@FECHAVENTA", fechaVenta)
             cmd.Parameters.AddWithValue("@PORCENDESCUENTO", If(porcendescuento, ""))
             cmd.Parameters.AddWithValue("@TIPOVENTA", If(tipoVenta, ""))
             cmd.Parameters.AddWithValue("@COTIZACION1", If(cotizacion1, ""))
@@ -353,13 +354,14 @@ Public Class entregapendiente
 
 
                 sql = "UPDATE VENTAS SET CODMONEDA = " & codigo_moneda & ", CODUSUARIO = " & codigo_usuario & ", CODSUCURSAL = " & codigo_sucursal & ", CODCLIENTE = " & codigo_cliente & ", " _
-                      & "CODCOMPROBANTE = " & codigo_comprobante & ", NUMVENTA = @NUMVENTA, PORCENTAJEDESCUENTO = @PORCENDESCUENTO, FECHAVENTA = '" & fecha_venta & "', " & _
+                      & "CODCOMPROBANTE = " & codigo_comprobante & ", NUMVENTA = @NUMVENTA, PORCENTAJEDESCUENTO = @PORCENDESCUENTO, FECHAVENTA = @FECHAVENTA, " & _
                       "TIPOVENTA = '" & tipoventa & "', COTIZACION1 = @COTIZACION1, COTIZACION2 = @COTIZACION2, " _
                       & "MODALIDADPAGO = @MODALIDAD, ESTADO = @ESTADO, " _
                        & "TOTALEXENTA = @TOTALEXENTA, TOTALGRAVADA = @TOTALGRAVADA, TOTALIVA = @TOTALIVA, TOTALDESCUENTO = @TOTALDESCUENTO, FECGRA = '" & strFecha & "' " _
                       & "WHERE CODVENTA = " & cod_venta & ""
 
                 cmd.Parameters.AddWithValue("@NUMVENTA", If(numero_venta, ""))
+                cmd.Parameters.AddWithValue("@FECHAVENTA", fecha_venta)
                 cmd.Parameters.AddWithValue("@MODALIDAD", If(modalidad, ""))
                 cmd.Parameters.AddWithValue("@PORCENDESCUENTO", If(porcendescuento, ""))
                 cmd.Parameters.AddWithValue("@COTIZACION1", If(Funcion.Cadenas.Reemplazar(cotizacion1, ",", "."), ""))
@@ -407,6 +409,7 @@ Public Class entregapendiente
                         cmd.Parameters.Clear()
                         cmd.Parameters.AddWithValue("@CODPRODUCTO", detalles.Rows(i).Item("Codproducto"))
                         cmd.Parameters.AddWithValue("@CANTIDAD", If(Funcion.Cadenas.Reemplazar(Funcion.Cadenas.Reemplazar(detalles.Rows(i).Item("Cantidad"), ".", ""), ",", "."), ""))
+                        cmd.Parameters.AddWithValue("@FECHAVENTA", fecha_venta)
                         sql = ""
                         sql = "select isnull(codproducto,0) as existe from productosucursal where codsucursal = " & codigo_sucursal & " and codproducto = @CODPRODUCTO"
 
@@ -430,7 +433,7 @@ Public Class entregapendiente
                             sql = ""
                             sql = "INSERT INTO PRODUCTOSUCURSAL(CODPRODUCTO, CODSUCURSAL, CANTIDAD, " & _
                                                              "STOCKINICIAL, ULTIMOINVENTARIO, FECGRA) " & _
-                                                               "VALUES (@CODPRODUCTO, " & codigo_sucursal & ", @CANTIDAD *-1, 0, '" & fecha_venta & "', '" & strFecha & "')"
+                                                               "VALUES (@CODPRODUCTO, " & codigo_sucursal & ", @CANTIDAD *-1, 0, @FECHAVENTA, '" & strFecha & "')"
                         Else
                             sql = ""
                             sql = "UPDATE PRODUCTOSUCURSAL SET CANTIDAD = CANTIDAD - @CANTIDAD " _
@@ -875,7 +878,7 @@ Public Class entregapendiente
 
                                 End If
                                 importe = ""
-                                importe = importeCuota
+                                importe = importeCuota.ToString(System.Globalization.CultureInfo.InvariantCulture).Replace(".", ",")
                                 importe = importe.Replace(".", "")
                                 importe = importe.Replace(",", ".")
                                 If cuota = 1 Then cuotaSinDecimales = 0 Else cuotaSinDecimales = p
@@ -885,10 +888,12 @@ Public Class entregapendiente
                                 sql = "INSERT INTO FACTURACOBRAR(CODNUMEROCUOTA, CODUSUARIO, CODEMPRESA, CODVENTA, FECHAVCTO, SALDOCUOTA," _
                                     & "IMPORTECUOTA, FECGRA)" _
                                     & "VALUES(" & cuotaSinDecimales & ", " & usuCodigo & ", " & empCodigo & ", " _
-                                    & dtGenerar.Rows(a).Item("codventa") & ", " & "'" & fecha & "', " & importe & ", " _
+                                    & dtGenerar.Rows(a).Item("codventa") & ", @FECHAVCTO, " & importe & ", " _
                                     & importe & ", GETDATE())"
 
                                 cmd.CommandText = sql
+                                cmd.Parameters.Clear()
+                                cmd.Parameters.AddWithValue("@FECHAVCTO", fecha)
                                 cmd.ExecuteNonQuery()
 
                             Next

@@ -375,4 +375,35 @@ Public Class VentasTests
         Assert.Equal(Today, CDate(Valor("SELECT FECGRA FROM VENTAS WHERE CODVENTA = " & pendiente)).Date)
     End Sub
 
+    <Fact>
+    Public Sub Con_fechas_de_mes_primero_se_guardan_las_fechas_de_venta_y_de_cuota()
+        Empresa(2047)
+        Empresa(2048)
+        Dim cod As Long = Vender(2047, Lineas(2047, "1"), "1")
+        Dim cuotas As DataTable = Tabla("cuota vencimiento importe")
+        Dim generar As String = "autorizado codventa NumeroCuotas DiasVencimiento CantDecimales PrimerVencimiento TotalFactura"
+        Dim v As New Venta
+        Dim p As New Sententregapendiente.entregapendiente
+        Dim cultura As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        ' en-US writes 15/12/2026 as "12/15/2026" and 1100,5 as "1100.5".
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+        Dim pendiente As Long
+        Try
+            Assert.True(v.Modificar(cod, 2047, 1, 2047, 2047, 2047, 2047, "0010020000042", Fecha, "1", "1", "0", "1000", "100", "0", "0", 2047, 0, "1",
+                                    Lineas(2047, "1"), cuotas, "1", "PC1", 1, "", "PC1", 2047, "0", "0", 2047, 2047, 2047, 2047, 1, "0", "001"))
+            Assert.True(v.ModificaEstado(Tabla(generar, New Object() {True, cod, 1, 30, 0, Fecha, 1100D}), 1, 2047))
+            pendiente = p.insertar(2048, 1, 2048, 2048, 2048, 2048, "45", Fecha, "1", "1", "0", "1000", "100", "0", "0", 2048, 9, "1",
+                                   Lineas(2048, "1"), Tabla("cuota"), "1", "PC1", 1, "", "PC1", 2048, "0", "0")
+            Assert.True(p.Modificar(pendiente, 2048, 1, 2048, 2048, 2048, 2048, "45", Fecha, "1", "1", "0", "1000", "100", "0", "0", 2048, "0", 1, Lineas(2048, "1"), cuotas, "1"))
+            Assert.True(p.ModificaEstado(Tabla(generar, New Object() {True, pendiente, 1, 30, 1, Fecha, 1100.5D}), 1, 2048))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = cultura
+        End Try
+        For Each venta As Long In {cod, pendiente}
+            Assert.Equal(Fecha, CDate(Valor("SELECT FECHAVENTA FROM VENTAS WHERE CODVENTA = " & venta)).Date)
+            Assert.Equal(Fecha.AddDays(30), CDate(Valor("SELECT FECHAVCTO FROM FACTURACOBRAR WHERE CODVENTA = " & venta)).Date)
+        Next
+        Assert.Equal(1100.5D, CDec(Valor("SELECT IMPORTECUOTA FROM FACTURACOBRAR WHERE CODVENTA = " & pendiente)))
+    End Sub
+
 End Class
