@@ -114,7 +114,7 @@ Partial Public Class Ventas
                 codEmpresa & ", " & _
                 codSucursal & ", " & _
                 codCliente & ", " & _
-                codComprobante & ", @NUMEROCOMPROBANTE1, @NUMORDEN, '" & fechaVenta & "', " & _
+                codComprobante & ", @NUMEROCOMPROBANTE1, @NUMORDEN, @FECHAVENTA, " & _
                 "@PORCENDESCUENTO, " & codvendedor & ", " & _
                 "@TIPOVENTA, " & _
                 "@COTIZACION1, " & _
@@ -147,6 +147,7 @@ Partial Public Class Ventas
             ' These values are not passed through ValorSql, so Nothing becomes an empty string
             ' rather than a database NULL.
             cmd.Parameters.AddWithValue("@PSUCURSAL", If(numSucursalPertenece, ""))
+            cmd.Parameters.AddWithValue("@FECHAVENTA", fechaVenta)
             cmd.Parameters.AddWithValue("@PEXPEDICION", If(PuntoExpedicion2, ""))
             cmd.Parameters.AddWithValue("@IP", If(codigo_ip, ""))
             cmd.Parameters.AddWithValue("@TIMBRADO", ValorSql(_NroTimbrado))
@@ -393,7 +394,7 @@ Partial Public Class Ventas
                       "@COTIZACION1, " & _
                       "@COTIZACION2, " & _
                       "@VUELTO, " & _
-                      "'" & fechaVenta & "', GETDATE(), '', @CODCOBRADOR) " & vbCrLf & _
+                      "@FECHAVENTA, GETDATE(), '', @CODCOBRADOR) " & vbCrLf & _
                       "INSERT INTO CAJAFACTURASCOBRADAS(CODINGRESO, CODVENTA) VALUES(@CODIGO, " & idventa & ") " & _
                       "SELECT @CODIGO AS CODIGO "
 
@@ -403,6 +404,7 @@ Partial Public Class Ventas
                 cmd.Parameters.AddWithValue("@COTIZACION2", ValorSql(cotizacion2))
                 cmd.Parameters.AddWithValue("@VUELTO", ValorSql(vuelto))
                 cmd.Parameters.AddWithValue("@CODCOBRADOR", ValorSql(codCobrador))
+                cmd.Parameters.AddWithValue("@FECHAVENTA", fechaVenta)
                 dr = cmd.ExecuteReader
 
                 If dr.HasRows Then

@@ -379,7 +379,6 @@ Public Class VentasTests
     Public Sub Con_fechas_de_mes_primero_se_guardan_las_fechas_de_venta_y_de_cuota()
         Empresa(2047)
         Empresa(2048)
-        Dim cod As Long = Vender(2047, Lineas(2047, "1"), "1")
         Dim cuotas As DataTable = Tabla("cuota vencimiento importe")
         Dim generar As String = "autorizado codventa NumeroCuotas DiasVencimiento CantDecimales PrimerVencimiento TotalFactura"
         Dim v As New Venta
@@ -387,8 +386,9 @@ Public Class VentasTests
         Dim cultura As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
         ' en-US writes 15/12/2026 as "12/15/2026" and 1100,5 as "1100.5".
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
-        Dim pendiente As Long
+        Dim cod, pendiente As Long
         Try
+            cod = Vender(2047, Lineas(2047, "1"), "1")
             Assert.True(v.Modificar(cod, 2047, 1, 2047, 2047, 2047, 2047, "0010020000042", Fecha, "1", "1", "0", "1000", "100", "0", "0", 2047, 0, "1",
                                     Lineas(2047, "1"), cuotas, "1", "PC1", 1, "", "PC1", 2047, "0", "0", 2047, 2047, 2047, 2047, 1, "0", "001"))
             Assert.True(v.ModificaEstado(Tabla(generar, New Object() {True, cod, 1, 30, 0, Fecha, 1100D}), 1, 2047))
