@@ -67,10 +67,10 @@ Public Class ComprasImportacion
             numerador = 1
         End If
 
-        ' Now() is turned into text and parsed back with es-PY. strFecha is then reused for the
+        ' strFecha is the clock in the culture-free form yyyyMMdd HH:mm:ss. It is reused for the
         ' header, every line and every installment, so all rows of one call share the same FECGRA.
-        b = DateTime.Parse(Now(), formato)
-        strFecha = CStr(b)
+        b = Now()
+        strFecha = b.ToString("yyyyMMdd HH:mm:ss", Globalization.CultureInfo.InvariantCulture)
 
         Dim myTrans As SqlTransaction
         ' The name given here must match the one passed to Rollback in the Catch.
@@ -333,8 +333,8 @@ Public Class ComprasImportacion
         cmd.Transaction = myTrans
 
 
-        b = DateTime.Parse(Now(), formato)
-        strFecha = CStr(b)
+        b = Now()
+        strFecha = b.ToString("yyyyMMdd HH:mm:ss", Globalization.CultureInfo.InvariantCulture)
 
         Try
             sql = ""
@@ -385,7 +385,7 @@ Public Class ComprasImportacion
                     ", CODSUCURSAL = " & codigo_sucursal & ", " &
                     "CODPROVEEDOR = " & codigo_proveedor & ", " &
                     "CODCOMPROBANTE = " & codigo_comprobante & ", NUMCOMPRA = @numcompra, " &
-                    "FECHACOMPRA = '" & fecha_compra & "', " &
+                    "FECHACOMPRA = @fechacompra, " &
                     "COTIZACION1 = @cotizacion1, COTIZACION2 = @cotizacion2, " &
                     "TOTALEXENTA = @totalexenta, TOTALGRAVADA = @totalgravada, " & "TOTALIVA = @totaliva, " &
                   "TOTALCOMPRA = @totalcompra, TOTALDESCUENTO = @totaldescuento, " & "FECGRA = '" & strFecha &
@@ -394,6 +394,7 @@ Public Class ComprasImportacion
             cmd.CommandText = sql
             cmd.Parameters.Clear()
             cmd.Parameters.AddWithValue("@numcompra", If(numero_compra, ""))
+            cmd.Parameters.AddWithValue("@fechacompra", fecha_compra)
             cmd.Parameters.AddWithValue("@cotizacion1", cotizacion1)
             cmd.Parameters.AddWithValue("@cotizacion2", cotizacion2)
             cmd.Parameters.AddWithValue("@totalexenta", total_exenta)

@@ -44,6 +44,16 @@ Public Class ComprasImportacionTests
         Assert.Equal(1050D, Numero("SELECT ULTIMOCOSTO FROM PRODUCTOS WHERE CODPRODUCTO = 3502"))
         Assert.Equal(1290D, Numero("SELECT SUM(SALDOCUOTA) FROM FACTURAPAGAR WHERE CODCOMPRA = " & cod))
         Assert.Equal(1290D, Numero("SELECT TOTALCOMPRA FROM COMPRAS WHERE CODCOMPRA = " & cod))
+        ' A client with month-first dates edits it again; the purchase keeps its date.
+        Dim cultura As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+        Try
+            Assert.True(c.Modificar(cod, 3500, 1, 3500, 3500, 3500, 3500, "001-001-0000007", #11/20/2026#, "1", "1", "0", "1168.18", "116.82", "1290", "0", "R1",
+                                    lineas, Tabla("cuota,importe,vencimiento", {"1", "1.290", "20/12/2026"}), False, 3500, 3500, 1))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = cultura
+        End Try
+        Assert.Equal("20/11/2026", c.DsRecorrerDescripcion(cod, 3500).Tables(0).Rows(0)("FECHACOMPRA"))
 
         Assert.True(c.eliminar(cod, 3500, lineas, cuotas))
         Assert.Equal(0D, Numero("SELECT COUNT(*) FROM ORDENPAGO WHERE CODCOMPRA = " & cod))
