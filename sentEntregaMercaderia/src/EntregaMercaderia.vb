@@ -51,15 +51,16 @@ Public Class EntregaMercaderia
         cmd.Connection = cnn
         cmd.Transaction = myTrans
 
-        b = Microsoft.VisualBasic.Format(Microsoft.VisualBasic.Now(), "dd/MM/yyyy")
-        b = Date.Parse(Microsoft.VisualBasic.Now(), formato)
-        strFecha = b
+        b = Microsoft.VisualBasic.Today
+        b = Microsoft.VisualBasic.Now()
+        strFecha = b.ToString("yyyyMMdd HH:mm:ss", Globalization.CultureInfo.InvariantCulture)
 
         If NuevaEntrega = True Then
 
             codEntrega = (sentFuncion.Maximo("CODENTREGA", "VENTASENTREGA") + 1).ToString
 
             cmd.Parameters.AddWithValue("@ip", If(codigo_ip, ""))
+            cmd.Parameters.AddWithValue("@fechaentrega", fechaEntrega)
 
             For i = 0 To detalles.Rows.Count - 1
                 codProducto = CLng(detalles.Rows(i).Item("CodProducto"))
@@ -76,7 +77,7 @@ Public Class EntregaMercaderia
                     "SET @NUMERO = (SELECT ISNULL(D.ULTIMO+1,1) AS ULTIMO FROM DETPC D WHERE D.CODEMPRESA = " & codEmpresa & " " &
                     "AND D.CODSUCURSAL = " & sucursal & " AND D.IP = @ip AND D.CODCOMPROBANTE = " & CodComprobante & " ) " &
                     "INSERT INTO VENTASENTREGA (CODENTREGA, CODVENTA, CODPRODUCTO,CANTIDAD, CODSUCURSAL, FECHAENTREGA, CODUSUARIO, CODEMPRESA, FECGRA) " &
-                    " VALUES (@codEntrega, " & codVenta & "," & codProducto & ", @cantidad, " & sucursal & ", ' " & fechaEntrega & " ',  " & codUsuario & ", " & codEmpresa & ", ' " & strFecha & " ') " &
+                    " VALUES (@codEntrega, " & codVenta & "," & codProducto & ", @cantidad, " & sucursal & ", @fechaentrega,  " & codUsuario & ", " & codEmpresa & ", ' " & strFecha & " ') " &
                     "UPDATE DETPC SET ULTIMO =  @numero WHERE IP = @ip AND CODEMPRESA = " & codEmpresa & " AND CODSUCURSAL = " & sucursal & " AND CODCOMPROBANTE = " & CodComprobante & " " &
                     "SELECT @codEntrega AS CODIGO "
                     If cmd.Parameters.Contains("@cantidad") Then
@@ -148,7 +149,7 @@ Public Class EntregaMercaderia
         cmd.Connection = cnn
         cmd.Transaction = myTrans
 
-        b = Date.Parse(Microsoft.VisualBasic.Now(), formato)
+        b = Microsoft.VisualBasic.Now()
         strFecha = b
 
         Dim i, t As Integer

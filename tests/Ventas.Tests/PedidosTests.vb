@@ -116,12 +116,20 @@ Public Class PedidosTests
         dr.Close()
 
         Dim entrega As Long = CLng(Valor("SELECT CODENTREGA FROM VENTASENTREGA WHERE CODVENTA = " & venta))
-        ' A second delivery of the same product, which the change below leaves as it is.
-        Assert.True(m.insertar(venta, 2022, 2022, 1, #12/16/2026#, Tabla("CodProducto CantidadEntregada TotalEntrega CantidadVentas Sucursal", New Object() {202201L, "1", "2", "5", 2022}), "PC1", True))
-        ' The delivered line takes its new quantity; a line with code "0" is a new delivery.
-        Dim cambio As DataTable = Tabla("Codigo CodEntrega CantidadEntregada cantidad Codproducto",
-                                        New Object() {venta.ToString, entrega.ToString, "4", "", 202201L}, New Object() {venta.ToString, "0", "", "1", 202202L})
-        Assert.True(m.Modificar(entrega, cambio))
+        ' A second delivery of the same product, which the change below leaves as it is, from a
+        ' client with month-first dates.
+        Dim cultura As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+        Try
+            Assert.True(m.insertar(venta, 2022, 2022, 1, #12/16/2026#, Tabla("CodProducto CantidadEntregada TotalEntrega CantidadVentas Sucursal", New Object() {202201L, "1", "2", "5", 2022}), "PC1", True))
+            ' The delivered line takes its new quantity; a line with code "0" is a new delivery.
+            Dim cambio As DataTable = Tabla("Codigo CodEntrega CantidadEntregada cantidad Codproducto",
+                                            New Object() {venta.ToString, entrega.ToString, "4", "", 202201L}, New Object() {venta.ToString, "0", "", "1", 202202L})
+            Assert.True(m.Modificar(entrega, cambio))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = cultura
+        End Try
+        Assert.Equal(#12/16/2026#, CDate(Valor("SELECT MAX(FECHAENTREGA) FROM VENTASENTREGA WHERE CODVENTA = " & venta)))
         Assert.Equal(4D, CDec(Valor("SELECT CANTIDAD FROM VENTASENTREGA WHERE CODENTREGA = " & entrega)))
         Assert.Equal(1D, CDec(Valor("SELECT CANTIDAD FROM VENTASENTREGA WHERE CODPRODUCTO = 202201 AND CODENTREGA <> " & entrega & " AND CODVENTA = " & venta)))
         Assert.Equal("1.00", m.Producto_TotalEnt(venta, 202202, 2022).Trim)
