@@ -167,7 +167,7 @@ Partial Public Class Ventas
         Try
             cmd = New SqlCommand(sql, cnn)
 
-            dr = cmd.ExecuteReader
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
 
             Return dr
         Catch ex As Exception

@@ -167,7 +167,7 @@ Partial Public Class Ventas
         Try
             cmd = New SqlClient.SqlCommand(sql, cnn)
             cmd.CommandTimeout = 5000
-            dr = cmd.ExecuteReader
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
             Return dr
 
         Catch ex As Exception
@@ -242,7 +242,7 @@ Partial Public Class Ventas
         "ISNULL(RTRIM(CAST((SELECT RTRIM(PLA.NUMPLANCUENTA) AS CUENTA3 FROM PLANCUENTAS PLA WHERE P.CUENTACOSTO = PLA.CODPLANCUENTA AND PLA.CODEMPRESA = @EMPRE) AS VARCHAR(40))),'') AS NUMCTACOSTO, " & _
         "ISNULL(RTRIM(CAST((SELECT RTRIM(PLA.DESPLANCUENTA) AS DESCUENTA3 FROM PLANCUENTAS PLA WHERE P.CUENTACOSTO = PLA.CODPLANCUENTA AND PLA.CODEMPRESA = @EMPRE) AS VARCHAR(40))),'') AS DESCTACOSTO, " & _
         "ISNULL((SELECT ISNULL(PR.PRECIOVENTA,0) AS PRECIOVENTA FROM PRECIO PR, PRECIOPRIORIDAD PP WHERE P.CODPRODUCTO = PR.CODPRODUCTO AND PR.CODEMPRESA = @EMPRE AND PR.CODSUCURSAL = @SUCU AND PR.CODLISTA = @TIPOLI AND PR.CODMONEDA = @MONEDAVENTA AND PR.CODPRIORIDAD = PP.CODPRIORIDAD AND PP.ORDEN = 1),0) AS PRECIOVENTA " & _
-        "FROM PRODUCTOS P LEFT OUTER JOIN PRECIO PR ON PR.CODPRODUCTO = P.CODPRODUCTO LEFT OUTER JOIN TIPOLISTA TL ON PR.CODLISTA = TL.CODLISTA WHERE P.CODPRODUCTO = " & codigo_de_producto & _
+        "FROM PRODUCTOS P LEFT OUTER JOIN PRECIO PR ON PR.CODPRODUCTO = P.CODPRODUCTO AND PR.CODEMPRESA = @EMPRE AND PR.CODSUCURSAL = @SUCU AND PR.CODLISTA = @TIPOLI AND PR.CODMONEDA = @MONEDAVENTA LEFT OUTER JOIN TIPOLISTA TL ON PR.CODLISTA = TL.CODLISTA WHERE P.CODPRODUCTO = " & codigo_de_producto & _
         " AND P.CODEMPRESA = " & codigo_empresa & _
         ""
         da = New SqlClient.SqlDataAdapter(sql, cnn)
@@ -271,7 +271,7 @@ Partial Public Class Ventas
 
         Try
             cmd = New SqlClient.SqlCommand(sql, cnn)
-            dr = cmd.ExecuteReader
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
             Return dr
         Catch
         Finally
@@ -289,7 +289,7 @@ Partial Public Class Ventas
 
         Try
             cmd = New SqlClient.SqlCommand(sql, cnn)
-            dr = cmd.ExecuteReader
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
             Return dr
 
         Finally
@@ -307,7 +307,7 @@ Partial Public Class Ventas
 
         Try
             cmd = New SqlClient.SqlCommand(sql, cnn)
-            dr = cmd.ExecuteReader
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
             Return dr
 
         Catch
@@ -329,7 +329,7 @@ Partial Public Class Ventas
         "set @sucu = " & codigo_sucursal & " " & _
         "SELECT PR.CODPRODUCTO, PR.CODLISTA, PR.CODPRIORIDAD, PR.CODMONEDA, ISNULL(PR.CODLISTA,0) AS CODLISTA, " & _
         "ISNULL(PR.PRECIOVENTA,0) AS PRECIOVENTA FROM PRECIO PR " & _
-        "WHERE PR.CODPRODUCTO = " & codigo_de_producto & " AND PR.CODEMPRESA = @EMPRE "
+        "WHERE PR.CODPRODUCTO = " & codigo_de_producto & " AND PR.CODEMPRESA = @EMPRE AND PR.CODSUCURSAL = @SUCU "
         Try
 
             da = New SqlClient.SqlDataAdapter(sql, cnn)
@@ -400,7 +400,7 @@ Partial Public Class Ventas
         Try
             cmd = New SqlClient.SqlCommand(sql, cnn)
             cmd.CommandTimeout = 5000
-            dr = cmd.ExecuteReader
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
             Return dr
         Finally
 

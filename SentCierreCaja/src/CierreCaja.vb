@@ -107,13 +107,13 @@ Public Class CierreCaja
                 ' The inserts are only collected here and run after the reader is closed, because
                 ' the connection cannot run another command while a reader is open on it.
                 Do Until dr.Read = False
-                    cotizacion1 = dr("COTIZACION1")
+                    cotizacion1 = CDec(dr("COTIZACION1")).ToString(formato)
                     cotizacion1 = cotizacion1.Replace(".", "")
                     cotizacion1 = cotizacion1.Replace(",", ".")
-                    cotizacion2 = dr("COTIZACION2")
+                    cotizacion2 = CDec(dr("COTIZACION2")).ToString(formato)
                     cotizacion2 = cotizacion2.Replace(".", "")
                     cotizacion2 = cotizacion2.Replace(",", ".")
-                    importe = dr("SALDOINICIAL")
+                    importe = CDec(dr("SALDOINICIAL")).ToString(formato)
                     importe = importe.Replace(".", "")
                     importe = importe.Replace(",", ".")
 
@@ -124,7 +124,7 @@ Public Class CierreCaja
                          vbCrLf
                 Loop
             Catch ex As Exception
-                MsgBox(ex.ToString)
+                Throw
             Finally
                 dr.Close()
             End Try
@@ -213,7 +213,7 @@ Public Class CierreCaja
             cmd.Connection = cnn
             cmd.CommandText = sql
             Dim dr As SqlDataReader
-            dr = cmd.ExecuteReader
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
             Return dr
         Catch ex As Exception
             MsgBox(ex.ToString)

@@ -544,8 +544,9 @@ Public Class ComprasImportacion
 
     ''' <summary>
     ''' Returns an open reader over the purchase lines. The connection is not closed here, so the
-    ''' caller owns the reader and must close it. A line whose product or IVA row is missing is left
-    ''' out by the joins. After an error the message is shown and Nothing is returned.
+    ''' caller owns the reader and must close it, which closes the connection. A line whose
+    ''' product or IVA row is missing is left out by the joins. After an error the message is
+    ''' shown and Nothing is returned.
     ''' </summary>
     Public Function drDetalle(ByVal codigo_compra As Long) As SqlDataReader
         ser = New ABD
@@ -559,7 +560,7 @@ Public Class ComprasImportacion
 
         Try
             cmd = New SqlCommand(sql, cnn)
-            dr = cmd.ExecuteReader
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
             drDetalle = dr
             Exit Function
         Catch ex As Exception
@@ -584,7 +585,7 @@ Public Class ComprasImportacion
 
         Try
             cmd = New SqlCommand(sql, cnn)
-            dr = cmd.ExecuteReader()
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
             Return dr
         Finally
 

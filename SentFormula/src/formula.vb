@@ -316,8 +316,8 @@ Public Class formula
 
 
     ''' <summary>
-    ''' Lists ingredient lines of every recipe whose finished product is Codigo_Producto. It does
-    ''' not cover a single recipe.
+    ''' Lists ingredient lines of every recipe of the company whose finished product is
+    ''' Codigo_Producto. It does not cover a single recipe.
     ''' </summary>
     Public Function DsIngrediente(ByVal Codigo_Producto As Long, ByVal Codigo_Empresa As Long) As DataSet
         cnn = New SqlConnection
@@ -330,6 +330,7 @@ Public Class formula
                 " from  productos p, produccionformuladetalle PFD, produccionformula PF, UNIDADMEDIDA UM " & _
                 " where PF.codproductoterminado = " & Codigo_Producto & _
                 " and PF.codformula = PFD.codformula " & _
+                " and PF.codempresa = " & Codigo_Empresa & " " & _
                 " and P.codempresa = " & Codigo_Empresa & " " & _
                 "AND UM.CODMEDIDA = PFD.CODMEDIDA " & _
                 "and p.codproducto = pfd.codproducto "

@@ -305,7 +305,7 @@ Public Class GeneraPrecio
                 ' The name must match the one given to BeginTransaction. If the rollback itself
                 ' fails, the method still returns False.
                 myTrans.Rollback("ActualizarPrecio")
-            Catch ex1 As SqlClient.SqlException
+            Catch ex1 As Exception
                 If Not myTrans.Connection Is Nothing Then
                     Return False
                 End If
@@ -419,7 +419,7 @@ Public Class GeneraPrecio
             MsgBox(ex.ToString)
             Try
                 myTrans.Rollback("InsertaPrecio")
-            Catch ex1 As SqlClient.SqlException
+            Catch ex1 As Exception
                 If Not myTrans.Connection Is Nothing Then
                     Return False
                 End If

@@ -279,7 +279,7 @@ Public Class Reparto
 
 
     ''' <summary>
-    ''' The returned reader reads through cnn, so cnn is left open here. The caller owns the reader.
+    ''' The returned reader reads through cnn, so cnn is left open here. The caller owns the reader; closing it closes cnn.
     ''' </summary>
     Public Function Dsdetalle(ByVal Codigo_Reparto As Long, ByVal CODEMPRESA As Long) As SqlDataReader
         cnn = New SqlConnection
@@ -300,7 +300,7 @@ Public Class Reparto
          "  AND  RD.codempresa = " & CODEMPRESA & _
         "  AND V.CODCOMPROBANTE = TC.CODCOMPROBANTE "
         cmd = New SqlCommand(sql, cnn)
-        Dim ds As SqlDataReader = cmd.ExecuteReader
+        Dim ds As SqlDataReader = cmd.ExecuteReader(CommandBehavior.CloseConnection)
         Return ds
     End Function
     ''' <summary>
@@ -321,7 +321,7 @@ Public Class Reparto
           " FROM VENTAS V, CLIENTES C, PRODUCTOS P,VENTASDETALLE VD WHERE  V.CODVENTA = " & Codigo_venta & _
         "  AND  V.CODCLIENTE = C.CODCLIENTE AND  VD.CODPRODUCTO = P.CODPRODUCTO AND V.CODVENTA = VD.CODVENTA ORDER BY DESPRODUCTO "
         cmd = New SqlCommand(sql, cnn)
-        Dim ds As SqlDataReader = cmd.ExecuteReader
+        Dim ds As SqlDataReader = cmd.ExecuteReader(CommandBehavior.CloseConnection)
         Return ds
     End Function
 

@@ -590,7 +590,7 @@ Public Class entregapendiente
 
         Try
             cmd = New SqlCommand(sql, cnn)
-            dr = cmd.ExecuteReader()
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
             Return dr
         Catch ex As Exception
             MsgBox(ex.ToString)
@@ -665,7 +665,7 @@ Public Class entregapendiente
         & " FROM VENTASCONFIG V WHERE V.CODEMPRESA = " & Codigo_Empresa & ""
         Try
             cmd = New SqlCommand(sql, cnn)
-            dr = cmd.ExecuteReader()
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
             Return dr
         Catch
         End Try
@@ -679,7 +679,7 @@ Public Class entregapendiente
             & "where f.codventa = " & codigo_venta & " "
         Try
             cmd = New SqlCommand(sql, cnn)
-            dr = cmd.ExecuteReader()
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
             Return dr
         Finally
         End Try
@@ -698,7 +698,7 @@ Public Class entregapendiente
 
         Try
             cmd = New SqlCommand(sql, cnn)
-            dr = cmd.ExecuteReader()
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
             Return dr
 
         Catch
@@ -784,7 +784,7 @@ Public Class entregapendiente
 
         Try
             cmd = New SqlCommand(sql, cnn)
-            dr = cmd.ExecuteReader()
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
             Return dr
         Finally
         End Try
@@ -967,7 +967,7 @@ Public Class entregapendiente
         & "WHERE V.CODPRESUPUESTO = " & codigo_presupuesto & " ORDER BY V.LINEANUMERO "
         Try
             cmd = New SqlCommand(sql, cnn)
-            dr = cmd.ExecuteReader()
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
             Return dr
         Catch ex As Exception
             MsgBox(ex.ToString)

@@ -240,10 +240,12 @@ Public Class EntregaMercaderia
 
         da = New SqlClient.SqlDataAdapter
         sql = ""
-        sql = " SELECT VE.CODVENTA FROM VENTASENTREGA VE WHERE VE.CODEMPRESA = " & codigo_empresa & " " & _
-              " GROUP BY VE.CODVENTA"
+        sql = " SELECT VE.* FROM VENTASENTREGA VE WHERE VE.CODEMPRESA = " & codigo_empresa & " " & _
+              " AND VE.CODVENTA = @CodVenta AND VE.CODPRODUCTO = @CodProducto"
 
         da = New SqlClient.SqlDataAdapter(sql, cnn)
+        da.SelectCommand.Parameters.AddWithValue("@CodVenta", CodVenta)
+        da.SelectCommand.Parameters.AddWithValue("@CodProducto", CodPRoducto)
         ds = New DataSet
         da.Fill(ds)
         ser.Cerrar(cnn)
@@ -293,7 +295,7 @@ Public Class EntregaMercaderia
         Try
 
             cmd = New SqlCommand(sql, cnn)
-            dr = cmd.ExecuteReader
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
             Return dr
 
         Catch ex As Exception
@@ -393,7 +395,7 @@ Public Class EntregaMercaderia
         Me.sql = "SELECT   RTRIM (STR (VD.CANTIDADVENTA,15,2))  AS CANTIDADVENTA FROM VENTASDETALLE VD WHERE VD.CODPRODUCTO = " & codigo_de_producto & " AND VD.CODVENTA = " & codigo_venta & " "
         Try
             cmd = New SqlCommand(sql, cnn)
-            dr = cmd.ExecuteReader
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
             Return dr
         Catch ex As Exception
 
@@ -413,7 +415,7 @@ Public Class EntregaMercaderia
                   " AND VE.CODSUCURSAL =S.CODSUCURSAL "
         Try
             cmd = New SqlCommand(sql, cnn)
-            dr = cmd.ExecuteReader
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
             Return dr
         Catch ex As Exception
 
@@ -442,7 +444,7 @@ Public Class EntregaMercaderia
         Catch ex As Exception
 
         Finally
-
+            ser.Cerrar(cnn)
         End Try
     End Function
 
@@ -456,7 +458,7 @@ Public Class EntregaMercaderia
                 " from VENTASENTREGA EM, SUCURSAL S,VENTASDETALLE VD " & _
                 " where EM.CODVENTA = VD.CODVENTA and EM.CODPRODUCTO = VD.CODPRODUCTO AND EM.CODSUCURSAL = S.CODSUCURSAL AND EM.CODPRODUCTO =" & codigo_de_producto & " " & _
                 " AND EM.CODVENTA = " & codigo_venta & " " & _
-                "  GROUP BY S.NUMSUCURSAL), ' ') as DESCRISUCURSALENTREGA  "
+                "  ), ' ') as DESCRISUCURSALENTREGA  "
         Try
             cmd = New SqlCommand(sql, cnn)
             dr = cmd.ExecuteReader
@@ -467,7 +469,7 @@ Public Class EntregaMercaderia
         Catch ex As Exception
 
         Finally
-
+            ser.Cerrar(cnn)
         End Try
     End Function
 
@@ -488,7 +490,7 @@ Public Class EntregaMercaderia
         Catch ex As Exception
 
         Finally
-
+            ser.Cerrar(cnn)
         End Try
     End Function
 
@@ -518,7 +520,7 @@ Public Class EntregaMercaderia
         sql += condicion
         Try
             cmd = New SqlCommand(sql, cnn)
-            dr = cmd.ExecuteReader
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
             Return dr
         Finally
         End Try
@@ -599,7 +601,7 @@ Public Class EntregaMercaderia
         Catch ex As Exception
 
         Finally
-
+            ser.Cerrar(cnn)
         End Try
     End Function
 

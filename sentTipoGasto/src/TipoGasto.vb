@@ -436,7 +436,7 @@ Public Class TipoGasto
 
     ''' <summary>
     ''' Returns an open reader on a connection this method does not close. The caller owns the
-    ''' reader and must close it. A later call on the same instance replaces the cnn and dr fields.
+    ''' reader and must close it, which closes the connection too. A later call on the same instance replaces the cnn and dr fields.
     ''' </summary>
     Public Function DescripcionDet(ByVal Codigo_De_TipoGasto As Int32) As SqlDataReader
         Dim objCn As New BD.ABD
@@ -456,7 +456,7 @@ Public Class TipoGasto
               " FROM TIPOGASTODET T WHERE CODTIPOGASTO = " & Codigo_De_TipoGasto
         Try
             cmd = New SqlCommand(sql, cnn)
-            dr = cmd.ExecuteReader
+            dr = cmd.ExecuteReader(CommandBehavior.CloseConnection)
             Return dr
         Finally
         End Try

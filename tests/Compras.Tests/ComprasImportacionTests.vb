@@ -35,6 +35,7 @@ Public Class ComprasImportacionTests
             Assert.True(dr.Read())
             Assert.Equal(1100D, CDec(dr("importe")))
         End Using
+        DevuelvenSuConexion(Of SentCompra.ComprasImportacion)(Sub(x) x.drDetalle(cod).Close(), Sub(x) x.drfacpag(cod).Close())
         Assert.Equal(10D, CDec(c.Productos_Datos(3501, 3500).Tables(0).Rows(0)("PORCENTAJEIVA")))
 
         lineas = Renglones({"3501", "2", "120", "132", "120", "10", "0", "0"}, {"3502", "1", "1.050", "1.155", "1.050", "10", "0", "0"})

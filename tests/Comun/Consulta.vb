@@ -17,4 +17,17 @@ Public Module Consulta
         If dt.Rows.Count = 0 Then Return Nothing
         Return dt.Rows(0)(0)
     End Function
+
+    ' Runs each lookup 101 times, each on a new instance kept alive. A lookup that keeps its
+    ' connection open, or whose reader keeps it open once closed, runs the pool (100 at most) dry.
+    Public Sub DevuelvenSuConexion(Of T As New)(ByVal ParamArray consultas() As Action(Of T))
+        Dim instancias As New List(Of T)
+        For Each consulta As Action(Of T) In consultas
+            For i As Integer = 0 To 100
+                instancias.Add(New T)
+                consulta(instancias(instancias.Count - 1))
+            Next
+        Next
+        GC.KeepAlive(instancias)
+    End Sub
 End Module

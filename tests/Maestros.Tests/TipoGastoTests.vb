@@ -41,6 +41,7 @@ Public Class TipoGastoTests
         Assert.Equal("5.1.02", dr("PLANCUENTAS"))
         Assert.False(dr.Read())
         dr.Close()
+        DevuelvenSuConexion(Of sentTipoGasto.TipoGasto)(Sub(x) x.DescripcionDet(movil).Close())
 
         ' The grid inserts codes it does not find and updates the ones that exist.
         Dim grilla As New DataTable

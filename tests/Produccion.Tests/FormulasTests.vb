@@ -15,6 +15,8 @@ Public Class FormulasTests
         Dim f As New SentFormula.formula
         Assert.True(f.Insertar("451001", Hoy, e, e, Lineas({451002, "0,25", e}, {451003, "1.000", e})))
         Dim codigo As Long = CLng(f.DsRecorrerCodigo(e).Tables(0).Rows(0)(0))
+        ' Another company's recipe for the same product is not listed.
+        Assert.True(f.Insertar("451001", Hoy, e, 4519, Lineas({451002, "5", e})))
         Dim ingredientes As DataTable = f.DsIngrediente(451001, e).Tables(0)
         Assert.Equal({0.25D, 1000D}, ingredientes.Rows.Cast(Of DataRow)().Select(Function(r) CDec(r("CANTIDAD"))).OrderBy(Function(x) x))
 

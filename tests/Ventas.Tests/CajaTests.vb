@@ -76,7 +76,14 @@ Public Class CajaTests
         Assert.True(c.RealizarCierre(2033, 1, 1, 2033, "15/12/2026", saldos))
         ' Another box of another company closes in between.
         Assert.True(c.RealizarCierre(2034, 1, 1, 2034, "15/12/2026", Tabla("CodMoneda Cotizacion1 Cotizacion2 Importe", New Object() {2034L, "1", "1", "9"})))
-        Assert.True(c.RealizarCierre(2033, 1, 1, 2033, "16/12/2026", Tabla("CodMoneda Cotizacion1 Cotizacion2 Importe", New Object() {2033L, "1", "1", "2.000.000"})))
+        ' The carried-forward balance keeps its amounts on a machine in another culture.
+        Dim cultura As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+        Try
+            Assert.True(c.RealizarCierre(2033, 1, 1, 2033, "16/12/2026", Tabla("CodMoneda Cotizacion1 Cotizacion2 Importe", New Object() {2033L, "1", "1", "2.000.000"})))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = cultura
+        End Try
         Dim cierre As DataRow = Leer("SELECT NUMCIERRE, CONVERT(VARCHAR(10), FECAPERTURA, 103) AS APERTURA FROM CAJACIERRE WHERE NUMCAJA = 2033 ORDER BY NUMCIERRE DESC").Rows(0)
         Assert.Equal("15/12/2026", cierre("APERTURA"))
         Dim s As DataTable = Leer("SELECT CODMONEDA, SALDOINICIAL, SALDOCIERRE, COTIZACION1 FROM CAJASALDO WHERE NUMCIERRE = " & cierre("NUMCIERRE") & " ORDER BY CODMONEDA")
@@ -97,6 +104,7 @@ Public Class CajaTests
         Assert.Equal(3D, CDec(dr("FACTORVENTA")))
         Assert.Equal("15/12/2026", dr("FECHA"))
         dr.Close()
+        DevuelvenSuConexion(Of CierreCaja)(Sub(x) x.RecorrerCotizacion(2033).Close())
     End Sub
 
     <Fact>

@@ -47,6 +47,10 @@ Public Class PedidosTests
         Assert.True(dr.Read())
         Assert.Equal(5D, CDec(dr("DESC")))
         dr.Close()
+        DevuelvenSuConexion(Of entregapendiente)(
+            Sub(x) x.drDetalle(cod).Close(), Sub(x) x.BuscarConfiguracion(2021).Close(), Sub(x) x.drfaccob(cod).Close(),
+            Sub(x) x.Producto_Sucursal(202101, 2021).Close(), Sub(x) x.CargarComprobantes(2021, "").Close(),
+            Sub(x) x.drDetallePresupuesto(2021).Close())
 
         Dim cuotas As DataTable = Tabla("cuota vencimiento importe", New Object() {1L, "15/01/2027", "3.300"})
         Assert.True(p.Modificar(cod, 2021, 1, 2021, 2021, 2021, 2021, "45", #12/15/2026#, "1", "1", "0", "3000", "300", "0", "0", 2021, "0", 1, Lineas(2021, "1", "4"), cuotas, "1"))
@@ -133,6 +137,18 @@ Public Class PedidosTests
         Assert.Equal(4D, CDec(Valor("SELECT CANTIDAD FROM VENTASENTREGA WHERE CODENTREGA = " & entrega)))
         Assert.Equal(1D, CDec(Valor("SELECT CANTIDAD FROM VENTASENTREGA WHERE CODPRODUCTO = 202201 AND CODENTREGA <> " & entrega & " AND CODVENTA = " & venta)))
         Assert.Equal("1.00", m.Producto_TotalEnt(venta, 202202, 2022).Trim)
+        ' A third delivery of the product, from a second branch: the lookups list each delivery
+        ' of it and name one branch.
+        Leer("INSERT INTO SUCURSAL(CODSUCURSAL, NUMSUCURSAL, DESSUCURSAL, CODEMPRESA) VALUES(20220, '002', 'Sucursal 20220', 2022)")
+        Assert.True(m.insertar(venta, 2022, 2022, 1, #12/16/2026#, Tabla("CodProducto CantidadEntregada TotalEntrega CantidadVentas Sucursal", New Object() {202201L, "1", "0", "5", 20220}), "PC1", True))
+        Assert.Equal(3, m.DsDetallesVenta(2022, venta, 202201).Tables(0).Rows.Count)
+        Assert.Equal(0, m.DsDetallesVenta(2022, venta, 202299).Tables(0).Rows.Count)
+        Assert.Equal("002", m.Entrega_Suc(202201, venta))
+        DevuelvenSuConexion(Of EntregaMercaderia)(
+            Sub(x) x.Entrega_Ventas(202201, venta), Sub(x) x.Entrega_Suc(202201, venta),
+            Sub(x) x.Total_Ventas(202201, venta), Sub(x) x.TotalgeneralVendido(202201, 2022),
+            Sub(x) x.drDetalleVentas(venta).Close(), Sub(x) x.Producto_Ventas(202201, venta).Close(),
+            Sub(x) x.drTotalVentas(2022, venta, 202201).Close(), Sub(x) x.CargarComprobantes(2022, "").Close())
         Assert.True(m.Eliminar(venta.ToString, "202201", 2, 2022))
         Assert.Equal(202202D, CDec(Valor("SELECT CODPRODUCTO FROM VENTASENTREGA WHERE CODVENTA = " & venta)))
         Assert.True(m.Eliminar(venta.ToString, "", 1, 2022))

@@ -31,6 +31,7 @@ Public Class RepartoTests
         Assert.Equal("Azúcar", dr("DESPRODUCTO"))
         Assert.Equal(2D, CDec(dr("ENTREGADOS")))
         dr.Close()
+        DevuelvenSuConexion(Of Reparto)(Sub(x) x.Dsdetalle(cod, 2041).Close(), Sub(x) x.DsDetalles(venta).Close())
         Assert.Equal("Chofer 2041", r.DsRecorrerDescripcion(cod, 2041).Tables(0).Rows(0)("DESCHOFER"))
         Assert.Equal("Chofer 2041", r.BuscaChofer(2041, 2041).Tables(0).Rows(0)("DESCHOFER"))
 

@@ -276,6 +276,8 @@ Public Class VentasTests
     Public Sub Consultas_de_precio_stock_y_listas()
         Empresa(2009)
         Leer("INSERT INTO PRECIO(CODPRODUCTO, CODEMPRESA, CODSUCURSAL, CODTIPOCLIENTE, CODMONEDA, CODPRIORIDAD, CODLISTA, PRECIOVENTA) VALUES(200901, 2009, 2009, 1, 2009, 1, 2009, 1500)")
+        ' The same product has a price in another branch and list, which the lookups leave out.
+        Leer("INSERT INTO PRECIO(CODPRODUCTO, CODEMPRESA, CODSUCURSAL, CODTIPOCLIENTE, CODMONEDA, CODPRIORIDAD, CODLISTA, PRECIOVENTA) VALUES(200901, 2009, 1, 1, 2009, 1, 1, 900)")
         Dim v As New Venta
         Assert.Equal(1500D, CDec(v.ProductoPrecio(200901, 2009, 2009).Rows(0)("PRECIOVENTA")))
         Dim dr As SqlDataReader = v.Producto_Sucursal(200901, 2009)
@@ -285,8 +287,10 @@ Public Class VentasTests
         Assert.Equal("Yerba", v.ProductoDatos(200901).Rows(0)("DESPRODUCTO"))
         Assert.Equal(1, v.Existencia_total_Producto(200901, 2009).Tables(0).Rows.Count)
         Assert.Equal(1, v.DsIva(2009).Tables(0).Rows.Count)
-        Assert.Equal(1500D, CDec(v.Producto_Precio(200901, 2009, 2009).Tables(0).Rows(0)("PRECIOVENTA")))
-        Assert.Equal("Yerba", v.Productos_Datos(200901, 2009, 2009, 2009, 2009).Tables(0).Rows(0)("DESPRODUCTO"))
+        Assert.Equal(1500D, CDec(v.Producto_Precio(200901, 2009, 2009).Tables(0).Rows.Cast(Of DataRow).Single()("PRECIOVENTA")))
+        Dim datos As DataRow = v.Productos_Datos(200901, 2009, 2009, 2009, 2009).Tables(0).Rows.Cast(Of DataRow).Single()
+        Assert.Equal("Yerba", datos("DESPRODUCTO"))
+        Assert.Equal("Lista", datos("DESLISTA"))
         Assert.Equal(1, v.DsDescuento(2009).Tables(0).Rows.Count)
         Leer("INSERT INTO VENTASCONFIG(CODCONFIG, CODEMPRESA, STOCKNEGATIVO) SELECT ISNULL(MAX(CODCONFIG), 0) + 1, 2009, 1 FROM VENTASCONFIG")
         dr = v.BuscarConfiguracion(2009)
@@ -325,6 +329,10 @@ Public Class VentasTests
         Assert.True(dr.Read())
         Assert.Equal(4D, CDec(dr("CANTIDADVENTA")))
         dr.Close()
+        DevuelvenSuConexion(Of Venta)(
+            Sub(x) x.drDetalle(cod).Close(), Sub(x) x.BuscarConfiguracion(2009).Close(), Sub(x) x.drfaccob(cod).Close(),
+            Sub(x) x.Producto_Sucursal(200901, 2009).Close(), Sub(x) x.CargarComprobantes(2009, "").Close(),
+            Sub(x) x.drDetallePresupuesto(1).Close())
         Assert.Equal("Minorista", v.OrdenPrioridad("CODPRIORIDAD", "NUMPRIORIDAD", "DESPRIORIDAD", "PRECIOPRIORIDAD", 2009).Tables(0).Rows(0)("DESPRIORIDAD"))
     End Sub
 
