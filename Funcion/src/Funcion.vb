@@ -46,15 +46,22 @@ Public Class Funcion
         Return ds
     End Function
 
-    Private Sub Ejecutar(ByVal sql As String, ByVal ParamArray parametros() As Object)
+    ' Runs sql on its own connection, or on the caller's cmd (inside the caller's transaction,
+    ' its parameters cleared before and after) when one is given.
+    Private Sub Ejecutar(ByVal cmd As SqlCommand, ByVal sql As String, ByVal ParamArray parametros() As Object)
         Dim cn As SqlConnection = Nothing
         Try
-            ser.Abrir(cn)
-            Dim cmd As New SqlCommand(sql, cn)
+            If cmd Is Nothing Then
+                ser.Abrir(cn)
+                cmd = New SqlCommand("", cn)
+            End If
+            cmd.CommandText = sql
+            cmd.Parameters.Clear()
             For i As Integer = 0 To parametros.Length - 1 Step 2
                 cmd.Parameters.AddWithValue(parametros(i), parametros(i + 1))
             Next
             cmd.ExecuteNonQuery()
+            cmd.Parameters.Clear()
         Finally
             ser.Cerrar(cn)
         End Try
@@ -108,18 +115,8 @@ Public Class Funcion
     ' Sets the priority of every row of the company to valor.
     ' Given the caller's command, the update runs on it, inside the caller's transaction.
     Public Sub EstablerPrioridad(ByVal tabla As String, ByVal codUsuario As Long, ByVal codEmpresa As Long, ByVal campoUsuario As String, ByVal campoFecha As String, ByVal campoEmpresa As String, ByVal campoPrioridad As String, ByVal valor As Integer, Optional ByVal cmd As SqlCommand = Nothing)
-        Dim sql As String = "UPDATE " & tabla & " SET " & campoPrioridad & " = @VALOR, " & campoUsuario & " = @USUARIO, " & campoFecha & " = GETDATE() WHERE " & campoEmpresa & " = @EMPRESA"
-        If cmd Is Nothing Then
-            Ejecutar(sql, "@VALOR", valor, "@USUARIO", codUsuario, "@EMPRESA", codEmpresa)
-            Exit Sub
-        End If
-        cmd.CommandText = sql
-        cmd.Parameters.Clear()
-        cmd.Parameters.AddWithValue("@VALOR", valor)
-        cmd.Parameters.AddWithValue("@USUARIO", codUsuario)
-        cmd.Parameters.AddWithValue("@EMPRESA", codEmpresa)
-        cmd.ExecuteNonQuery()
-        cmd.Parameters.Clear()
+        Ejecutar(cmd, "UPDATE " & tabla & " SET " & campoPrioridad & " = @VALOR, " & campoUsuario & " = @USUARIO, " & campoFecha & " = GETDATE() WHERE " & campoEmpresa & " = @EMPRESA", _
+                 "@VALOR", valor, "@USUARIO", codUsuario, "@EMPRESA", codEmpresa)
     End Sub
 
     ' The selling rates of the date for the currency and for the company's second currency.
@@ -181,7 +178,7 @@ Public Class Funcion
     End Function
 
     Public Sub InsertarSistemas(ByVal usuCodigo As Object, ByVal empCodigo As Object, ByVal numero As String, ByVal sistema As String)
-        Ejecutar("INSERT INTO SISTEMAS(CODSISTEMAS, NUMSISTEMAS, DESSISTEMAS, CODUSUARIO, CODEMPRESA, FECGRA) " & _
+        Ejecutar(Nothing, "INSERT INTO SISTEMAS(CODSISTEMAS, NUMSISTEMAS, DESSISTEMAS, CODUSUARIO, CODEMPRESA, FECGRA) " & _
                  "SELECT ISNULL(MAX(CODSISTEMAS), 0) + 1, @NUMERO, @SISTEMA, @USUARIO, @EMPRESA, GETDATE() FROM SISTEMAS", _
                  "@NUMERO", numero, "@SISTEMA", sistema, "@USUARIO", usuCodigo, "@EMPRESA", empCodigo)
     End Sub
