@@ -279,7 +279,8 @@ Public Class Reparto
 
 
     ''' <summary>
-    ''' The returned reader reads through cnn, so cnn is left open here. The caller owns the reader; closing it closes cnn.
+    ''' The returned reader reads through cnn, so cnn is left open here. The caller owns the
+    ''' reader; closing it closes cnn.
     ''' </summary>
     Public Function Dsdetalle(ByVal Codigo_Reparto As Long, ByVal CODEMPRESA As Long) As SqlDataReader
         cnn = New SqlConnection

@@ -436,7 +436,8 @@ Public Class TipoGasto
 
     ''' <summary>
     ''' Returns an open reader on a connection this method does not close. The caller owns the
-    ''' reader and must close it, which closes the connection too. A later call on the same instance replaces the cnn and dr fields.
+    ''' reader and must close it, which closes the connection too. A later call on the same
+    ''' instance replaces the cnn and dr fields.
     ''' </summary>
     Public Function DescripcionDet(ByVal Codigo_De_TipoGasto As Int32) As SqlDataReader
         Dim objCn As New BD.ABD
